@@ -1,0 +1,28 @@
+using System.Data;
+using DB.Emp.DAT;
+
+namespace BL.Emp.BIZ
+{
+    public class BLRptBasEmpRPData
+    {
+
+        /// <summary>
+        /// 取得所有員工參數數值(報表)
+        /// </summary>
+        /// <returns></returns>
+        public static DataTable GetBasEmpRPDataRptDT(string strWhereTxt)
+        {
+            try
+            {
+                System.Data.DataTable sysDataTable = SQL.RptBasEmpRPData.GetBasEmpRPDataRptDT(strWhereTxt);
+
+                return sysDataTable;
+            }
+            catch
+            {
+                throw;
+            }
+        }
+
+    }
+}
