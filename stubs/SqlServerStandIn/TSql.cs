@@ -1,0 +1,239 @@
+// Stand-in for Microsoft SQL Server: rewrites the T-SQL forms that the project's SQL uses into
+// PostgreSQL, one statement at a time. It knows only those forms; it is not a T-SQL implementation.
+using System.Text;
+using System.Text.RegularExpressions;
+
+namespace SqlServerStandIn;
+
+enum K { Space, Comment, Str, Num, Ident, Quoted, Param, Op }
+
+sealed record Tok(K Kind, string Text)
+{
+    public bool Is(string word) => Kind == K.Ident && Text.Equals(word, StringComparison.OrdinalIgnoreCase);
+    public bool Sig => Kind != K.Space && Kind != K.Comment;
+}
+
+sealed class Statement
+{
+    public string Sql;
+    public int Command = 0xC1;
+    public bool DefinesTable;
+    public List<string> Parameters = new();
+    public Dictionary<string, string> Spellings = new(StringComparer.OrdinalIgnoreCase);
+
+    // The name a result column comes back under: as the query spells it, else as the schema does.
+    public string ColumnName(string pg)
+    {
+        if (pg == "?column?") return "";
+        if (Spellings.TryGetValue(pg, out var s)) return s;
+        lock (TSql.Schema) return TSql.Schema.TryGetValue(pg, out s) ? s : pg;
+    }
+}
+
+static class TSql
+{
+    // Column and table names as the schema's CREATE TABLE statements spell them.
+    public static readonly Dictionary<string, string> Schema = new(StringComparer.OrdinalIgnoreCase);
+
+    static readonly Regex Lexer = new(
+        @"\G(?:(?<s>\s+)|(?<c>--[^\n]*|/\*[\s\S]*?\*/)|(?<str>N?'(?:[^']|'')*')|(?<q>\[[^\]]*\]|""[^""]*"")" +
+        @"|(?<p>@@?[\w$#]+)|(?<n>\d+(?:\.\d*)?(?:[eE][-+]?\d+)?|\.\d+)|(?<i>[\p{L}_#][\p{L}\p{N}_$#]*)|(?<o><>|!=|<=|>=|\|\||::|.))",
+        RegexOptions.Compiled);
+
+    static readonly Dictionary<string, string> Types = new(StringComparer.OrdinalIgnoreCase)
+    {
+        ["tinyint"] = "smallint", ["bit"] = "boolean", ["money"] = "numeric(19,4)", ["smallmoney"] = "numeric(10,4)",
+        ["float"] = "float8", ["real"] = "float4", ["datetime"] = "timestamp(3)", ["smalldatetime"] = "timestamp(0)",
+        ["datetime2"] = "timestamp", ["nvarchar"] = "varchar", ["nchar"] = "char", ["ntext"] = "text",
+        ["image"] = "bytea", ["varbinary"] = "bytea", ["binary"] = "bytea", ["uniqueidentifier"] = "uuid", ["sysname"] = "varchar(128)",
+    };
+
+    static readonly HashSet<string> Starts = new(StringComparer.OrdinalIgnoreCase)
+        { "INSERT", "UPDATE", "DELETE", "DECLARE", "CREATE", "DROP", "TRUNCATE", "ALTER", "SELECT", "SET" };
+
+    public static List<Tok> Lex(string sql)
+    {
+        var toks = new List<Tok>();
+        for (int at = 0; at < sql.Length;)
+        {
+            var m = Lexer.Match(sql, at);
+            var kind = m.Groups["s"].Success ? K.Space : m.Groups["c"].Success ? K.Comment : m.Groups["str"].Success ? K.Str
+                : m.Groups["q"].Success ? K.Quoted : m.Groups["p"].Success ? K.Param : m.Groups["n"].Success ? K.Num
+                : m.Groups["i"].Success ? K.Ident : K.Op;
+            toks.Add(new Tok(kind, m.Value));
+            at += m.Length;
+        }
+        return toks;
+    }
+
+    public static List<Statement> Translate(string tsql, IEnumerable<string> parameters)
+    {
+        var prms = new HashSet<string>(parameters, StringComparer.OrdinalIgnoreCase);
+        var result = new List<Statement>();
+        foreach (var toks in Split(Lex(tsql)))
+        {
+            var st = new Statement();
+            var first = toks.First(t => t.Sig);
+            st.Command = first.Is("INSERT") ? 0xC3 : first.Is("DELETE") ? 0xC4 : first.Is("UPDATE") ? 0xC5 : first.Is("SELECT") ? 0xC1 : 0xC6;
+            bool ddl = first.Is("CREATE") || first.Is("ALTER") || first.Is("DECLARE");
+            var sig = toks.Where(t => t.Sig).ToList();
+            if (first.Is("CREATE") && sig.Count > 1 && sig[1].Is("FUNCTION"))
+            {
+                st.Sql = Function(toks);
+                result.Add(st);
+                continue;
+            }
+            foreach (var t in toks)
+                if (t.Kind is K.Ident or K.Quoted) st.Spellings.TryAdd(Unquote(t.Text), Unquote(t.Text));
+            st.DefinesTable = first.Is("CREATE") && sig.Count > 1 && sig[1].Is("TABLE");
+            if (st.DefinesTable) lock (Schema) foreach (var kv in st.Spellings) Schema[kv.Key] = kv.Value;
+            st.Sql = Rewrite(toks, ddl, name =>
+            {
+                int i = st.Parameters.FindIndex(p => p.Equals(name, StringComparison.OrdinalIgnoreCase));
+                if (i < 0) { st.Parameters.Add(name); i = st.Parameters.Count - 1; }
+                return "$" + (i + 1);
+            }, prms);
+            result.Add(st);
+        }
+        return result;
+    }
+
+    // Splits a batch at ';' and where a new statement begins without one.
+    static List<List<Tok>> Split(List<Tok> toks)
+    {
+        var all = new List<List<Tok>>();
+        var cur = new List<Tok>();
+        Tok first = null, prev = null;
+        int depth = 0;
+        foreach (var t in toks)
+        {
+            if (t.Kind == K.Op && t.Text == "(") depth++;
+            if (t.Kind == K.Op && t.Text == ")") depth--;
+            bool boundary = depth == 0 && first != null && t.Kind == K.Ident && Starts.Contains(t.Text)
+                && !(prev.Is("ON") || prev.Is("FOR") || prev.Is("UNION") || prev.Is("ALL") || prev.Is("EXCEPT") || prev.Is("INTERSECT"))
+                && !(first.Is("CREATE") || first.Is("ALTER"))
+                && !(t.Is("SELECT") && (first.Is("INSERT") || first.Is("DECLARE")))
+                && !(t.Is("SET") && first.Is("UPDATE"));
+            if (boundary || (depth == 0 && t.Kind == K.Op && t.Text == ";"))
+            {
+                if (first != null) all.Add(cur);
+                cur = new List<Tok>(); first = null; prev = null;
+                if (!boundary) continue;
+            }
+            cur.Add(t);
+            if (t.Sig) { first ??= t; prev = t; }
+        }
+        if (first != null) all.Add(cur);
+        return all;
+    }
+
+    static string Unquote(string s) => s.Length > 1 && (s[0] == '[' || s[0] == '"') ? s[1..^1] : s;
+
+    static string Ident(string name) =>
+        Regex.IsMatch(name, @"^[A-Za-z_][A-Za-z0-9_$]*$") ? name : "\"" + name.Replace("\"", "\"\"") + "\"";
+
+    static string Rewrite(List<Tok> toks, bool ddl, Func<string, string> param, HashSet<string> prms)
+    {
+        var sb = new StringBuilder();
+        var limits = new Stack<(int Depth, string Limit)>();
+        int depth = 0;
+        Tok prev = null;
+        for (int i = 0; i < toks.Count; i++)
+        {
+            var t = toks[i];
+            string text = t.Text;
+            switch (t.Kind)
+            {
+                case K.Str:
+                    if (text[0] == 'N' || text[0] == 'n') text = text[1..];
+                    break;
+                case K.Quoted:
+                    text = Ident(Unquote(text));
+                    break;
+                case K.Param:
+                    if (prms.Contains(text)) text = param(text);
+                    break;
+                case K.Ident:
+                    if (t.Is("ISNULL")) text = "COALESCE";
+                    else if ((ddl || (prev != null && prev.Is("AS"))) && Types.TryGetValue(text, out var pgType))
+                    {
+                        text = pgType;
+                        int j = Next(toks, i);
+                        if (j > 0 && toks[j].Text == "(" && Next(toks, j) > 0 && toks[Next(toks, j)].Is("max"))
+                        {
+                            text = Regex.IsMatch(pgType, "char") ? "text" : pgType;
+                            i = Next(toks, Next(toks, j));
+                        }
+                    }
+                    else if (t.Is("TOP") && prev != null && (prev.Is("SELECT") || prev.Is("DISTINCT")))
+                    {
+                        int j = Next(toks, i);
+                        var limit = new StringBuilder();
+                        if (toks[j].Text == "(")
+                        {
+                            int d = 0;
+                            for (; j < toks.Count; j++)
+                            {
+                                if (toks[j].Text == "(") d++;
+                                if (toks[j].Text == ")" && --d == 0) break;
+                                if (d > 1 || toks[j].Text != "(") limit.Append(toks[j].Kind == K.Param && prms.Contains(toks[j].Text) ? param(toks[j].Text) : toks[j].Text);
+                            }
+                        }
+                        else limit.Append(toks[j].Kind == K.Param && prms.Contains(toks[j].Text) ? param(toks[j].Text) : toks[j].Text);
+                        limits.Push((depth, " LIMIT " + limit));
+                        i = j;
+                        continue;
+                    }
+                    break;
+                case K.Op:
+                    if (text == "(") depth++;
+                    if (text == ")")
+                    {
+                        while (limits.Count > 0 && limits.Peek().Depth >= depth) sb.Append(limits.Pop().Limit);
+                        depth--;
+                    }
+                    break;
+            }
+            sb.Append(text);
+            if (t.Sig) prev = t;
+        }
+        while (limits.Count > 0) sb.Append(limits.Pop().Limit);
+        return sb.ToString();
+    }
+
+    static int Next(List<Tok> toks, int i)
+    {
+        for (i++; i < toks.Count; i++) if (toks[i].Sig) return i;
+        return -1;
+    }
+
+    // CREATE FUNCTION name(@p type, ...) RETURNS type AS [BEGIN] RETURN expr [END]: a scalar function
+    // whose body is one expression, made a PostgreSQL SQL function.
+    static string Function(List<Tok> toks)
+    {
+        var sig = toks.Where(t => t.Sig).ToList();
+        int i = 2;
+        var name = new StringBuilder();
+        while (sig[i].Text != "(") name.Append(sig[i++].Kind == K.Quoted ? Unquote(sig[i - 1].Text) : sig[i - 1].Text);
+        var head = new List<Tok>();
+        int depth = 0;
+        for (; ; i++)
+        {
+            if (sig[i].Text == "(") depth++;
+            if (sig[i].Text == ")" && --depth == 0) break;
+            if (depth > 1 || sig[i].Text != "(") head.Add(sig[i]);
+        }
+        var names = head.Where(t => t.Kind == K.Param).Select(t => t.Text).ToList();
+        string Param(string p) => "p_" + p.TrimStart('@');
+        string args = Rewrite(head.SelectMany(t => new[] { t, new Tok(K.Space, " ") }).ToList(), true, Param, new HashSet<string>(names, StringComparer.OrdinalIgnoreCase));
+        int ret = sig.FindIndex(i, t => t.Is("RETURNS"));
+        int asAt = sig.FindIndex(ret, t => t.Is("AS"));
+        string returns = Rewrite(sig.Skip(ret + 1).Take(asAt - ret - 1).ToList(), true, Param, new());
+        int retAt = toks.FindIndex(t => t.Is("RETURN"));
+        var body = toks.Skip(retAt + 1).ToList();
+        int end = body.FindLastIndex(t => t.Sig);
+        if (end >= 0 && body[end].Is("END")) body = body.Take(end).ToList();
+        string expr = Rewrite(body, false, Param, new HashSet<string>(names, StringComparer.OrdinalIgnoreCase));
+        return $"CREATE OR REPLACE FUNCTION {name}({args}) RETURNS {returns} LANGUAGE sql AS $standin$ SELECT {expr} $standin$";
+    }
+}
