@@ -22,7 +22,7 @@ su postgres -c "psql -qtAc \"SELECT 1 FROM pg_database WHERE datname='bl'\"" | g
 dotnet build stubs/SqlServerStandIn -c Release -o build/standin -v q -nologo
 dotnet build BL.sln -v q -nologo
 pkill -f 'build/standin/SqlServerStandIn' 2>/dev/null || true
-dotnet build/standin/SqlServerStandIn.dll --run db/*.sql
+dotnet build/standin/SqlServerStandIn.dll --run db/tables/*.sql db/functions/*.sql
 nohup dotnet build/standin/SqlServerStandIn.dll > build/standin.log 2>&1 &
 port=$(python3 -c "import json;print(json.load(open('build/standin/settings.json'))['Port'])")
 for _ in $(seq 60); do (echo > /dev/tcp/127.0.0.1/$port) 2>/dev/null && break; sleep 0.5; done

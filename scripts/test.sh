@@ -11,7 +11,8 @@ for dll in tests/*/bin/Debug/*Tests.dll; do
   echo "$out"
   line=$(echo "$out" | grep -E 'Total: [0-9]+' | tail -1)
   if [ -z "$line" ]; then failed=$((failed + 1)); rc=1; continue; fi
-  read -r total errors fails skipped <<<"$(echo "$line" | sed -E 's/.*Total: ([0-9]+), Errors: ([0-9]+), Failed: ([0-9]+), Skipped: ([0-9]+).*/\1 \2 \3 \4/')"
+  num() { echo "$line" | grep -oE "$1: [0-9]+" | grep -oE '[0-9]+' || echo 0; }
+  total=$(num Total); errors=$(num Errors); fails=$(num Failed); skipped=$(num Skipped)
   passed=$((passed + total - errors - fails - skipped)); failed=$((failed + errors + fails))
   [ $code -ne 0 ] && rc=1
 done
