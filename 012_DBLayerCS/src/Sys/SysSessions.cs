@@ -1,0 +1,12 @@
+using System;
+using System.Web;
+
+namespace Sys.BusinessLayer.Info
+{
+    /// <summary>The signed-in user's working values, as the web application keeps them in its session.</summary>
+    public static class SysSessions
+    {
+        /// <summary>The working year (ROC), session key "default_Year".</summary>
+        public static int default_Year => Convert.ToInt32(HttpContext.Current.Session["default_Year"]);
+    }
+}
