@@ -1,0 +1,32 @@
+-- Plan codes, one set per code version (codCodeVer, the ROC year).
+CREATE TABLE codPlanCode (
+    codCodeVer int NOT NULL,
+    plnPlanCode varchar(20) NOT NULL,
+    plnPlanName nvarchar(100) NULL,
+    plnLevel int NULL,
+    plnLevelEnd int NULL,
+    plnCreateDate datetime NULL,
+    plnStopFlag char(1) NULL,
+    plnStopDate datetime NULL,
+    plnAliasNo varchar(20) NULL,
+    plnAliasNo1 varchar(20) NULL,
+    plnAliasNo2 varchar(20) NULL,
+    plnAliasNo3 varchar(20) NULL,
+    plnAliasName nvarchar(100) NULL,
+    plnCodeSide varchar(10) NULL,
+    plnAccKind varchar(10) NULL,
+    plnCodeKind varchar(10) NULL,
+    plnCodeType varchar(10) NULL,
+    plnCodeFinal char(1) NULL,
+    plnCheckNo varchar(20) NULL,
+    plnAbatedKind varchar(10) NULL,
+    plnAbateKind varchar(10) NULL,
+    plnChildCnt int NULL,
+    plnCategory varchar(10) NULL,
+    plnCreateDpt varchar(10) NULL,
+    plnExpeMemo nvarchar(200) NULL,
+    plnPlanMemo nvarchar(200) NULL,
+    plnWorker nvarchar(50) NULL,
+    CONSTRAINT PK_codPlanCode PRIMARY KEY (codCodeVer, plnPlanCode)
+)
+GO
