@@ -20,8 +20,8 @@ Namespace MyDBTools
 
     Public Class DBSQLTool
 
-        ' One open connection per ambient transaction, closed when the transaction completes: under
-        ' Mono an enlisted connection closed before its TransactionScope ends aborts the scope.
+        ' One open connection per ambient transaction and connection string, closed when the transaction
+        ' completes: under Mono an enlisted connection closed before its TransactionScope ends aborts the scope.
         Private Shared ReadOnly AmbientCns As New Dictionary(Of String, SqlConnection)
 
         Public Shared Function GetSqlParameter(ByVal parName As String, ByVal parValue As Object, ByVal parType As SqlDbType) As SqlParameter
@@ -33,13 +33,14 @@ Namespace MyDBTools
         ''' <summary>An open connection: the configuration's SqlDbConnStr, or the given connection string.
         ''' Inside a TransactionScope it is the scope's own connection.</summary>
         Public Shared Function NewCn(Optional ByVal parConnStr As String = Nothing) As SqlConnection
+            If parConnStr Is Nothing Then parConnStr = ConfigurationManager.ConnectionStrings("SqlDbConnStr").ConnectionString
             Dim tx As Transaction = Transaction.Current
-            If parConnStr Is Nothing AndAlso tx IsNot Nothing Then
-                Dim key As String = tx.TransactionInformation.LocalIdentifier
+            If tx IsNot Nothing Then
+                Dim key As String = tx.TransactionInformation.LocalIdentifier & " " & parConnStr
                 SyncLock AmbientCns
                     Dim cn As SqlConnection = Nothing
                     If Not AmbientCns.TryGetValue(key, cn) Then
-                        cn = OpenCn(Nothing)
+                        cn = OpenCn(parConnStr)
                         AmbientCns(key) = cn
                         AddHandler tx.TransactionCompleted, Sub(s, e)
                                                                 SyncLock AmbientCns
@@ -55,7 +56,6 @@ Namespace MyDBTools
         End Function
 
         Private Shared Function OpenCn(ByVal parConnStr As String) As SqlConnection
-            If parConnStr Is Nothing Then parConnStr = ConfigurationManager.ConnectionStrings("SqlDbConnStr").ConnectionString
             Dim cn As New SqlConnection(parConnStr)
             cn.Open()
             Return cn
