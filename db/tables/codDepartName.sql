@@ -1,3 +1,4 @@
+-- Departments: code and name.
 CREATE TABLE codDepartName (
     dptCode varchar(10) NOT NULL,
     dptName nvarchar(50) NULL,
