@@ -1,7 +1,8 @@
 #!/usr/bin/env bash
 # Installs what is missing (Mono, PostgreSQL), starts PostgreSQL and the SQL Server stand-in,
 # builds the solution and creates the schema (db/) through the stand-in. BL_PORT (14330) and BL_DB (bl)
-# choose the stand-in's port and the PostgreSQL database, in the built settings and test configurations.
+# choose the stand-in's port and the PostgreSQL database, in the built settings and test configurations
+# (which also send their mail to build/mail).
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1
@@ -22,7 +23,7 @@ su postgres -c "psql -qtAc \"SELECT 1 FROM pg_database WHERE datname='$db'\"" | 
 dotnet build stubs/SqlServerStandIn -c Release -o build/standin -v q -nologo
 dotnet build BL.sln -v q -nologo
 sed -i "s/\"Port\": [0-9]*/\"Port\": $port/; s/Database=[A-Za-z0-9_]*/Database=$db/" build/standin/settings.json
-for f in tests/*/bin/Debug/*.dll.config; do sed -i "s/127.0.0.1,[0-9]*/127.0.0.1,$port/; s/Initial Catalog=[A-Za-z0-9_]*/Initial Catalog=$db/" "$f"; done
+for f in tests/*/bin/Debug/*.dll.config; do sed -i "s/127.0.0.1,[0-9]*/127.0.0.1,$port/; s/Initial Catalog=[A-Za-z0-9_]*/Initial Catalog=$db/; s|pickupDirectoryLocation=\"[^\"]*\"|pickupDirectoryLocation=\"$PWD/build/mail\"|" "$f"; done
 [ -f build/standin.pid ] && kill "$(cat build/standin.pid)" 2>/dev/null && sleep 0.5
 dotnet build/standin/SqlServerStandIn.dll --run db/tables/*.sql db/functions/*.sql
 nohup dotnet build/standin/SqlServerStandIn.dll > build/standin.log 2>&1 &

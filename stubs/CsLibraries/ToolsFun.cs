@@ -12,10 +12,12 @@ namespace ToolsFun
 {
     public static class MsDbFun
     {
-        /// <summary>A new, unopened connection: the given connection string, else the configuration's entry (SqlDbConnStr by default).</summary>
+        /// <summary>A new, unopened connection: the given connection string, else the configuration's entry (SqlDbConnStr by default).
+        /// It stays out of the ambient TransactionScope (Enlist=false): its callers run their own SqlTransaction on it while the
+        /// data layer works on the scope's connection, and under Mono a second connection in one scope would need MSDTC.</summary>
         public static SqlConnection NewConn(string pConnStrName = null, string pConnStr = null)
         {
-            return new SqlConnection(pConnStr ?? ConfigurationManager.ConnectionStrings[pConnStrName ?? "SqlDbConnStr"].ConnectionString);
+            return new SqlConnection(new SqlConnectionStringBuilder(pConnStr ?? ConfigurationManager.ConnectionStrings[pConnStrName ?? "SqlDbConnStr"].ConnectionString) { Enlist = false }.ConnectionString);
         }
 
         /// <summary>The first column of the first row, or pDefault when there is none or it is NULL.</summary>
