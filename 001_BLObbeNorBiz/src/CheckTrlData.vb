@@ -82,7 +82,7 @@ Public Class CheckTrlData
         
         ' Only the NT-dollar category totals are added; the foreign-currency columns of the inner
         ' query are not part of the total.
-        strCm = " SELECT  " & vbCrLf
+        strCm = " SELECT SUM( " & vbCrLf
         strCm &= "       [飛機台幣金額]" & vbCrLf
         strCm &= "       + [輪船台幣金額] " & vbCrLf
         strCm &= "       + [火車台幣金額]" & vbCrLf
@@ -99,7 +99,7 @@ Public Class CheckTrlData
         strCm &= "       + [行政費台幣金額]" & vbCrLf
         strCm &= "       + [禮品交際費台幣金額]" & vbCrLf
         strCm &= "       + [雜費台幣金額]" & vbCrLf
-        strCm &= "       + [捷運台幣金額]" & vbCrLf
+        strCm &= "       + [捷運台幣金額])" & vbCrLf
         strCm &= "               FROM " & vbCrLf
         strCm &= "       (" & vbCrLf
         strCm &= "       SELECT       " & vbCrLf
@@ -140,7 +140,7 @@ Public Class CheckTrlData
         strCm &= "       AND PDT.acpPayYear=@parAcpPayYear" & vbCrLf
         strCm &= "       --AND IsNull(PDT.acpPayNo,0)=IsNull(@parAcpPayNo, IsNull(PDT.acpPayNo,0))" & vbCrLf
         strCm &= "       AND IsNull(PDT.acpPayNoPrv,0)=IsNull(@parAcpPayNoPrv, IsNull(PDT.acpPayNoPrv,0))" & vbCrLf
-        ' Grouping gives one row of category totals per trip number.
+        ' Grouping gives one row of category totals per trip number; the outer SUM adds the trips.
         strCm &= "       GROUP BY PDT.acmYear, PDT.acpTrlNo" & vbCrLf
         strCm &= "       ) DS " & vbCrLf
         mParameters = New ParameterCollection()
@@ -521,7 +521,7 @@ Public Class CheckTrlData
         '再將符合派件者資料，將就緒記號改為已更新(1)
         Sbr &= "; Update " & parVisaTableName & " Set acpReadyFlag='1' "
         ' Sub-record (actMain1) values take precedence over main-record values for kid number,
-        ' product kind and category group; pay-level fields come from the pay row itself. The left
+        ' product level kind, product kind and category group; pay-level fields come from the pay row itself. The left
         ' joins keep pay rows that have no main or sub record, and their values then compare as ''
         ' or '0'.
         Sbr = Sbr & "  From " & parVisaTableName & " P " & vbCrLf & _
@@ -529,7 +529,7 @@ Public Class CheckTrlData
                "               Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo And M1.acmNo1=P.acmNo1  " & vbCrLf & _
                "               Join " & parStageTableName & " S " & vbCrLf & _
                "                 On IsNull(NullIF(S.acmKidNum,''), IsNull(M1.acmKidNum, IsNull(M.acmKidNum,'')))=IsNull(M1.acmKidNum, IsNull(M.acmKidNum,''))" & vbCrLf & _
-               "                   And IsNull(IsNull(NullIF(S.acmProdLevelKind,''), IsNull(M.acmProdLevelKind, M.acmProdLevelKind)) ,'0')=IsNull(IsNull(M.acmProdLevelKind, M.acmProdLevelKind),'0')  " & vbCrLf & _
+               "                   And IsNull(IsNull(NullIF(S.acmProdLevelKind,''), IsNull(M1.acmProdLevelKind, M.acmProdLevelKind)) ,'0')=IsNull(IsNull(M1.acmProdLevelKind, M.acmProdLevelKind),'0')  " & vbCrLf & _
                "                   And IsNull(IsNull(NullIF(S.acmEtcPayment,''),  P.acpEtcPayment)  ,'0')=IsNull(P.acpEtcPayment,'0')  " & vbCrLf & _
                "                   And IsNull(IsNull(NullIF(S.acmProdKind,'') , IsNull(M1.acmProdKind, M.acmProdKind)) ,'0')=IsNull(IsNull(M1.acmProdKind, M.acmProdKind),'0')  " & vbCrLf & _
                "                   And IsNull(IsNull(NullIF(S.acmProdVisaKind,''), P.acpProdVisaKind)   ,'0')=IsNull(P.acpProdVisaKind,'0')  " & vbCrLf & _

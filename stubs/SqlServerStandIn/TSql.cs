@@ -85,9 +85,10 @@ static class TSql
             }
             foreach (var t in toks)
                 if (t.Kind is K.Ident or K.Quoted) st.Spellings.TryAdd(Unquote(t.Text), Unquote(t.Text));
+            var stmt = first.Is("UPDATE") ? UpdateFrom(toks) : toks;
             st.DefinesTable = first.Is("CREATE") && sig.Count > 1 && sig[1].Is("TABLE");
             if (st.DefinesTable) lock (Schema) foreach (var kv in st.Spellings) Schema[kv.Key] = kv.Value;
-            st.Sql = Rewrite(toks, ddl, name =>
+            st.Sql = Rewrite(stmt, ddl, name =>
             {
                 int i = st.Parameters.FindIndex(p => p.Equals(name, StringComparison.OrdinalIgnoreCase));
                 if (i < 0) { st.Parameters.Add(name); i = st.Parameters.Count - 1; }
@@ -125,6 +126,59 @@ static class TSql
         }
         if (first != null) all.Add(cur);
         return all;
+    }
+
+    static readonly HashSet<string> NotAlias = new(StringComparer.OrdinalIgnoreCase)
+        { "ON", "JOIN", "LEFT", "RIGHT", "INNER", "OUTER", "CROSS", "FULL", "WHERE", "WITH", "GROUP", "ORDER" };
+
+    // UPDATE T SET ... FROM ... T [AS] A ...: in T-SQL the target is the FROM clause's reference to T (or
+    // to the alias A named as the target); PostgreSQL would join a second copy. The target gets its own
+    // alias and is tied to that reference by row identity. Qualified SET columns lose their qualifier.
+    static List<Tok> UpdateFrom(List<Tok> toks)
+    {
+        var top = new List<int>();
+        int depth = 0;
+        for (int i = 0; i < toks.Count; i++)
+        {
+            if (!toks[i].Sig) continue;
+            if (toks[i].Text == ")") depth--;
+            if (depth == 0) top.Add(i);
+            if (toks[i].Text == "(") depth++;
+        }
+        int set = top.FindIndex(i => toks[i].Is("SET"));
+        if (set < 0) return toks;
+        var result = new List<Tok>(toks);
+        for (int k = set; k + 3 < top.Count && !toks[top[k]].Is("FROM") && !toks[top[k]].Is("WHERE"); k++)
+            if ((k == set || toks[top[k]].Text == ",") && toks[top[k + 2]].Text == "." && toks[top[k + 4 < top.Count ? k + 4 : k]].Text == "=")
+                result[top[k + 1]] = result[top[k + 2]] = new Tok(K.Space, "");
+        int from = top.FindIndex(set, i => toks[i].Is("FROM"));
+        if (from < 0) return result;
+        int where = top.FindIndex(from, i => toks[i].Is("WHERE"));
+        string target = Unquote(toks[top[set - 1]].Text);
+        string table = null, alias = null;
+        for (int k = from; k + 1 < (where < 0 ? top.Count : where) && table == null; k++)
+        {
+            var t = toks[top[k]];
+            if (!(t.Is("FROM") || t.Is("JOIN") || t.Text == ",")) continue;
+            int n = k + 1;
+            while (n + 2 < top.Count && toks[top[n + 1]].Text == ".") n += 2;
+            if (toks[top[n]].Kind is not (K.Ident or K.Quoted)) continue;
+            string name = Unquote(toks[top[n]].Text), a = null;
+            int m = n + 1;
+            if (m < top.Count && toks[top[m]].Is("AS")) m++;
+            if (m < top.Count && toks[top[m]].Kind is K.Ident or K.Quoted && !NotAlias.Contains(toks[top[m]].Text)) a = Unquote(toks[top[m]].Text);
+            if (name.Equals(target, StringComparison.OrdinalIgnoreCase) || (a ?? "").Equals(target, StringComparison.OrdinalIgnoreCase))
+            {
+                table = name; alias = a ?? name;
+            }
+        }
+        if (table == null) return result;
+        var head = new List<Tok>(result.Take(top[0] + 1)) { new(K.Space, " "), new(K.Ident, Ident(table)), new(K.Space, " AS standin_t ") };
+        string tie = "standin_t.ctid = " + Ident(alias) + ".ctid";
+        if (where < 0)
+            return head.Concat(result.Skip(top[set])).Append(new Tok(K.Space, " WHERE " + tie)).ToList();
+        return head.Concat(result.Skip(top[set]).Take(top[where] - top[set] + 1))
+            .Append(new Tok(K.Space, " " + tie + " AND (")).Concat(result.Skip(top[where] + 1)).Append(new Tok(K.Space, ")")).ToList();
     }
 
     static string Unquote(string s) => s.Length > 1 && (s[0] == '[' || s[0] == '"') ? s[1..^1] : s;

@@ -22,4 +22,13 @@ Public Module Db
         End Using
     End Sub
 
+    Public Function Value(sql As String) As Object
+        Using cn As New SqlConnection(ConnStr)
+            cn.Open()
+            Using cm As New SqlCommand(sql, cn)
+                Return cm.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
 End Module

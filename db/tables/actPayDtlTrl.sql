@@ -1,0 +1,38 @@
+-- The expense lines of each trip (acpTrlNo) of a travel-expense pay: NT-dollar amounts and the
+-- foreign-currency amounts (...CrnMoney).
+CREATE TABLE actPayDtlTrl (
+    acmYear smallint NOT NULL,
+    acmNo int NOT NULL,
+    acmNo1 smallint NULL,
+    acpPayYear smallint NOT NULL,
+    acpPayNo smallint NOT NULL,
+    acpPayNoPrv smallint NULL,
+    acpTrlNo int NOT NULL,
+    acdNo int NOT NULL,
+    acdMoney money NULL,
+    acdTrlTAir money NULL,
+    acdTrlTAirCrnMoney money NULL,
+    acdTrlTBoats money NULL,
+    acdTrlTBoatsCrnMoney money NULL,
+    acdTrlTRail money NULL,
+    acdTrlTRailCrnMoney money NULL,
+    acdTrlTCar money NULL,
+    acdTrlTCarCrnMoney money NULL,
+    acdTrlThsrc money NULL,
+    acdTrlThsrcCrnMoney money NULL,
+    acdTrlTraffic money NULL,
+    acdTrlTrafficCrnMoney money NULL,
+    acdTrlStay money NULL,
+    acdTrlStayCrnMoney money NULL,
+    acdTrlFMisce money NULL,
+    acdTrlFMisceCrnMoney money NULL,
+    acdTrlAllowanceCrnMoney money NULL,
+    acdTrlFAgency money NULL,
+    acdTrlFInsurance money NULL,
+    acdTrlFAssign money NULL,
+    acdTrlFEntertain money NULL,
+    acdTrlFOther money NULL,
+    acdTrlMetro money NULL,
+    CONSTRAINT PK_actPayDtlTrl PRIMARY KEY (acmYear, acmNo, acpPayYear, acpPayNo, acpTrlNo, acdNo)
+)
+GO

@@ -1,0 +1,25 @@
+CREATE TABLE actPayVisa (
+    acmYear smallint NOT NULL,
+    acmNo int NOT NULL,
+    acmNo1 smallint NOT NULL DEFAULT 0,
+    acvNo int NOT NULL,
+    acvNo1 smallint NOT NULL DEFAULT 0,
+    acmNo2 smallint NOT NULL DEFAULT 0,
+    acvNo2 smallint NOT NULL DEFAULT 0,
+    acpPayYear smallint NOT NULL,
+    acpPayNo smallint NOT NULL,
+    acvSubNo smallint NOT NULL DEFAULT 0,
+    acmNoPrv int NULL,
+    acpPayNoPrv smallint NULL,
+    acvPlanCode varchar(20) NULL,
+    acvOutlayYear smallint NULL,
+    acvOutlayCode varchar(20) NULL,
+    acvBgtSourceCode varchar(10) NULL,
+    acvAccKind varchar(10) NULL,
+    acvBizCode varchar(10) NULL,
+    acvBgtDepCode varchar(10) NULL,
+    acvMoney money NULL,
+    acvAdjustMoney money NULL,
+    CONSTRAINT PK_actPayVisa PRIMARY KEY (acmYear, acmNo, acmNo1, acvNo, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo)
+)
+GO

@@ -1,0 +1,26 @@
+CREATE TABLE actPayVisa1 (
+    acmYear smallint NOT NULL,
+    acmNo int NOT NULL,
+    acmNo1 smallint NOT NULL DEFAULT 0,
+    acvNo int NOT NULL,
+    acvNo1 smallint NOT NULL DEFAULT 0,
+    acmNo2 smallint NOT NULL DEFAULT 0,
+    acvNo2 smallint NOT NULL DEFAULT 0,
+    acpPayYear smallint NOT NULL,
+    acpPayNo smallint NOT NULL,
+    acpPayNo1 smallint NOT NULL,
+    acvSubNo smallint NOT NULL DEFAULT 0,
+    acmNoPrv int NULL,
+    acpPayNoPrv smallint NULL,
+    acvPlanCode varchar(20) NULL,
+    acvOutlayYear smallint NULL,
+    acvOutlayCode varchar(20) NULL,
+    acvBgtSourceCode varchar(10) NULL,
+    acvAccKind varchar(10) NULL,
+    acvBizCode varchar(10) NULL,
+    acvBgtDepCode varchar(10) NULL,
+    acvMoney money NULL,
+    acvAdjustMoney money NULL,
+    CONSTRAINT PK_actPayVisa1 PRIMARY KEY (acmYear, acmNo, acmNo1, acvNo, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acpPayNo1, acvSubNo)
+)
+GO
