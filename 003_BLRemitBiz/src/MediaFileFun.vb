@@ -225,7 +225,7 @@ Public Class MediaFileFun
 
                 If dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger > 0 Then
                     If IsNumeric(tempStrPara) Then
-                        tempStrPara = Format(tempStrPara.ToMyDouble, "#0")
+                        tempStrPara = Microsoft.VisualBasic.Format(tempStrPara.ToMyDouble, "#0")
                         tempStrPara = tempStrPara & "." & New String("0", dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger)
                     ElseIf tempStrPara.Trim = "" Then
                         tempStrPara = "0." & New String("0", dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger)
@@ -249,7 +249,7 @@ Public Class MediaFileFun
 
         WriteText("D:\aaaa.txt", sbfile.ToString)
 
-        Return result
+        Return sbfile.ToString
     End Function
 
     ''' <summary>
@@ -286,7 +286,7 @@ Public Class MediaFileFun
             '取小数点后的小数字符串，由于小数位数为0，因此取整数部分
             tempStr = CStr(result).Split(".")
             If tempStr.Length > 1 AndAlso Val(tempStr(1)) > 0 Then
-                result = tempStr(0) & "." & Val(tempStr(1))
+                result = tempStr(0) & "." & tempStr(1)
             Else
                 result = tempStr(0)
             End If
@@ -321,7 +321,7 @@ Public Class MediaFileFun
             If IsNumeric(result) Then
                 tempStr = CStr(result).Split(".")
                 If tempStr.Length > 1 AndAlso Val(tempStr(1)) > 0 Then
-                    result = tempStr(0) & Left(Val(tempStr(1)) & New String("0", parDRSetting("rmdDecimalDigits").ToString.ToMyInteger), parDRSetting("rmdDecimalDigits").ToString.ToMyInteger)
+                    result = tempStr(0) & Left(tempStr(1) & New String("0", parDRSetting("rmdDecimalDigits").ToString.ToMyInteger), parDRSetting("rmdDecimalDigits").ToString.ToMyInteger)
                 Else
                     result = tempStr(0) & New String("0", parDRSetting("rmdDecimalDigits").ToString.ToMyInteger)
                 End If
