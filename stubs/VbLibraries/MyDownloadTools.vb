@@ -15,7 +15,6 @@ Namespace MyDownloadTools
             rs.AddHeader("Content-Disposition", "attachment; filename=" & HttpUtility.UrlPathEncode(Path.GetFileName(parPath)))
             rs.BinaryWrite(File.ReadAllBytes(parPath))
             rs.Flush()
-            rs.End()
         End Sub
 
     End Class

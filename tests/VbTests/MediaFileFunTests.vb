@@ -33,6 +33,18 @@ Public Class MediaFileFunTests
         Assert.Equal(Expected, MediaFileFun.GetMediaFile(1, Payees()))
     End Sub
 
+    <Fact>
+    Public Sub DownloadMediaFile_WritesTheFileUnderTheOutputPathAndSendsIt()
+        Web.Begin()
+        Dim sent As New MemoryStream()
+        System.Web.HttpContext.Current.Response.Filter = sent
+        MediaFileFun.DownloadMediaFile(1, Payees())
+        Dim written As String = MediaFileFun.GetFileOutputPath() & "PAY.dat"  ' MapPath gives "" outside a web server
+        Assert.Equal(Expected, File.ReadAllText(written, Text.Encoding.GetEncoding(950)))
+        Assert.Contains("attachment; filename=PAY.dat", System.Web.HttpContext.Current.Response.Headers("Content-Disposition"))
+        Assert.Equal(Expected, Text.Encoding.GetEncoding(950).GetString(sent.ToArray()))
+    End Sub
+
     ' One field of layout setting: the value v of the payee row, or the default value.
     Private Shared Function Field(value As String, dataType As String, decimals As Integer, length As Integer, Optional fill As String = "",
                                   Optional align As String = "", Optional yearFormat As Integer = 0, Optional defValue As String = "",
