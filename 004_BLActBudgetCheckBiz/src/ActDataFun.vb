@@ -448,7 +448,7 @@ Public Class ActDataFun
                            Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing) As String
       Dim tmpReturn As String
       Dim fOYear As Integer
-      Dim fOCode As String, fPCode As String
+      Dim fOCode As String = parOulCode, fPCode As String
 
       '取得支出科目和計畫年度
       GetPlanCodeBySplitString(parPlanCode, fOYear, fPCode)
@@ -474,7 +474,7 @@ Public Class ActDataFun
       ' code adds no filter.
       If parOulCode <> Nothing Then
          strSQL &= " And @parOulCode Like bgtOutlayCode +'%' "
-         prmCol.Add(DBSQLTool.GetSqlParameter("@parOulCode", parOulCode, SqlDbType.VarChar))
+         prmCol.Add(DBSQLTool.GetSqlParameter("@parOulCode", fOCode, SqlDbType.VarChar))
       End If
       ' The outlay year is filtered only when one was parsed; otherwise budgets of any outlay year
       ' match.
@@ -494,7 +494,7 @@ Public Class ActDataFun
       ' SqlClient binds parameters by name, so adding these after the optional ones does not
       ' matter.
       prmCol.Add(DBSQLTool.GetSqlParameter("@parBgtYear", parBgtYear, SqlDbType.SmallInt))
-      prmCol.Add(DBSQLTool.GetSqlParameter("@parPlanCode", parPlanCode, SqlDbType.VarChar))
+      prmCol.Add(DBSQLTool.GetSqlParameter("@parPlanCode", fPCode, SqlDbType.VarChar))
       ' Distinct folds several matching budget rows that share a plan code.
       tmpReturn = CStr(DBSQLTool.GetDBVal(strSQL, prmCol, parSqlCn, parSqlTrans))
 

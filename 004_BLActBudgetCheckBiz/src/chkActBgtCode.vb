@@ -140,17 +140,17 @@ Public Class chkActBgtCode
         With sb
             .AppendLine("   SELECT Distinct ")
             .AppendLine("   V1.acmYear  ")
-            .AppendLine("   , IsNull(C.chkAccKind,      IsNull(V1.acvAccKind,       V.acvAccKind)		As acvAccKind   ")
-            .AppendLine("   , IsNull(C.chkBgtSourCode,  IsNull(V1.acvBgtSourceCode, V.acvBgtSourceCode)	As acvBgtSourceCode   ")
-            .AppendLine("   , IsNull(C.acvBgtDepCode,   IsNull(V1.acvBgtDepCode,	  V.acvBgtDepCode)	As acvBgtDepCode   ")
-            .AppendLine("   , IsNull(C.chkBizCode,      IsNull(V1.acvBizCode,       V.acvBizCode)		As acvBizCode   ")
+            .AppendLine("   , IsNull(C.chkAccKind,      IsNull(V1.acvAccKind,       V.acvAccKind))		As acvAccKind   ")
+            .AppendLine("   , IsNull(C.chkBgtSourCode,  IsNull(V1.acvBgtSourceCode, V.acvBgtSourceCode))	As acvBgtSourceCode   ")
+            .AppendLine("   , IsNull(C.chkBgtDepCode,   IsNull(V1.acvBgtDepCode,	  V.acvBgtDepCode))	As acvBgtDepCode   ")
+            .AppendLine("   , IsNull(C.chkBizCode,      IsNull(V1.acvBizCode,       V.acvBizCode))		As acvBizCode   ")
             .AppendLine("   , IsNull(C.chkOulYear,      IsNull(V1.acvOutlayYear,	  V.acvOutlayYear))		As acvOutlayYear   ")
             .AppendLine("   , IsNull(C.chkPlanCode,     IsNull(V1.acvPlanCode,	  V.acvPlanCode))		As acvPlanCode  ")
-            .AppendLine("   , IsNull(C.chkOulCode,      IsNull(V1.acvOutlayCode,	  V.acvOutlayCode)		As acvOutlayCode  ")
+            .AppendLine("   , IsNull(C.chkOulCode,      IsNull(V1.acvOutlayCode,	  V.acvOutlayCode))		As acvOutlayCode  ")
             .AppendLine("   , IsNull(C.chkPlanCodePN,   IsNull(V1.acvPlanCodePN,	  V.acvPlanCodePN))		As acvPlanCodePN  ")
-            .AppendLine("   , IsNull(C.chkOulCodePN,    IsNull(V1.acvOutlayCodePN,	  V.acvOutlayCodePN)		As acvOutlayCodePN  ")
-            .AppendLine("   , IsNull(C.chkBgtUnitNo,    IsNull(IsNull(M1.acmBgtDepCode, M1.acmWorkUnitNo), IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)) As acmBgtDepCode   ")
-            .AppendLine("   , IsNull(C.chkWorkUnitNo,   IsNull(M1.acmWorkUnitNo, M.acmWorkUnitNo) As acmWorkUnitNo  ")
+            .AppendLine("   , IsNull(C.chkOulCodePN,    IsNull(V1.acvOutlayCodePN,	  V.acvOutlayCodePN))		As acvOutlayCodePN  ")
+            .AppendLine("   , IsNull(C.chkBgtUnitNo,    IsNull(IsNull(V1.acmBgtDepCode, V1.acmWorkUnitNo), IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo))) As acmBgtDepCode   ")
+            .AppendLine("   , IsNull(C.chkWorkUnitNo,   IsNull(V1.acmWorkUnitNo, M.acmWorkUnitNo)) As acmWorkUnitNo  ")
             .AppendLine("   FROM  ")
             .AppendLine("     ( ")
             .AppendLine("           SELECT  ")
@@ -311,7 +311,7 @@ Public Class chkActBgtCode
         Dim sb As New StringBuilder
         With sb
             .AppendLine(" Select Distinct ")
-            .AppendLine("        PV.acmYear")
+            .AppendLine("        PV.acmYear,")
             .AppendLine("         ISNULL(C.codCodeVer,      PV.acmYear)             AS acmYear")
             .AppendLine("       , ISNULL(C.chkAccKind,      PV.acvAccKind)          AS acvAccKind")
             .AppendLine("       , ISNULL(C.chkBgtSourCode,  PV.acvBgtSourceCode)    AS acvBgtSourceCode")
@@ -322,8 +322,8 @@ Public Class chkActBgtCode
             .AppendLine("       , ISNULL(C.chkOulCode,      PV.acvOutlayCode)       AS acvOutlayCode")
             .AppendLine("       , ISNULL(C.chkPlanCodePN,   PV.acvPlanCodePN)       AS acvPlanCodePN")
             .AppendLine("       , ISNULL(C.chkOulCodePN,    PV.acvOutlayCodePN)     AS acvOutlayCodePN")
-            .AppendLine("       , IsNull(C.chkBgtUnitNo ,IsNull(acmBgtUnitNo, acmWorkUnitNo)) As acmBgtDepCode ")
-            .AppendLine("       , IsNull(C.chkWorkUnitNo, acmWorkUnitNo)            As acmWorkUnitNo ")
+            .AppendLine("       , IsNull(C.chkBgtUnitNo ,IsNull(M.acmBgtUnitNo, M.acmWorkUnitNo)) As acmBgtDepCode ")
+            .AppendLine("       , IsNull(C.chkWorkUnitNo, M.acmWorkUnitNo)            As acmWorkUnitNo ")
             .AppendLine("       From actPayVisa PV  ")
             ' Both the payment header and its lines are restricted to the requested year inside
             ' the join.
@@ -334,7 +334,7 @@ Public Class chkActBgtCode
             .AppendLine("           Left Join actMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo ")
             .AppendLine("           Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo ")
             .AppendLine("       Left Join chkActBgtCode C On 1=1")
-            .AppendLine("            And        PV.acmYear              =       IsNull(C.codCodeVer, V.acmYear)  ")
+            .AppendLine("            And        PV.acmYear              =       IsNull(C.codCodeVer, PV.acmYear)  ")
 
             .AppendLine("            AND ISNULL(PV.acvOutlayYear, 0)    =       IsNull(IsNull(NULLIF(C.chkOulYear, 0),      PV.acvOutlayYear), 0)")
             .AppendLine("            AND ISNULL(PV.acvPlanCode, '')     LIKE    IsNull(IsNull(NULLIF(C.chkPlanCode, ''),    PV.acvPlanCode), '')+'%'")
@@ -398,7 +398,7 @@ Public Class chkActBgtCode
             .AppendLine("           PV1.acmYear ")
             .AppendLine("       , IsNull(C.chkAccKind,      IsNull(PV1.acvAccKind, PV.acvAccKind)) As acvAccKind ")
             .AppendLine("       , IsNull(C.chkBgtSourCode,  IsNull(PV1.acvBgtSourceCode, PV.acvBgtSourceCode)) As acvBgtSourceCode ")
-            .AppendLine("       , IsNull(C.acvBgtDepCode,   IsNull(PV1.acvBgtDepCode, PV.acvBgtDepCode)) As acvBgtDepCode ")
+            .AppendLine("       , IsNull(C.chkBgtDepCode,   IsNull(PV1.acvBgtDepCode, PV.acvBgtDepCode)) As acvBgtDepCode ")
             .AppendLine("       , IsNull(C.chkBizCode,      IsNull(PV1.acvBizCode, PV.acvBizCode)) As acvBizCode ")
             .AppendLine("       , IsNull(C.chkOulYear,      IsNull(PV1.acvOutlayYear, PV.acvOutlayYear)) As acvOutlayYear ")
             .AppendLine("       , IsNull(C.chkPlanCode,     IsNull(PV1.acvPlanCode, PV.acvPlanCode)) As acvPlanCode")
@@ -537,7 +537,7 @@ Public Class chkActBgtCode
             .AppendLine("           , IsNull(PV1.acvPlanCodePN, PV.acvPlanCodePN) As acvPlanCodePN")
             .AppendLine("           , IsNull(PV1.acvOutlayCodePN, PV.acvOutlayCodePN) As acvOutlayCodePN " & vbCrLf)
             .AppendLine("           , IsNull(PV1.acvBgtDepCode, PV.acvBgtDepCode) As acmBgtDepCode " & vbCrLf)
-            .AppendLine("         , acvMoney  " & vbCrLf)
+            .AppendLine("         , PV1.acvMoney  " & vbCrLf)
             .AppendLine("         , PV1.acmNo, PV1.acmNo1, PV1.acmNoPrv  " & vbCrLf)
             .AppendLine("         From actPayVisa1 PV1  " & vbCrLf)
             ' Sub lines are kept only when their pay header carries the same acpPayNoPrv, which
@@ -547,7 +547,7 @@ Public Class chkActBgtCode
             .AppendLine("       Left Join actPayVisa PV On PV.acmYear=PV1.acmYear And PV.acmNo=PV1.acmNo And PV.acvNo=PV1.acvNo ")
             .AppendLine("                              And PV.acmNo1=PV1.acmNo1 And PV.acvNo1=PV1.acvNo1 ")
             .AppendLine("                              And PV.acmNo2=PV1.acmNo2 And PV.acvNo2=PV1.acvNo2 ")
-            .AppendLine("                              And PV.acpPayYear=PV.acpPayYear And PV.acpPayNo=PV1.acpPayNo And PV.acvSubNo=PV1.acvSubNo ")
+            .AppendLine("                              And PV.acpPayYear=PV1.acpPayYear And PV.acpPayNo=PV1.acpPayNo And PV.acvSubNo=PV1.acvSubNo ")
             .Append("         Where PV1.acmYear=@parAcmYear And PV1.acmNo=@parAcmNo " & vbCrLf)
             ' A sub-level pay header can carry its own pay year in acpPayYear1. When set, that
             ' year is compared with parAcpPayYear instead of acpPayYear.
@@ -561,7 +561,7 @@ Public Class chkActBgtCode
             .Append("             Left Join actMain1 M1 On M1.acmYear=DS.acmYear And M1.acmNo=IsNull(DS.acmNoPrv, DS.acmNo) And M1.acmNo1=DS.acmNo1" & vbCrLf)
 
             .AppendLine("            Left Join chkActBgtCode C On 1=1")
-            .AppendLine("            And        DS.acmYear=IsNull(C.codCodeVer, V.acmYear)  ")
+            .AppendLine("            And        DS.acmYear=IsNull(C.codCodeVer, DS.acmYear)  ")
             ' This uses the same wildcard and prefix rules as the other levels. A NULL, empty or
             ' zero rule field always matches the line's value.
             .AppendLine("            AND ISNULL(DS.acvOutlayYear, 0)        =       ISNULL(ISNULL(NULLIF(C.chkOulYear, 0),      DS.acvOutlayYear), 0)")
@@ -580,6 +580,8 @@ Public Class chkActBgtCode
             .Append("       , DS.acvBgtSourceCode, DS.acvAccKind, DS.acvBizCode " & vbCrLf)
             .Append("       , DS.acvBgtDepCode, acmBgtDepCode   " & vbCrLf)
             .Append("       , IsNull(M1.acmWorkUnitNo, M.acmWorkUnitNo) " & vbCrLf)
+            .Append("       , DS.acvPlanCodePN, DS.acvOutlayCodePN, C.codCodeVer, C.chkAccKind, C.chkBgtSourCode, C.chkBgtDepCode, C.chkBizCode " & vbCrLf)
+            .Append("       , C.chkOulYear, C.chkPlanCode, C.chkOulCode, C.chkPlanCodePN, C.chkOulCodePN, C.chkBgtUnitNo, C.chkWorkUnitNo " & vbCrLf)
         End With
 
         Dim paramCol As New ParameterCollection

@@ -18,6 +18,8 @@ CREATE TABLE actPayVisa (
     acvAccKind varchar(10) NULL,
     acvBizCode varchar(10) NULL,
     acvBgtDepCode varchar(10) NULL,
+    acvPlanCodePN varchar(20) NULL,
+    acvOutlayCodePN varchar(20) NULL,
     acvMoney money NULL,
     acvAdjustMoney money NULL,
     CONSTRAINT PK_actPayVisa PRIMARY KEY (acmYear, acmNo, acmNo1, acvNo, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo)

@@ -19,6 +19,8 @@ CREATE TABLE actPayVisa1 (
     acvAccKind varchar(10) NULL,
     acvBizCode varchar(10) NULL,
     acvBgtDepCode varchar(10) NULL,
+    acvPlanCodePN varchar(20) NULL,
+    acvOutlayCodePN varchar(20) NULL,
     acvMoney money NULL,
     acvAdjustMoney money NULL,
     CONSTRAINT PK_actPayVisa1 PRIMARY KEY (acmYear, acmNo, acmNo1, acvNo, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acpPayNo1, acvSubNo)

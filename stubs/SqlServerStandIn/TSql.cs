@@ -208,7 +208,10 @@ static class TSql
                     if (prms.Contains(text)) text = param(text);
                     break;
                 case K.Ident:
-                    if (t.Is("ISNULL")) text = "COALESCE";
+                    // #name is a temporary table: PostgreSQL quotes the name and creates it TEMP.
+                    if (text[0] == '#') text = Ident(text);
+                    else if (t.Is("TABLE") && prev != null && prev.Is("CREATE") && Next(toks, i) > 0 && toks[Next(toks, i)].Text[0] == '#') text = "TEMP TABLE";
+                    else if (t.Is("ISNULL")) text = "COALESCE";
                     else if ((ddl || (prev != null && prev.Is("AS"))) && Types.TryGetValue(text, out var pgType))
                     {
                         text = pgType;
