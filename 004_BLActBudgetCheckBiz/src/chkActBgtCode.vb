@@ -574,7 +574,7 @@ Public Class chkActBgtCode
             .AppendLine("            AND ISNULL(DS.acvAccKind, '')          =       ISNULL(ISNULL(NULLIF(C.chkAccKind, ''),     DS.acvAccKind), '')")
             .AppendLine("            AND ISNULL(DS.acvBgtDepCode, '')       =       ISNULL(ISNULL(NULLIF(C.chkBgtDepCode, ''),  DS.acvBgtDepCode), '')")
 
-            ' Together with Distinct, this grouping returns one row per code set and work unit.
+            ' Together with Distinct, this grouping returns one row per code set, matched rule and work unit.
             .Append("       Group By " & vbCrLf)
             .Append("         DS.acmYear, DS.acvPlanCode, DS.acvOutlayYear, DS.acvOutlayCode " & vbCrLf)
             .Append("       , DS.acvBgtSourceCode, DS.acvAccKind, DS.acvBizCode " & vbCrLf)
