@@ -6,20 +6,20 @@ Public Class ActBudgetCheckTests
         Db.Exec("DELETE FROM actMain", "DELETE FROM actMain1", "DELETE FROM actMain2", "DELETE FROM actVisa", "DELETE FROM actVisa1", "DELETE FROM actVisa2",
                 "DELETE FROM actPay", "DELETE FROM actPay1", "DELETE FROM actPayVisa", "DELETE FROM actPayVisa1", "DELETE FROM chkActBgtCode",
                 "DELETE FROM bgtBudget", "DELETE FROM bgtMonth", "DELETE FROM codOutlayCode",
-                "INSERT INTO actMain (acmYear, acmNo, acmWorkUnitNo) VALUES (112, 1, 'W0')",
-                "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode) VALUES (112, 1, 1, 'P1', 112, 'O11', 'B', 'D'), (112, 1, 2, 'A9', 112, 'X9', 'B', 'D')",
-                "INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmBgtUnitNo, acmWorkUnitNo) VALUES (112, 1, 1, 'U1', 'W1')",
-                "INSERT INTO actVisa1 (acmYear, acmNo, acmNo1, acvNo, acvNo1, acvOutlayCode, acvAdjustMoney) VALUES (112, 1, 1, 1, 1, 'O2', 5), (112, 1, 1, 1, 2, 'O3', 0)",
-                "INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2) VALUES (112, 1, 1, 1)",
-                "INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, acvNo, acvNo1, acvNo2) VALUES (112, 1, 1, 1, 1, 1, 1)",
-                "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (112, 1, 112, 1, 1)",
-                "INSERT INTO actPayVisa (acmYear, acmNo, acvNo, acpPayYear, acpPayNo, acpPayNoPrv, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode, acvMoney) VALUES (112, 1, 1, 112, 1, 1, 'P1', 112, 'O11', 'B', 'D', 10)",
-                "INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv) VALUES (112, 1, 112, 1, 1, 1)",
-                "INSERT INTO actPayVisa1 (acmYear, acmNo, acvNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv, acvOutlayCode, acvMoney) VALUES (112, 1, 1, 112, 1, 1, 1, 'O4', 4)",
-                "INSERT INTO chkActBgtCode (codCodeVer, chsNo, chkNo, chkActStage, chkOulCode, chkBizCode, chkBgtUnitNo) VALUES (112, 1, 1, 'M', 'O1', NULL, 'RM'), (112, 2, 1, 'P', 'O1', 'B', 'RP'), (112, 3, 1, NULL, 'O1', 'ZZ', 'RZ')",
-                "INSERT INTO bgtBudget (bgtYear, bgtNo, bgsNo, bgtPlanCode, bgtOutlayYear, bgtOutlayCode, bgtDepCode) VALUES (112, 1, 10, 'P', 112, 'O1', 'D'), (112, 2, 10, 'Q', 112, 'O1', 'E')",
-                "INSERT INTO bgtMonth (bgtYear, bgtNo) VALUES (112, 1)",
-                "INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel) VALUES (112, 'O1', 1), (112, 'O11', 2)")
+                "INSERT INTO actMain (acmYear, acmNo, acmWorkUnitNo) VALUES (113, 1, 'W0')",
+                "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode) VALUES (113, 1, 1, 'P1', 113, 'O11', 'B', 'D'), (113, 1, 2, 'A9', 113, 'X9', 'B', 'D')",
+                "INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmBgtUnitNo, acmWorkUnitNo) VALUES (113, 1, 1, 'U1', 'W1')",
+                "INSERT INTO actVisa1 (acmYear, acmNo, acmNo1, acvNo, acvNo1, acvOutlayCode, acvAdjustMoney) VALUES (113, 1, 1, 1, 1, 'O2', 5), (113, 1, 1, 1, 2, 'O3', 0)",
+                "INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2) VALUES (113, 1, 1, 1)",
+                "INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, acvNo, acvNo1, acvNo2) VALUES (113, 1, 1, 1, 1, 1, 1)",
+                "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 1, 113, 1, 1)",
+                "INSERT INTO actPayVisa (acmYear, acmNo, acvNo, acpPayYear, acpPayNo, acpPayNoPrv, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode, acvMoney) VALUES (113, 1, 1, 113, 1, 1, 'P1', 113, 'O11', 'B', 'D', 10)",
+                "INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv) VALUES (113, 1, 113, 1, 1, 1)",
+                "INSERT INTO actPayVisa1 (acmYear, acmNo, acvNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv, acvOutlayCode, acvMoney) VALUES (113, 1, 1, 113, 1, 1, 1, 'O4', 4)",
+                "INSERT INTO chkActBgtCode (codCodeVer, chsNo, chkNo, chkActStage, chkOulCode, chkBizCode, chkBgtUnitNo) VALUES (113, 1, 1, 'M', 'O1', NULL, 'RM'), (113, 2, 1, 'P', 'O1', 'B', 'RP'), (113, 3, 1, NULL, 'O1', 'ZZ', 'RZ')",
+                "INSERT INTO bgtBudget (bgtYear, bgtNo, bgsNo, bgtPlanCode, bgtOutlayYear, bgtOutlayCode, bgtDepCode) VALUES (113, 1, 10, 'P', 113, 'O1', 'D'), (113, 2, 10, 'Q', 113, 'O1', 'E')",
+                "INSERT INTO bgtMonth (bgtYear, bgtNo) VALUES (113, 1)",
+                "INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulLevel) VALUES (113, 'O1', 1), (113, 'O11', 2)")
     End Sub
 
     ' Plan/outlay/budget unit of each row, sorted.
@@ -29,55 +29,55 @@ Public Class ActBudgetCheckTests
 
     <Fact>
     Public Sub ActDataFun_EachLevelFallsBackToTheLevelAbove()
-        Assert.Equal("P1/O11/W0", Codes(ActDataFun.GetActVisaDT(112, 1)))
-        Assert.Equal("", Codes(ActDataFun.GetActVisaDT(112, 1, True)))
-        Assert.Equal("P1/O2/U1 P1/O3/U1", Codes(ActDataFun.GetActVisa1DT(112, 1, 1)))
-        Assert.Equal("P1/O2/U1", Codes(ActDataFun.GetActVisa1DT(112, 1, 1, True)))
-        Assert.Equal("P1/O2/U1", Codes(ActDataFun.GetActVisa2DT(112, 1, 1, 1)))
-        Assert.Equal("P1/O11/U1", Codes(ActDataFun.GetActPayVisaDT(112, 1, 112, 1)))
-        Assert.Equal("P1/O4/W0", Codes(ActDataFun.GetActPayVisa1DT(112, 1, 112, 1, 1)))
-        Assert.Equal("/O4/ P1/O11/D", Codes(ActDataFun.GetActPayVisaMixDT(112, 1, 112, 1)))
+        Assert.Equal("P1/O11/W0", Codes(ActDataFun.GetActVisaDT(113, 1)))
+        Assert.Equal("", Codes(ActDataFun.GetActVisaDT(113, 1, True)))
+        Assert.Equal("P1/O2/U1 P1/O3/U1", Codes(ActDataFun.GetActVisa1DT(113, 1, 1)))
+        Assert.Equal("P1/O2/U1", Codes(ActDataFun.GetActVisa1DT(113, 1, 1, True)))
+        Assert.Equal("P1/O2/U1", Codes(ActDataFun.GetActVisa2DT(113, 1, 1, 1)))
+        Assert.Equal("P1/O11/U1", Codes(ActDataFun.GetActPayVisaDT(113, 1, 113, 1)))
+        Assert.Equal("P1/O4/W0", Codes(ActDataFun.GetActPayVisa1DT(113, 1, 113, 1, 1)))
+        Assert.Equal("/O4/ P1/O11/D", Codes(ActDataFun.GetActPayVisaMixDT(113, 1, 113, 1)))
     End Sub
 
     <Fact>
     Public Sub ChkActBgtCode_RulesOfTheStageReplaceTheLineValues()
-        Assert.Equal("A9/X9/W0 P1/O1/RM", Codes(chkActBgtCode.GetActVisaDT(112, 1)))
-        Assert.Equal("", Codes(chkActBgtCode.GetActVisaDT(112, 1, True)))
-        Assert.Equal("P1/O2/U1 P1/O3/U1", Codes(chkActBgtCode.GetActVisa1DT(112, 1, 1)))
-        Assert.Equal("P1/O2/U1", Codes(chkActBgtCode.GetActVisa1DT(112, 1, 1, True)))
-        Assert.Equal("P1/O2/U1", Codes(chkActBgtCode.GetActVisa2DT(112, 1, 1, 1)))
-        Assert.Equal("P1/O1/RP", Codes(chkActBgtCode.GetActPayVisaDT(112, 1, 112, 1)))
-        Assert.Equal("P1/O4/W0", Codes(chkActBgtCode.GetActPayVisa1DT(112, 1, 112, 1, 1)))
-        Assert.Equal("P1/O1/RM P1/O1/RP P1/O4/D", Codes(chkActBgtCode.GetActPayVisaMixDT(112, 1, 112, 1)))
+        Assert.Equal("A9/X9/W0 P1/O1/RM", Codes(chkActBgtCode.GetActVisaDT(113, 1)))
+        Assert.Equal("", Codes(chkActBgtCode.GetActVisaDT(113, 1, True)))
+        Assert.Equal("P1/O2/U1 P1/O3/U1", Codes(chkActBgtCode.GetActVisa1DT(113, 1, 1)))
+        Assert.Equal("P1/O2/U1", Codes(chkActBgtCode.GetActVisa1DT(113, 1, 1, True)))
+        Assert.Equal("P1/O2/U1", Codes(chkActBgtCode.GetActVisa2DT(113, 1, 1, 1)))
+        Assert.Equal("P1/O1/RP", Codes(chkActBgtCode.GetActPayVisaDT(113, 1, 113, 1)))
+        Assert.Equal("P1/O4/W0", Codes(chkActBgtCode.GetActPayVisa1DT(113, 1, 113, 1, 1)))
+        Assert.Equal("P1/O1/RM P1/O1/RP P1/O4/D", Codes(chkActBgtCode.GetActPayVisaMixDT(113, 1, 113, 1)))
     End Sub
 
     <Fact>
     Public Sub BgtDataFun_ReadsTheBudgetOrACallerNamedTable()
-        Assert.Equal("P/O1/D", Codes(BgtDataFun.GetBgtBudgetDTByBgtNo(112, 1)))
-        Assert.Equal("P/O1/D Q/O1/E", Codes(BgtDataFun.GetBgtBudgetDTByBgsNo(112, 10)))
+        Assert.Equal("P/O1/D", Codes(BgtDataFun.GetBgtBudgetDTByBgtNo(113, 1)))
+        Assert.Equal("P/O1/D Q/O1/E", Codes(BgtDataFun.GetBgtBudgetDTByBgsNo(113, 10)))
         Using cn As New SqlConnection(Db.ConnStr)
             cn.Open()
             Using cm As New SqlCommand("CREATE TABLE #bgt (bgtYear smallint, bgtNo int, bgsNo int, bgtPlanCode varchar(20), bgtOutlayYear smallint, bgtOutlayCode varchar(20), " &
                                        "bgtBgtSourceCode varchar(10), bgtAccKind varchar(10), bgtBizCode varchar(10), bgtDepCode varchar(10), bgtWorkUnitNo varchar(10)); " &
-                                       "INSERT INTO #bgt (bgtYear, bgtNo, bgsNo, bgtPlanCode, bgtOutlayCode, bgtDepCode) VALUES (112, 1, 10, 'T', 'O9', 'F')", cn)
+                                       "INSERT INTO #bgt (bgtYear, bgtNo, bgsNo, bgtPlanCode, bgtOutlayCode, bgtDepCode) VALUES (113, 1, 10, 'T', 'O9', 'F')", cn)
                 cm.ExecuteNonQuery()
             End Using
-            Assert.Equal("T/O9/F", Codes(BgtDataFun.GetBgtBudgetDTByBgtNo(112, 1, "#bgt", cn)))
+            Assert.Equal("T/O9/F", Codes(BgtDataFun.GetBgtBudgetDTByBgtNo(113, 1, "#bgt", cn)))
         End Using
-        Assert.Throws(Of ArgumentException)(Sub() BgtDataFun.GetBgtBudgetDTByBgtNo(112, 1, "bgtBudget; DROP TABLE x"))
+        Assert.Throws(Of ArgumentException)(Sub() BgtDataFun.GetBgtBudgetDTByBgtNo(113, 1, "bgtBudget; DROP TABLE x"))
     End Sub
 
     <Fact>
     Public Sub GetPlanHasMonthlyBudget_FindsOnlyBudgetsWithMonthRows()
-        Assert.Equal("P", ActDataFun.GetPlanHasMonthlyBudget(112, "112:P1", "O11"))
-        Assert.Equal("P", ActDataFun.GetPlanHasMonthlyBudget(112, "P1", "112:O11"))
-        Assert.True(String.IsNullOrEmpty(ActDataFun.GetPlanHasMonthlyBudget(112, "Q1")))
-        Assert.True(String.IsNullOrEmpty(ActDataFun.GetPlanHasMonthlyBudget(112, "111:P1")))
+        Assert.Equal("P", ActDataFun.GetPlanHasMonthlyBudget(113, "113:P1", "O11"))
+        Assert.Equal("P", ActDataFun.GetPlanHasMonthlyBudget(113, "P1", "113:O11"))
+        Assert.True(String.IsNullOrEmpty(ActDataFun.GetPlanHasMonthlyBudget(113, "Q1")))
+        Assert.True(String.IsNullOrEmpty(ActDataFun.GetPlanHasMonthlyBudget(113, "111:P1")))
     End Sub
 
     <Fact>
     Public Sub GetLevel1OulCode_ReturnsTheLevel1Prefix()
-        Assert.Equal("O1", ActDataFun.GetLevel1OulCode(112, "O112"))
+        Assert.Equal("O1", ActDataFun.GetLevel1OulCode(113, "O113"))
     End Sub
 
     <Fact>
