@@ -37,14 +37,17 @@ namespace ToolsFun
         }
 
         /// <summary>The next number of pNoColumn within pYearColumn = pYear: the largest so far plus pStep
-        /// (pStep when the year has none). pLock is false at every call and is not used.</summary>
+        /// (pStep when the year has none). pLock is false at every call and is not used. Inside a TransactionScope it reads on the
+        /// scope's connection, where the callers insert the numbered rows: on pConn (not enlisted, see NewConn) it would not see
+        /// them, and a loop would draw the same number again.</summary>
         public static int GetDbTableYearInc(string pTable, string pYearColumn, int pYear, string pNoColumn, int pStep, bool pLock, ref SqlConnection pConn, ref SqlTransaction pTran)
         {
             var pc = new DBBaseTool.ParameterCollection();
             pc.Add(DBSQLTool.GetSqlParameter("@pYear", pYear, SqlDbType.Int));
             string sql = "SELECT ISNULL(MAX(" + pNoColumn + "), 0) + @pStep FROM " + pTable + " WHERE " + pYearColumn + " = @pYear";
             pc.Add(DBSQLTool.GetSqlParameter("@pStep", pStep, SqlDbType.Int));
-            return Convert.ToInt32(DBSQLTool.GetDBVal(sql, pc, pConn, pTran));
+            bool ambient = System.Transactions.Transaction.Current != null;
+            return Convert.ToInt32(DBSQLTool.GetDBVal(sql, pc, ambient ? null : pConn, ambient ? null : pTran));
         }
 
         private static DBBaseTool.ParameterCollection TakeParameters(SqlCommand pCmd)

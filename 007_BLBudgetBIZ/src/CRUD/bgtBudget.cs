@@ -25,7 +25,7 @@ namespace BL.Budget.BIZ.CRUD
        /// </summary>
        /// <param name="pKey"></param>
        /// <param name="pTableName"></param>
-       public static System.Data.DataTable SelectDataByUnique(chkActBgtCode pKey, string pTableName)
+       public static System.Data.DataTable SelectDataByUnique(DataModel.chkActBgtCode pKey, string pTableName)
        {
            //组织WHERE中查询条件
            string myWHERE=" AND A.bgtYear="+pKey.codCodeVer.ToString()+System.Environment.NewLine;

@@ -615,13 +615,13 @@ namespace BL.Budget.BIZ.CRUD
                     string tmpWhere = "\r\n" +
 "  AND A.codCodeVer=@codCodeVer\r\n" +
 "  AND A.chkOulYear=@chkOulYear\r\n" +
-"  AND (A.chkPlanCode=@chkPlanCode OR @chkPlanCode IS NULL)\r\n" +
-"  AND (A.chkOulCode=@chkOulCode OR @chkOulCode IS NULL)\r\n" +
-"  AND (A.chkPlanCodePN=@chkPlanCodePN OR @chkPlanCodePN IS NULL)\r\n" +
-"  AND (A.chkOulCodePN=@chkOulCodePN OR @chkOulCodePN IS NULL)\r\n" +
-"  AND (A.chkBgtSourCode=@chkBgtSourCode OR @chkBgtSourCode IS NULL)\r\n" +
-"  AND (A.chkAccKind=@chkAccKind OR @chkAccKind IS NULL)\r\n" +
-"  AND (A.chkBgtDepCode=@chkBgtDepCode OR @chkBgtDepCode IS NULL)\r\n" +
+"  AND (A.chkPlanCode=@chkPlanCode OR ISNULL(@chkPlanCode, '')='')\r\n" +
+"  AND (A.chkOulCode=@chkOulCode OR ISNULL(@chkOulCode, '')='')\r\n" +
+"  AND (A.chkPlanCodePN=@chkPlanCodePN OR ISNULL(@chkPlanCodePN, '')='')\r\n" +
+"  AND (A.chkOulCodePN=@chkOulCodePN OR ISNULL(@chkOulCodePN, '')='')\r\n" +
+"  AND (A.chkBgtSourCode=@chkBgtSourCode OR ISNULL(@chkBgtSourCode, '')='')\r\n" +
+"  AND (A.chkAccKind=@chkAccKind OR ISNULL(@chkAccKind, '')='')\r\n" +
+"  AND (A.chkBgtDepCode=@chkBgtDepCode OR ISNULL(@chkBgtDepCode, '')='')\r\n" +
 "  AND ISNULL(A.chkAutoSaveFlag, '0')=@chkAutoSaveFlag\r\n";
                     DeleteAnyData(tmpWhere, parameters, null);
                     sysTran.Complete();

@@ -1,0 +1,38 @@
+-- Over-budget control rules (007 writes them, 004 reads them): one rule per (codCodeVer, chsNo, chkNo);
+-- a blank or NULL code matches any value.
+CREATE TABLE chkActBgtCode (
+    codCodeVer int NOT NULL,
+    chsNo int NOT NULL,
+    chkNo int NOT NULL,
+    chkSourKind varchar(10) NULL,
+    chkAimKind varchar(10) NULL,
+    chkActStage varchar(10) NULL,
+    chkSaveFlag varchar(10) NULL,
+    chkMsgType varchar(10) NULL,
+    chkTeaCode varchar(20) NULL,
+    chkBgtUnitNo varchar(20) NULL,
+    chkWorkUnitNo varchar(20) NULL,
+    chkWorkUserName nvarchar(50) NULL,
+    chkEmpNo varchar(20) NULL,
+    chkAccKind varchar(10) NULL,
+    chkBgtSourCode varchar(20) NULL,
+    chkBgtDepCode varchar(20) NULL,
+    chkOulYear int NULL,
+    chkBizCode varchar(20) NULL,
+    chkPlanCode varchar(20) NULL,
+    chkOulCode varchar(20) NULL,
+    chkPlanCodePN varchar(20) NULL,
+    chkOulCodePN varchar(20) NULL,
+    chkPercent int NULL,
+    chkMoney money NULL,
+    chkGroupNo int NULL,
+    chkMoneyKind varchar(10) NULL,
+    chkDataKind varchar(10) NULL,
+    chkDateKind varchar(10) NULL,
+    acmProdLevelKind varchar(10) NULL,
+    acmProdVisaKind varchar(10) NULL,
+    acmProdKind varchar(10) NULL,
+    chkAutoSaveFlag varchar(10) NULL,
+    CONSTRAINT PK_chkActBgtCode PRIMARY KEY (codCodeVer, chsNo, chkNo)
+)
+GO
