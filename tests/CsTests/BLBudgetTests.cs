@@ -83,7 +83,7 @@ namespace CsTests
             var row = Crud.chkActBgtCode.SelectData(112, 1, 1);
             row.Rows[0]["chkMoney"] = 250m;
             Assert.Equal(1, Crud.chkActBgtCode.UpdateData(row));
-            Assert.Equal("1,5201,250.0000", Rows(Crud.chkActBgtCode.SelectDataWithSearch(new Dictionary<string, string> { { "codCodeVer", "112" }, { "chkOulCode", "52" } }), "chsNo", "chkOulCode", "chkMoney"));
+            Assert.Equal("1,5201,250.0000", Rows(Crud.chkActBgtCode.SelectDataWithSearch(new Dictionary<string, string> { { "codCodeVer", "112" }, { "chsNo", "1" }, { "chkOulCode", "52" } }), "chsNo", "chkOulCode", "chkMoney"));
             Assert.Equal(1, Crud.chkActBgtCode.DeleteData(112, 1));
             Assert.Equal("4", Rows(Crud.chkActBgtCode.SelectData(112), "chsNo"));
         }
