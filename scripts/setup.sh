@@ -23,7 +23,7 @@ su postgres -c "psql -qtAc \"SELECT 1 FROM pg_database WHERE datname='$db'\"" | 
 dotnet build stubs/SqlServerStandIn -c Release -o build/standin -v q -nologo
 dotnet build BL.sln -v q -nologo
 sed -i "s/\"Port\": [0-9]*/\"Port\": $port/; s/Database=[A-Za-z0-9_]*/Database=$db/" build/standin/settings.json
-for f in tests/*/bin/Debug/*.dll.config; do sed -i "s/127.0.0.1,[0-9]*/127.0.0.1,$port/; s/Initial Catalog=[A-Za-z0-9_]*/Initial Catalog=$db/; s|pickupDirectoryLocation=\"[^\"]*\"|pickupDirectoryLocation=\"$PWD/build/mail\"|" "$f"; done
+for f in tests/*/bin/Debug/*.dll.config examples/*/bin/Debug/*.exe.config; do sed -i "s/127.0.0.1,[0-9]*/127.0.0.1,$port/; s/Initial Catalog=[A-Za-z0-9_]*/Initial Catalog=$db/; s|pickupDirectoryLocation=\"[^\"]*\"|pickupDirectoryLocation=\"$PWD/build/mail\"|" "$f"; done
 [ -f build/standin.pid ] && kill "$(cat build/standin.pid)" 2>/dev/null && sleep 0.5
 dotnet build/standin/SqlServerStandIn.dll --run db/tables/*.sql db/functions/*.sql
 nohup dotnet build/standin/SqlServerStandIn.dll > build/standin.log 2>&1 &
