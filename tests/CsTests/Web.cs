@@ -1,6 +1,5 @@
-using System.Configuration;
+using System;
 using System.IO;
-using System.Reflection;
 using System.Web;
 using System.Web.SessionState;
 
@@ -9,16 +8,17 @@ namespace CsTests
     /// <summary>Does the web host's part: a current HttpContext with a session holding the given values.</summary>
     public static class Web
     {
-        // Mono's System.Web swaps in its own configuration system with its first request; outside a web host
-        // that one reads no App.config (and throws once HttpContext.Current is set), so the client one is put back.
-        static readonly FieldInfo ConfigSystem = typeof(ConfigurationManager).GetField("configSystem", BindingFlags.Static | BindingFlags.NonPublic);
-        static readonly object ClientConfig = ConfigSystem.GetValue(null);
-
         public static StringWriter Begin(params (string Key, object Value)[] session)
         {
+            // The application's folder and web.config, as Mono's host marks them: once a context is current,
+            // ConfigurationManager reads through Mono's web configuration, which fails without them.
+            var domain = AppDomain.CurrentDomain;
+            File.Copy(domain.SetupInformation.ConfigurationFile, Path.Combine(domain.BaseDirectory, "web.config"), true);
+            domain.SetData(".appPath", domain.BaseDirectory);
+            domain.SetData(".appVPath", "/");
+            domain.SetData(".:!MonoAspNetHostedApp!:.", "yes");
             var output = new StringWriter();
             var context = new HttpContext(new HttpRequest("", "http://localhost/", ""), new HttpResponse(output));
-            ConfigSystem.SetValue(null, ClientConfig);
             var container = new HttpSessionStateContainer("test", new SessionStateItemCollection(), new HttpStaticObjectsCollection(),
                 20, true, HttpCookieMode.UseCookies, SessionStateMode.InProc, false);
             SessionStateUtility.AddHttpSessionStateToContext(context, container);
