@@ -204,7 +204,7 @@ namespace BL.Emp.BIZ
                     pDoubleBytes = false;
                     StringBuilder sbData = new StringBuilder();
                     DataTable dtSaly = GetSalyData(pDty);
-                    DataTable dtBank = basBankDFTop.SelectDataAndDetail();
+                    DataTable dtBank = CRUD.basBankDFTop.SelectDataAndDetail();
                     if (dtBank != null && dtBank.Rows.Count > 0)
                     {
                         // The first setting row decides the double-byte flag for the whole file.
@@ -309,7 +309,7 @@ namespace BL.Emp.BIZ
                         DB.SearchBonus.DAT.basSearchBonus.UpdateRemitData(dttSearch);
 
                         //補發資料同步更新
-                        DataTable dttRpData = basEmpRPData.SelectEmptyData();
+                        DataTable dttRpData = CRUD.basEmpRPData.SelectEmptyData();
 
                         foreach (DataRow dr in dtSaly.Rows)
                         {
@@ -330,7 +330,7 @@ namespace BL.Emp.BIZ
                             dttRpData.Rows.Add(newDr);
 
                         }
-                        basEmpRPData.UpdateRemitData(dttRpData);
+                        CRUD.basEmpRPData.UpdateRemitData(dttRpData);
 
 
                         //節日禮品資料同步更新
@@ -401,7 +401,7 @@ namespace BL.Emp.BIZ
 
             // Takes the first three digits of the highest BankNo among the settings in use. This
             // is the paying bank that fees and the same-bank filter are compared against.
-            DataTable dtB = basBankDFTop.SelectAnyData("SUBSTRING(MAX(BankNo), 1, 3)", "AND ISNULL(UseFlag, '0')='1'", null);
+            DataTable dtB = CRUD.basBankDFTop.SelectAnyData("SUBSTRING(MAX(BankNo), 1, 3)", "AND ISNULL(UseFlag, '0')='1'", null);
 
             if (dtB != null && dtB.Rows.Count > 0)
             {

@@ -292,7 +292,7 @@ namespace BL.Emp.BIZ.CRUD
 
         public static DataTable SelectDDLData()
         {
-            return SelectAnyData("YearMon + ':' + InsKind + ':' + InsMID AS value, YearMon InsKind InsMID + ' ' + empCode AS text", null, null);
+            return SelectAnyData("YearMon + ':' + InsKind + ':' + InsMID AS value, YearMon + ':' + InsKind + ':' + InsMID + ' ' + empCode AS text", null, null);
         }
 	
 		#endregion

@@ -271,7 +271,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>包含來自資料來源之資料行和資料列的 DataTable。</returns>
         public static DataTable SelectDDLData(int pPK_usrNo)
         {
-            return SelectAnyData("CAST(PK_usrNo AS NVARCHAR) AS value, " + " + ' ' + usrAlias AS text", "AND PK_usrNo=" + pPK_usrNo, null);
+            return SelectAnyData("CAST(PK_usrNo AS NVARCHAR) AS value, " + "CAST(PK_usrNo AS NVARCHAR) + ' ' + usrAlias AS text", "AND PK_usrNo=" + pPK_usrNo, null);
         }
 
         /// <summary>
@@ -280,7 +280,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>包含來自資料來源之資料行和資料列的 DataTable。</returns>
         public static DataTable SelectDDLData()
         {
-            return SelectAnyData("CAST(PK_usrNo AS NVARCHAR) AS value, " + " + ' ' + usrAlias AS text", null, null);
+            return SelectAnyData("CAST(PK_usrNo AS NVARCHAR) AS value, " + "CAST(PK_usrNo AS NVARCHAR) + ' ' + usrAlias AS text", null, null);
         }
 
         /// <summary>

@@ -8,5 +8,12 @@ namespace Sys.BusinessLayer.Info
     {
         /// <summary>The working year (ROC), session key "default_Year".</summary>
         public static int default_Year => Convert.ToInt32(HttpContext.Current.Session["default_Year"]);
+
+        // 006 (BLSaly, salyMainData)
+        /// <summary>The working month, session key "default_Month".</summary>
+        public static int default_Month => Convert.ToInt32(HttpContext.Current.Session["default_Month"]);
+
+        /// <summary>The signed-in user's name, session key "login_UserName".</summary>
+        public static string login_UserName => Convert.ToString(HttpContext.Current.Session["login_UserName"]);
     }
 }

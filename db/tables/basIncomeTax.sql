@@ -1,0 +1,32 @@
+-- Income-tax index (本國人所得索引檔): one row per year, payee, income class and tax kind, as the withholding media file reports it (006).
+CREATE TABLE basIncomeTax (
+    IncomYear varchar(4) NOT NULL,
+    IncomID varchar(20) NOT NULL,
+    TaxNo varchar(3) NOT NULL,
+    TaxKindNo varchar(10) NOT NULL,
+    TaxIDKind varchar(1) NULL,
+    empCode varchar(50) NULL,
+    empName nvarchar(100) NULL,
+    empAddr nvarchar(100) NULL,
+    ctryCode varchar(10) NULL,
+    IncomSum decimal(18,0) NULL,
+    IncomTax decimal(18,0) NULL,
+    IncomPay decimal(18,0) NULL,
+    IncomStartDate varchar(6) NULL,
+    IncomEndDate varchar(6) NULL,
+    TaxHouseNo varchar(20) NULL,
+    TaxPayRate decimal(9,2) NULL,
+    shareTimes varchar(1) NULL,
+    exRightsDate varchar(8) NULL,
+    bonusDate varchar(8) NULL,
+    bonusShare decimal(18,0) NULL,
+    bonusPrice decimal(18,2) NULL,
+    TaxCredit decimal(18,0) NULL,
+    ProfitTaxCredit decimal(18,0) NULL,
+    cashDividend decimal(18,0) NULL,
+    shareDividend decimal(18,0) NULL,
+    shareCnt decimal(18,0) NULL,
+    TaxACode varchar(10) NULL,
+    CONSTRAINT PK_basIncomeTax PRIMARY KEY (IncomYear, IncomID, TaxNo, TaxKindNo)
+)
+GO

@@ -1,0 +1,7 @@
+-- Appraisal-category codes (006).
+CREATE TABLE codClassData (
+    clsCode varchar(10) NOT NULL,
+    clsName nvarchar(100) NULL,
+    CONSTRAINT PK_codClassData PRIMARY KEY (clsCode)
+)
+GO

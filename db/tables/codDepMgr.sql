@@ -1,0 +1,7 @@
+-- Department managers (006).
+CREATE TABLE codDepMgr (
+    dptCode varchar(50) NOT NULL,
+    payCode varchar(50) NOT NULL,
+    CONSTRAINT PK_codDepMgr PRIMARY KEY (dptCode, payCode)
+)
+GO

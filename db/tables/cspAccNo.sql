@@ -1,0 +1,8 @@
+-- Paying bank accounts and their default transfer fee (006).
+CREATE TABLE cspAccNo (
+    AccNo varchar(10) NOT NULL,
+    accName nvarchar(100) NULL,
+    accFee decimal(18,2) NULL,
+    CONSTRAINT PK_cspAccNo PRIMARY KEY (AccNo)
+)
+GO

@@ -1,0 +1,8 @@
+-- Transfer fee of a paying bank per payee bank (006).
+CREATE TABLE cspRemitFee (
+    AccNo varchar(10) NOT NULL,
+    BillBankNo varchar(10) NOT NULL,
+    Fee decimal(18,2) NULL,
+    CONSTRAINT PK_cspRemitFee PRIMARY KEY (AccNo, BillBankNo)
+)
+GO
