@@ -22,6 +22,12 @@ static class Compat
             CREATE OPERATOR dbo.~~ (LEFTARG = int, RIGHTARG = text, FUNCTION = dbo.intlike);
           END IF;
         END$$;
+        CREATE OR REPLACE FUNCTION dbo.textminusint(text, int) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT $1::int - $2';
+        DO $$BEGIN
+          IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '-' AND oprleft = 'text'::regtype AND oprright = 'int'::regtype) THEN
+            CREATE OPERATOR dbo.- (LEFTARG = text, RIGHTARG = int, FUNCTION = dbo.textminusint);
+          END IF;
+        END$$;
         CREATE OR REPLACE FUNCTION dbo.len(text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
         CREATE OR REPLACE FUNCTION dbo.str(float8, int DEFAULT 10, int DEFAULT 0) RETURNS varchar LANGUAGE sql IMMUTABLE AS
           'SELECT CASE WHEN length(x) > $2 THEN repeat(''*'', $2) ELSE lpad(x, $2) END FROM (SELECT round($1::numeric, $3)::text AS x) s';

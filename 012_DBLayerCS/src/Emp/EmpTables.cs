@@ -210,6 +210,9 @@ namespace DB.Emp.DAT.SQL
                 pSELECT ?? "A.traNo, A.traGroupNo, A.empCode, E.empNum, E.empName, A.traDate, A.traKind, A.traName, A.traHours, A.traMoney AS 總金額",
                 pWHERE, pORDER ?? "E.empNum, A.traDate");
 
+        /// <summary>Deletes the record (pTraNo) or the employee's or group's records, whichever are given.</summary>
+        public static new int DeleteData(string pTraNo, string pEmpCode, string pTraGroupNo) => DeleteData(null, null, null, pTraNo, pEmpCode, pTraGroupNo);
+
         public static DataTable SelectbasEmpTraingDT(string strWhereTxt) => SelectData(null, strWhereTxt, "A.traDate, A.traNo");
     }
 
