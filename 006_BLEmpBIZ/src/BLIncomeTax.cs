@@ -247,10 +247,10 @@ namespace BL.Emp.BIZ
                                         break;
                                     case "50E":
                                         // bonusDate must be eight characters; otherwise year and
-                                        // date are empty strings and go through GetInt.
+                                        // date are empty strings and the year goes through GetInt.
                                         string BonusYear = dr["bonusDate"].ToString().Length == 8 ? dr["bonusDate"].ToString().Substring(0, 4) : String.Empty;
                                         string BonusDate = dr["bonusDate"].ToString().Length == 8 ? dr["bonusDate"].ToString().Substring(4) : String.Empty;
-                                        RedundanceWord = dr["bonusShare"].ToString().FixLengthByBytes(10, true, '0') + (BonusYear.GetInt() - 1911).ToString().FixLengthByBytes(3, true, '0') + BonusDate.GetInt() +
+                                        RedundanceWord = dr["bonusShare"].ToString().FixLengthByBytes(10, true, '0') + (BonusYear.GetInt() - 1911).ToString().FixLengthByBytes(3, true, '0') + BonusDate +
                                                          decimal.Parse(dr["bonusPrice"].ToString()).ToString("#.##0").Replace(".", "").FixLengthByBytes(10, true, '0');
 
                                         break;
