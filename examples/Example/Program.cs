@@ -58,6 +58,16 @@ static class Program
         payees.Rows.Add("12345", "1000.5"); payees.Rows.Add("67890", "20.05");
         Console.Write("003 media file:\n" + BL.Remit.Biz.MediaFileFun.GetMediaFile(1, ref payees));
 
+        Sql("DELETE FROM salyMainData", "DELETE FROM basBankDFTop", "DELETE FROM basBankDFDetail", "DELETE FROM codBankDFColumn", "DELETE FROM cspAccNo",
+            "INSERT INTO salyMainData (empYearMon, empCode, SalaryCode, empPayr, paydBankSubNo, empPostAcc, paydDepositor) VALUES ('202305', 'E1', '010-01', 30000, '0040123', '11112222', 'Lin')",
+            "INSERT INTO basBankDFTop (BankNo, BankName, BranchNo, PayBankAccount, CompanyNo, YearLength, UseFlag, DoubleBytes) VALUES ('0040001', 'Bank', '0001', '123456789012', '12345678', '2', '1', 0)",
+            "INSERT INTO codBankDFColumn (cbcCode, cbcName, cbcField) VALUES ('01', 'Account', 'empPostAcc'), ('03', 'Amount', 'empPayr')",
+            "INSERT INTO basBankDFDetail (BankNo, OrderNo, RowPosition, VariableName, FieldSize, DecimalNum, Alignment, FillContent) VALUES ('0040001', 1, '1', '01', 14, NULL, '2', '0'), ('0040001', 2, '1', '03', 10, 2, '2', '0')",
+            "INSERT INTO cspAccNo (AccNo, accFee) VALUES ('004', 10)");
+        bool doubleBytes;
+        Console.Write("006 bank transfer file:\n" + BL.Emp.BIZ.BLSaly.ExportData(new System.Collections.Generic.Dictionary<string, string> { { "EmpProvideKind", "010" },
+            { "empRemitbat", "01" }, { "empRemitdate", "2023/05/10" }, { "empRemitNO", "R1" }, { "RemitName", "Example" }, { "tranType", "1" } }, out doubleBytes));
+
         Sql("DELETE FROM sysBaseUser", "DELETE FROM codExchangeDepCode", "INSERT INTO codExchangeDepCode (excDepCode, depCode) VALUES ('SSO-D01', 'D01')");
         new BL.SSO.Biz.SSOControlBiz().CheckSSOUser_And_InsertData("S-1", "E001", "Lin", "SSO-D01", "Accounting");
         Console.WriteLine("009 provisioned user: " + Sql1("SELECT empCode + ' ' + usrName + ' ' + depCode FROM sysBaseUser"));
@@ -75,6 +85,8 @@ static class Program
         SessionStateUtility.AddHttpSessionStateToContext(context, new HttpSessionStateContainer("example", new SessionStateItemCollection(),
             new HttpStaticObjectsCollection(), 20, true, HttpCookieMode.UseCookies, SessionStateMode.InProc, false));
         context.Session["default_Year"] = year;
+        context.Session["default_Month"] = 5;
+        context.Session["login_UserName"] = "example";
         HttpContext.Current = context;
     }
 
