@@ -2,6 +2,8 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Configuration;
+using System.Data.SqlClient;
 using System.Globalization;
 using System.Linq;
 
@@ -21,6 +23,30 @@ namespace MyLibrary
             if (v == null) return "NULL";
             if (v is string s) return "N'" + s.Replace("'", "''") + "'";
             return Convert.ToString(v, CultureInfo.InvariantCulture);
+        }
+
+        // ---- 005 ----
+        /// <summary>The major version the server reports at login (8 = SQL Server 2000, 9 = 2005, 10 = 2008 ...).</summary>
+        public static int GetSqlServerVersion()
+        {
+            using (var cn = ToolsFun.MsDbFun.NewConn())
+            {
+                cn.Open();
+                return int.Parse(cn.ServerVersion.Split('.')[0]);
+            }
+        }
+
+        /// <summary>The rows of the query with its parameters, on a connection of its own (SqlDbConnStr).</summary>
+        public static DataTable SelectQueryData(string pSql, SqlParameter[] pParameters)
+        {
+            using (var cn = new SqlConnection(ConfigurationManager.ConnectionStrings["SqlDbConnStr"].ConnectionString))
+            using (var cm = new SqlCommand(pSql, cn))
+            {
+                if (pParameters != null) cm.Parameters.AddRange(pParameters);
+                var dt = new DataTable();
+                new SqlDataAdapter(cm).Fill(dt);
+                return dt;
+            }
         }
     }
 
@@ -51,6 +77,55 @@ namespace MyLibrary
                 object v = p.GetValue(pModel);
                 if (v != null || !pSkipNull) pParameters["@" + p.Name] = v;
             }
+        }
+
+        // ---- 005 ----
+        /// <summary>Copies the values of the columns the two rows share from pSource into the row.</summary>
+        public static void SetValue(this DataRow pRow, DataRow pSource)
+        {
+            foreach (DataColumn c in pSource.Table.Columns)
+                if (pRow.Table.Columns.Contains(c.ColumnName)) pRow[c.ColumnName] = pSource[c];
+        }
+
+        /// <summary>A date as ROC year (YYY), month (MM) and day (DD): from a date text (a ROC year below 1911 is kept as it is).</summary>
+        public class YMD
+        {
+            public string YYY { get; }
+            public string MM { get; }
+            public string DD { get; }
+
+            public YMD(string pDate)
+            {
+                DateTime d;
+                if (DateTime.TryParse(pDate, CultureInfo.InvariantCulture, DateTimeStyles.None, out d) || DateTime.TryParse(pDate, out d))
+                {
+                    YYY = (d.Year - 1911).ToString(); MM = d.Month.ToString("00"); DD = d.Day.ToString("00");
+                    return;
+                }
+                var parts = (pDate ?? "").Split('/', '-', '.', ' ');
+                if (parts.Length < 3) { YYY = MM = DD = ""; return; }
+                int y = StringExt.GetInt(parts[0]);
+                YYY = (y >= 1911 ? y - 1911 : y).ToString(); MM = StringExt.GetInt(parts[1]).ToString("00"); DD = StringExt.GetInt(parts[2]).ToString("00");
+            }
+        }
+    }
+
+    public static class StringExt
+    {
+        /// <summary>The text as an int; 0 when it is none.</summary>
+        public static int GetInt(string pValue) => int.TryParse((pValue ?? "").Trim(), NumberStyles.Any, CultureInfo.InvariantCulture, out int v) ? v : 0;
+
+        /// <summary>The text as a decimal; 0 when it is none.</summary>
+        public static decimal GetDecimal(string pValue) => decimal.TryParse((pValue ?? "").Trim(), NumberStyles.Any, CultureInfo.InvariantCulture, out decimal v) ? v : 0m;
+    }
+
+    public static class DateTimeExt
+    {
+        /// <summary>The date text as "yyyy/MM/dd HH:mm:ss" (a ROC year is turned Gregorian); the text itself when it is no date.</summary>
+        public static string GetValidDateTimeString(string pValue)
+        {
+            string d = ToolsFun.WebDateFun.StrToDate(pValue);
+            return DateTime.TryParse(d, CultureInfo.InvariantCulture, DateTimeStyles.None, out DateTime v) ? v.ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) : pValue;
         }
     }
 }

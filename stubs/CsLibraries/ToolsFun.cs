@@ -70,4 +70,21 @@ namespace ToolsFun
             return int.TryParse(s.Substring(0, i), out n) ? n : 0;
         }
     }
+
+    // ---- 005 ----
+    public static class WebDateFun
+    {
+        /// <summary>A date text as the Gregorian "yyyy/MM/dd" (pKind 0, the kind the callers use): a ROC year (below 1911,
+        /// "113/01/02" or "1130102") is turned Gregorian; a text that is no date is given back as it is.</summary>
+        public static string StrToDate(this string pDate, int pKind = 0)
+        {
+            string s = (pDate ?? "").Trim();
+            string[] p = s.Split('/', '-', '.');
+            if (p.Length == 1 && s.Length >= 7 && s.All(char.IsDigit)) p = new[] { s.Substring(0, s.Length - 4), s.Substring(s.Length - 4, 2), s.Substring(s.Length - 2) };
+            if (p.Length != 3 || !int.TryParse(p[0], out int y) || !int.TryParse(p[1], out int m) || !int.TryParse(p[2].Split(' ')[0], out int d)) return pDate;
+            if (y < 1911) y += 1911;
+            try { return new DateTime(y, m, d).ToString("yyyy/MM/dd", System.Globalization.CultureInfo.InvariantCulture); }
+            catch (ArgumentOutOfRangeException) { return pDate; }
+        }
+    }
 }

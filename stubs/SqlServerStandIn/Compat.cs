@@ -22,6 +22,14 @@ static class Compat
             CREATE OPERATOR dbo.~~ (LEFTARG = int, RIGHTARG = text, FUNCTION = dbo.intlike);
           END IF;
         END$$;
+        CREATE OR REPLACE FUNCTION dbo.numlike(numeric, text) RETURNS bool LANGUAGE sql IMMUTABLE AS 'SELECT $1::text LIKE $2';
+        DO $$BEGIN
+          IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '~~' AND oprleft = 'numeric'::regtype AND oprright = 'text'::regtype) THEN
+            CREATE OPERATOR dbo.~~ (LEFTARG = numeric, RIGHTARG = text, FUNCTION = dbo.numlike);
+          END IF;
+        END$$;
+        CREATE OR REPLACE FUNCTION dbo.month(timestamp) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT extract(month FROM $1)::int';
+        CREATE OR REPLACE FUNCTION dbo.day(timestamp) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT extract(day FROM $1)::int';
         CREATE OR REPLACE FUNCTION dbo.len(text) RETURNS int LANGUAGE sql IMMUTABLE AS 'SELECT length(rtrim($1))';
         CREATE OR REPLACE FUNCTION dbo.str(float8, int DEFAULT 10, int DEFAULT 0) RETURNS varchar LANGUAGE sql IMMUTABLE AS
           'SELECT CASE WHEN length(x) > $2 THEN repeat(''*'', $2) ELSE lpad(x, $2) END FROM (SELECT round($1::numeric, $3)::text AS x) s';

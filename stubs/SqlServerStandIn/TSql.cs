@@ -85,7 +85,7 @@ static class TSql
             }
             foreach (var t in toks)
                 if (t.Kind is K.Ident or K.Quoted) st.Spellings.TryAdd(Unquote(t.Text), Unquote(t.Text));
-            var stmt = first.Is("UPDATE") ? UpdateFrom(toks) : toks;
+            var stmt = first.Is("UPDATE") ? UpdateFrom(toks) : first.Is("DELETE") ? DeleteFrom(toks) : first.Is("SELECT") ? SelectInto(toks) : toks;
             st.DefinesTable = first.Is("CREATE") && sig.Count > 1 && sig[1].Is("TABLE");
             if (st.DefinesTable) lock (Schema) foreach (var kv in st.Spellings) Schema[kv.Key] = kv.Value;
             st.Sql = Rewrite(stmt, ddl, name =>
@@ -179,6 +179,62 @@ static class TSql
             return head.Concat(result.Skip(top[set])).Append(new Tok(K.Space, " WHERE " + tie)).ToList();
         return head.Concat(result.Skip(top[set]).Take(top[where] - top[set] + 1))
             .Append(new Tok(K.Space, " " + tie + " AND (")).Concat(result.Skip(top[where] + 1)).Append(new Tok(K.Space, ")")).ToList();
+    }
+
+    // The statement's top-level significant tokens (outside parentheses), as indices.
+    static List<int> TopLevel(List<Tok> toks)
+    {
+        var top = new List<int>();
+        int depth = 0;
+        for (int i = 0; i < toks.Count; i++)
+        {
+            if (!toks[i].Sig) continue;
+            if (toks[i].Text == ")") depth--;
+            if (depth == 0) top.Add(i);
+            if (toks[i].Text == "(") depth++;
+        }
+        return top;
+    }
+
+    // DELETE A FROM T A ... WHERE ...: in T-SQL the rows deleted are those of the FROM clause's reference A (an alias or the
+    // table's name). PostgreSQL gets DELETE FROM T AS standin_t USING <the FROM clause> tied to A by row identity.
+    static List<Tok> DeleteFrom(List<Tok> toks)
+    {
+        var top = TopLevel(toks);
+        if (top.Count < 4 || toks[top[1]].Is("FROM") || !toks[top[2]].Is("FROM")) return toks;
+        string target = Unquote(toks[top[1]].Text), table = target;
+        int where = top.FindIndex(i => toks[i].Is("WHERE"));
+        int end = where < 0 ? top.Count : where;
+        for (int k = 3; k + 1 < end; k++)
+        {
+            int m = toks[top[k + 1]].Is("AS") ? k + 2 : k + 1;
+            if (m < end && toks[top[k]].Kind is K.Ident or K.Quoted && Unquote(toks[top[m]].Text).Equals(target, StringComparison.OrdinalIgnoreCase)) { table = Unquote(toks[top[k]].Text); break; }
+        }
+        var result = new List<Tok> { new(K.Ident, "DELETE"), new(K.Space, " FROM " + Ident(table) + " AS standin_t USING ") };
+        result.AddRange(toks.Skip(top[2] + 1).Take((where < 0 ? toks.Count : top[where]) - top[2] - 1));
+        result.Add(new Tok(K.Space, " WHERE standin_t.ctid = " + Ident(target) + ".ctid"));
+        if (where >= 0) result.AddRange(new[] { new Tok(K.Space, " AND (") }.Concat(toks.Skip(top[where] + 1)).Append(new Tok(K.Space, ")")));
+        return result;
+    }
+
+    // SELECT IDENTITY(int, 1, 1) AS n, ... INTO #t FROM ... ORDER BY o: the numbering follows the ORDER BY, made
+    // row_number() OVER (ORDER BY o); the temporary table is created TEMP.
+    static List<Tok> SelectInto(List<Tok> toks)
+    {
+        var top = TopLevel(toks);
+        int into = top.FindIndex(i => toks[i].Is("INTO"));
+        if (into < 0) return toks;
+        var result = new List<Tok>(toks);
+        if (toks[top[into + 1]].Text[0] == '#') result.Insert(top[into] + 1, new Tok(K.Space, " TEMP"));
+        int id = top.FindIndex(i => toks[i].Is("IDENTITY"));
+        int order = top.FindIndex(i => toks[i].Is("ORDER"));
+        if (id < 0) return result;
+        var over = new List<Tok> { new(K.Space, "row_number() OVER (") };
+        if (order >= 0) over.AddRange(toks.Skip(top[order]).Where(t => t.Text != ";"));
+        over.Add(new Tok(K.Space, ")"));
+        result.RemoveRange(top[id], top[id + 2] - top[id] + 1);
+        result.InsertRange(top[id], over);
+        return result;
     }
 
     static string Unquote(string s) => s.Length > 1 && (s[0] == '[' || s[0] == '"') ? s[1..^1] : s;

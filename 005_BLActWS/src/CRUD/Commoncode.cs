@@ -83,7 +83,7 @@ namespace BL.Act.WS.CRUD
         }
         public static DataTable SelectDataWithSearch(Dictionary<string, string> pSearchValue)
         {
-            return SelectDataWithSearch(pSearchValue, "null");
+            return SelectDataWithSearch(pSearchValue, null);
         }
         #endregion
 
@@ -94,7 +94,7 @@ namespace BL.Act.WS.CRUD
         }
         public static DataTable SelectDataWithSearchByPage(Dictionary<string, string> pSearchValue, int pPageIndex, int pPageSize)
         {
-            return SelectDataWithSearchByPage(pSearchValue, "null", pPageIndex, pPageSize);
+            return SelectDataWithSearchByPage(pSearchValue, null, pPageIndex, pPageSize);
         }
         #endregion
 
