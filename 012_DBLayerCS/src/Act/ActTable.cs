@@ -104,7 +104,10 @@ namespace DB.Act.DAT
             var pc = new DBBaseTool.ParameterCollection();
             string table = From(false, pTableName);
             if (pDr == null)
-                return DBSQLTool.GetDBExec("UPDATE A SET " + pSET + " FROM " + table + " A WHERE 1=1 " + pWHERE + Parameters(pParameters, pMoneyField, pc), pc);
+            {
+                Parameters(pParameters, pMoneyField, pc);
+                return DBSQLTool.GetDBExec("UPDATE A SET " + pSET + " FROM " + table + " A WHERE 1=1 " + pWHERE, pc);
+            }
             var cols = Columns(pDr, table, pc);
             return DBSQLTool.GetDBExec("UPDATE " + table + " SET " + string.Join(", ", cols.Where(c => !KeyCols.Contains(c, StringComparer.OrdinalIgnoreCase)).Select(c => c + " = @" + c))
                 + " WHERE " + string.Join(" AND ", KeyCols.Select(k => k + " = @" + k)), pc);
@@ -113,10 +116,11 @@ namespace DB.Act.DAT
         protected static int Delete(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, string pTableName, params object[] pKeys)
         {
             var pc = new DBBaseTool.ParameterCollection();
-            return DBSQLTool.GetDBExec("DELETE A FROM " + From(false, pTableName) + " A WHERE 1=1" + KeyWhere(pKeys, pc) + " " + pWHERE + Parameters(pParameters, pMoneyField, pc), pc);
+            Parameters(pParameters, pMoneyField, pc);
+            return DBSQLTool.GetDBExec("DELETE A FROM " + From(false, pTableName) + " A WHERE 1=1" + KeyWhere(pKeys, pc) + " " + pWHERE, pc);
         }
 
-        static string Parameters(Dictionary<string, object> pParameters, string[] pMoneyField, DBBaseTool.ParameterCollection pc)
+        static void Parameters(Dictionary<string, object> pParameters, string[] pMoneyField, DBBaseTool.ParameterCollection pc)
         {
             int.TryParse(ConfigurationManager.AppSettings["MoneyDecimal"], out int places);
             foreach (var p in pParameters ?? new Dictionary<string, object>())
@@ -125,7 +129,6 @@ namespace DB.Act.DAT
                 if (pMoneyField != null && pMoneyField.Contains(p.Key) && v != DBNull.Value) v = Math.Round(Convert.ToDecimal(v), places);
                 pc.Add(new SqlParameter(p.Key.StartsWith("@") ? p.Key : "@" + p.Key, v));
             }
-            return "";
         }
     }
 
