@@ -17,6 +17,9 @@ CREATE TABLE actMain (
     acmPassFlag char(1) NULL,
     acmUnitPassFlag char(1) NULL,
     acmReadyFlag char(1) NULL,
+    acmAgentName nvarchar(50) NULL,
+    acmWorkUserNo varchar(10) NULL,
+    acmSubMemo nvarchar(255) NULL,
     CONSTRAINT PK_actMain PRIMARY KEY (acmYear, acmNo)
 )
 GO

@@ -13,6 +13,13 @@ CREATE TABLE actPay (
     acpUnitPassFlag char(1) NULL,
     acpAutoPrePayFlag char(1) NULL,
     acpReadyFlag char(1) NULL,
+    acmNo2 smallint NULL,
+    acpType char(1) NULL,
+    acpMarkDate datetime NULL,
+    acpMemo nvarchar(255) NULL,
+    acpSubMemo nvarchar(255) NULL,
+    acpEtcPayWordNum varchar(20) NULL,
+    acpPrePayName nvarchar(50) NULL,
     CONSTRAINT PK_actPay PRIMARY KEY (acmYear, acmNo, acpPayYear, acpPayNo)
 )
 GO

@@ -22,6 +22,9 @@ CREATE TABLE actPayVisa (
     acvOutlayCodePN varchar(20) NULL,
     acvMoney money NULL,
     acvAdjustMoney money NULL,
+    acvMemo nvarchar(255) NULL,
+    acvDesc nvarchar(100) NULL,
+    acvMoneyPer decimal(9,4) NULL,
     CONSTRAINT PK_actPayVisa PRIMARY KEY (acmYear, acmNo, acmNo1, acvNo, acvNo1, acmNo2, acvNo2, acpPayYear, acpPayNo, acvSubNo)
 )
 GO

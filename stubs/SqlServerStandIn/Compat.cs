@@ -11,6 +11,7 @@ static class Compat
         CREATE SCHEMA IF NOT EXISTS standin;
         CREATE TABLE IF NOT EXISTS standin.names(lower text PRIMARY KEY, spelled text NOT NULL);
         DO $$BEGIN EXECUTE format('ALTER DATABASE %I SET search_path = dbo, public', current_database()); END$$;
+        SET search_path = dbo, public;
         DO $$BEGIN
           IF NOT EXISTS (SELECT 1 FROM pg_operator WHERE oprname = '+' AND oprleft = 'text'::regtype AND oprright = 'text'::regtype) THEN
             CREATE OPERATOR dbo.+ (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);

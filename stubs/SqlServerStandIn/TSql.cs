@@ -80,6 +80,9 @@ static class TSql
             if (first.Is("CREATE") && sig.Count > 1 && sig[1].Is("FUNCTION"))
             {
                 st.Sql = Function(toks);
+                // a table function's columns come back named as its SELECT spells them
+                st.DefinesTable = sig.Any(t => t.Is("TABLE"));
+                if (st.DefinesTable) foreach (var t in toks.Where(t => t.Kind is K.Ident or K.Quoted)) st.Spellings.TryAdd(Unquote(t.Text), Unquote(t.Text));
                 result.Add(st);
                 continue;
             }
@@ -347,6 +350,24 @@ static class TSql
         int end = body.FindLastIndex(t => t.Sig);
         if (end >= 0 && body[end].Is("END")) body = body.Take(end).ToList();
         string expr = Rewrite(body, false, Param, new HashSet<string>(names, StringComparer.OrdinalIgnoreCase));
-        return $"CREATE OR REPLACE FUNCTION {name}({args}) RETURNS {returns} LANGUAGE sql AS $standin$ SELECT {expr} $standin$";
+        if (!returns.Trim().Equals("TABLE", StringComparison.OrdinalIgnoreCase))
+            return $"CREATE OR REPLACE FUNCTION {name}({args}) RETURNS {returns} LANGUAGE sql AS $standin$ SELECT {expr} $standin$";
+        // RETURNS TABLE AS RETURN (SELECT ...): an inline table function. Its columns and their types are those of the SELECT,
+        // read from a temporary view of it with each parameter a typed NULL.
+        string query = expr.Trim();
+        if (query.StartsWith("(") && query.EndsWith(")")) query = query[1..^1];
+        string shape = query;
+        var parts = args.Split(',');
+        foreach (var part in parts)
+        {
+            var w = part.Trim().Split(' ', 2);
+            shape = Regex.Replace(shape, @"\b" + Regex.Escape(w[0]) + @"\b", "NULL::" + w[1].Trim());
+        }
+        return "DO $standin$ DECLARE cols text; BEGIN CREATE TEMP VIEW standin_shape AS " + shape + ";"
+            + " SELECT string_agg(quote_ident(attname) || ' ' || format_type(atttypid, atttypmod), ', ' ORDER BY attnum) INTO cols"
+            + " FROM pg_attribute WHERE attrelid = 'standin_shape'::regclass AND attnum > 0; DROP VIEW standin_shape;"
+            + $" EXECUTE format('CREATE OR REPLACE FUNCTION {name}({args}) RETURNS TABLE(%s) LANGUAGE sql AS %L', cols, {Quote(query)}); END $standin$";
     }
+
+    static string Quote(string s) => "'" + s.Replace("'", "''") + "'";
 }
