@@ -109,12 +109,11 @@ namespace DB.Act.DAT.SQL
     {
         /// <summary>The visa lines of a case (Type '1'), its sub-cases (actVisa1, Type '2') and their parts (actVisa2, Type '3', with the
         /// contract of actMain2).</summary>
-        const string Visas = "SELECT '1' AS Type, V.acmYear, V.acmNo, V.acmNo AS acmNoTop, 0 AS acmNo1, 0 AS acmNo2, V.acvNo, V.acvPlanCode, V.acvOutlayYear,"
-            + " V.acvOutlayCode, V.acvMoney, NULL AS acmProdCaseNum, NULL AS acmProdCaseName, NULL AS acmProdCaseMoney FROM actVisa V"
+        const string Visas = "SELECT '3' AS Type, V.acmYear, V.acmNo, V.acmNo AS acmNoTop, V.acmNo1, V.acmNo2, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode,"
+            + " V.acvMoney, M.acmProdCaseNum, M.acmProdCaseName, M.acmProdCaseMoney FROM actVisa2 V"
+            + " LEFT JOIN actMain2 M ON M.acmYear = V.acmYear AND M.acmNo = V.acmNo AND M.acmNo1 = V.acmNo1 AND M.acmNo2 = V.acmNo2"
             + " UNION ALL SELECT '2', V.acmYear, V.acmNo, V.acmNo, V.acmNo1, 0, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, V.acvMoney, NULL, NULL, NULL FROM actVisa1 V"
-            + " UNION ALL SELECT '3', V.acmYear, V.acmNo, V.acmNo, V.acmNo1, V.acmNo2, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, V.acvMoney,"
-            + " M.acmProdCaseNum, M.acmProdCaseName, M.acmProdCaseMoney FROM actVisa2 V"
-            + " LEFT JOIN actMain2 M ON M.acmYear = V.acmYear AND M.acmNo = V.acmNo AND M.acmNo1 = V.acmNo1 AND M.acmNo2 = V.acmNo2";
+            + " UNION ALL SELECT '1', V.acmYear, V.acmNo, V.acmNo, 0, 0, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, V.acvMoney, NULL, NULL, NULL FROM actVisa V";
 
         public static DataTable SelectBaseData(string pSELECT, string pWHERE, string pORDER, int? pacmYear, int? pacmNoTop, int? pacmNo, int? pacmNo1, int? pacmNo2, string pTableName = null)
             => ActQuery.Select(Visas, pSELECT, pWHERE, pORDER ?? "A.Type, A.acmNo1, A.acmNo2, A.acvNo", null, null, ("A.acmYear = @", pacmYear), ("A.acmNoTop = @", pacmNoTop),
@@ -129,7 +128,7 @@ namespace DB.Act.DAT.SQL
             var pc = new DBBaseTool.ParameterCollection { new SqlParameter("@acmWordNum", (object)pacmWordNum ?? System.DBNull.Value) };
             foreach (var p in new (string, int?)[] { ("@acmNo1", pacmNo1), ("@acmNo2", pacmNo2), ("@acpPayYear", pacpPayYear), ("@acpPayNo", pacpPayNo) })
                 pc.Add(DBSQLTool.GetSqlParameter(p.Item1, (object)p.Item2 ?? System.DBNull.Value, SqlDbType.Int));
-            return DBSQLTool.GetDBTable("SELECT " + (pSELECT ?? "A.*") + " FROM dbo.fn_GetActSourPayDT(@acmWordNum, @acmNo1, @acmNo2, @acpPayYear, @acpPayNo) A WHERE 1=1 " + pWHERE
+            return DBSQLTool.GetDBTable("SELECT " + (pSELECT ?? "A.*") + " FROM dbo.fn_GetActSourPayDT(@acmWordNum, CAST(@acmNo1 AS int), CAST(@acmNo2 AS int), CAST(@acpPayYear AS int), CAST(@acpPayNo AS int)) A WHERE 1=1 " + pWHERE
                 + (string.IsNullOrWhiteSpace(pORDER) ? "" : " ORDER BY " + pORDER), pc);
         }
     }
