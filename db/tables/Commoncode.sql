@@ -1,3 +1,4 @@
+-- Common code lists by kind (codekind); codeYear: the year a code applies to, blank for every year.
 CREATE TABLE Commoncode (
     pid int NOT NULL,
     code nvarchar(255) NULL,

@@ -1,3 +1,4 @@
+-- Meeting meals of a case (005 actMeetingMeal DataModel).
 CREATE TABLE actMeetingMeal (
     acmYear int NOT NULL,
     acmNo int NOT NULL,

@@ -1,3 +1,4 @@
+-- Outlay codes listed under a case kind (acmKidNum, e.g. Trl2) and sub-kind, per outlay year.
 CREATE TABLE codActKidOutlayCode (
     acmKidNum nvarchar(20) NOT NULL,
     SubKid nvarchar(20) NOT NULL,

@@ -1,3 +1,4 @@
+-- PN plan codes (the same shape as codPlanCode), one set per code version.
 CREATE TABLE codPlanCodePN (
     codCodeVer int NOT NULL,
     plnPlanCode nvarchar(20) NOT NULL,
