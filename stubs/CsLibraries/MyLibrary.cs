@@ -2,6 +2,8 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Configuration;
+using System.Data.SqlClient;
 using System.Globalization;
 using System.Linq;
 
@@ -21,6 +23,30 @@ namespace MyLibrary
             if (v == null) return "NULL";
             if (v is string s) return "N'" + s.Replace("'", "''") + "'";
             return Convert.ToString(v, CultureInfo.InvariantCulture);
+        }
+
+        // ---- 005 ----
+        /// <summary>The major version the server reports at login (8 = SQL Server 2000, 9 = 2005, 10 = 2008 ...).</summary>
+        public static int GetSqlServerVersion()
+        {
+            using (var cn = ToolsFun.MsDbFun.NewConn())
+            {
+                cn.Open();
+                return int.Parse(cn.ServerVersion.Split('.')[0]);
+            }
+        }
+
+        /// <summary>The rows of the query with its parameters, on a connection of its own (SqlDbConnStr).</summary>
+        public static DataTable SelectQueryData(string pSql, SqlParameter[] pParameters)
+        {
+            using (var cn = new SqlConnection(ConfigurationManager.ConnectionStrings["SqlDbConnStr"].ConnectionString))
+            using (var cm = new SqlCommand(pSql, cn))
+            {
+                if (pParameters != null) cm.Parameters.AddRange(pParameters);
+                var dt = new DataTable();
+                new SqlDataAdapter(cm).Fill(dt);
+                return dt;
+            }
         }
     }
 
@@ -52,6 +78,24 @@ namespace MyLibrary
                 if (v != null || !pSkipNull) pParameters["@" + p.Name] = v;
             }
         }
+
+        // ---- 005 ----
+        /// <summary>Copies the values of the columns the two rows share from pSource into the row.</summary>
+        public static void SetValue(this DataRow pRow, DataRow pSource)
+        {
+            foreach (DataColumn c in pSource.Table.Columns)
+                if (pRow.Table.Columns.Contains(c.ColumnName)) pRow[c.ColumnName] = pSource[c];
+        }
+    }
+
+    public static class DateTimeExt
+    {
+        /// <summary>The date text as "yyyy/MM/dd HH:mm:ss" (a ROC year is turned Gregorian); the text itself when it is no date.</summary>
+        public static string GetValidDateTimeString(string pValue)
+        {
+            string d = ToolsFun.WebDateFun.StrToDate(pValue);
+            return DateTime.TryParse(d, CultureInfo.InvariantCulture, DateTimeStyles.None, out DateTime v) ? v.ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture) : pValue;
+        }
     }
 
     // ---- 006 (BL.Emp.BIZ) ----
@@ -62,11 +106,14 @@ namespace MyLibrary
         {
             public string YYY, YYYY, MM, DD;
 
-            /// <summary>From a date text ("yyyy/MM/dd" and the like); blank parts when it is no date.</summary>
+            /// <summary>From a date text ("yyyy/MM/dd" and the like, or a ROC "yyy/MM/dd"); blank parts when it is no date.</summary>
             public YMD(string pDate)
             {
                 DateTime d;
-                if (!DateTime.TryParse(pDate, CultureInfo.InvariantCulture, DateTimeStyles.None, out d)) { YYY = YYYY = MM = DD = ""; return; }
+                var parts = (pDate ?? "").Split('/', '-', '.', ' ');
+                int y = parts[0].GetInt();
+                if (y > 0 && y < 1911 && parts.Length >= 3 && parts[2].Length <= 2) pDate = (y + 1911) + pDate.Substring(parts[0].Length);
+                if (!DateTime.TryParse(pDate, CultureInfo.InvariantCulture, DateTimeStyles.None, out d) && !DateTime.TryParse(pDate, out d)) { YYY = YYYY = MM = DD = ""; return; }
                 YYY = (d.Year - 1911).ToString("000"); YYYY = d.Year.ToString("0000"); MM = d.Month.ToString("00"); DD = d.Day.ToString("00");
             }
         }

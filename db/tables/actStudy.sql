@@ -1,0 +1,32 @@
+-- Study-subsidy applications (005 actStudy DataModel), keyed by year and application number.
+CREATE TABLE actStudy (
+    acmYear int NOT NULL,
+    acpStdNo int NOT NULL,
+    acmNo int NULL,
+    acpPayYear int NULL,
+    acpPayNo int NULL,
+    acpPayNoPrv int NULL,
+    CaseNo nvarchar(255) NULL,
+    formtype nvarchar(255) NULL,
+    Applydate datetime NULL,
+    sPersonalNo nvarchar(255) NULL,
+    empName nvarchar(255) NULL,
+    empDepCode nvarchar(255) NULL,
+    empDepName nvarchar(255) NULL,
+    sGrade nvarchar(255) NULL,
+    applyextension nvarchar(255) NULL,
+    stayyear int NULL,
+    staymonth int NULL,
+    applyyear int NULL,
+    applyperiod nvarchar(255) NULL,
+    studyscore nvarchar(255) NULL,
+    studytype int NULL,
+    studyschool nvarchar(255) NULL,
+    studymajor nvarchar(255) NULL,
+    studygrade nvarchar(255) NULL,
+    Payway nvarchar(255) NULL,
+    totamount money NULL,
+    fdate datetime NULL,
+    CONSTRAINT PK_actStudy PRIMARY KEY (acmYear, acpStdNo)
+)
+GO

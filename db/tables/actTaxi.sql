@@ -1,0 +1,31 @@
+-- Taxi-fare claims (005 actTaxi DataModel): claim and detail line per year.
+CREATE TABLE actTaxi (
+    acmYear int NOT NULL,
+    acpTaxiNo int NOT NULL,
+    acpTaxiDNo int NOT NULL,
+    acmNo int NULL,
+    acpPayYear int NULL,
+    acpPayNo int NULL,
+    acpPayNoPrv int NULL,
+    CaseNo nvarchar(255) NULL,
+    formtype nvarchar(255) NULL,
+    Applydate datetime NULL,
+    sPersonalNo nvarchar(255) NULL,
+    empName nvarchar(255) NULL,
+    empDepCode nvarchar(255) NULL,
+    empDepName nvarchar(255) NULL,
+    sGrade nvarchar(255) NULL,
+    applyextension nvarchar(255) NULL,
+    sBranch nvarchar(255) NULL,
+    nseqno nvarchar(255) NULL,
+    subapplydate datetime NULL,
+    destinationS nvarchar(255) NULL,
+    destinationE nvarchar(255) NULL,
+    sReason nvarchar(255) NULL,
+    Payway nvarchar(255) NULL,
+    amount money NULL,
+    totamount money NULL,
+    fdate datetime NULL,
+    CONSTRAINT PK_actTaxi PRIMARY KEY (acmYear, acpTaxiNo, acpTaxiDNo)
+)
+GO

@@ -1,0 +1,32 @@
+-- PN plan codes (the same shape as codPlanCode), one set per code version.
+CREATE TABLE codPlanCodePN (
+    codCodeVer int NOT NULL,
+    plnPlanCode nvarchar(20) NOT NULL,
+    plnPlanName nvarchar(255) NULL,
+    plnLevel int NULL,
+    plnLevelEnd int NULL,
+    plnCreateDate datetime NULL,
+    plnStopFlag nvarchar(10) NULL,
+    plnStopDate datetime NULL,
+    plnAliasNo nvarchar(255) NULL,
+    plnAliasNo1 nvarchar(255) NULL,
+    plnAliasNo2 nvarchar(255) NULL,
+    plnAliasNo3 nvarchar(255) NULL,
+    plnAliasName nvarchar(255) NULL,
+    plnCodeSide nvarchar(255) NULL,
+    plnAccKind nvarchar(10) NULL,
+    plnCodeKind nvarchar(10) NULL,
+    plnCodeType nvarchar(255) NULL,
+    plnCodeFinal nvarchar(255) NULL,
+    plnCheckNo nvarchar(255) NULL,
+    plnAbatedKind nvarchar(10) NULL,
+    plnAbateKind nvarchar(10) NULL,
+    plnChildCnt int NULL,
+    plnCreateDpt nvarchar(255) NULL,
+    plnPlanMemo nvarchar(255) NULL,
+    plnExpeMemo nvarchar(255) NULL,
+    plnWorker nvarchar(255) NULL,
+    plnCategory nvarchar(255) NULL,
+    CONSTRAINT PK_codPlanCodePN PRIMARY KEY (codCodeVer, plnPlanCode)
+)
+GO
