@@ -40,6 +40,11 @@ static class Program
         BL.Budget.BIZ.BLBudget.InitCheckOverBgtConfigDataByOutlayCode();
         Console.WriteLine("007 seeded control rule: " + Sql1("SELECT CAST(codCodeVer AS varchar) + '-' + CAST(chsNo AS varchar) + ' ' + chkOulCode FROM chkActBgtCode"));
 
+        Sql("DELETE FROM actPay", "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpPayNoPrv, acpMoney, acpType) VALUES (112, 1, 112, 1, 0, 1, 1000, '2')",
+            "UPDATE actPayVisa SET acvOutlayYear = 112, acvOutlayCode = '5101'");
+        var list = BL.Act.WS.BLRptGen11.GetPrintData(112, 1, 112, 1, 1, 0, 0, null).Tables[0];
+        Console.WriteLine("005 outlay list of pay 112-1: " + string.Join("; ", list.Rows.Cast<DataRow>().Select(r => r["DataNo"] + " " + r["用途別名稱"] + " " + r["CTotalMoney"])));
+
         Sql("DELETE FROM mmsGroupMember", "DELETE FROM mmsGroupName", "DELETE FROM mmsMsgTemplate", "DELETE FROM basPayName",
             "INSERT INTO basPayName (payCode, payName, payEMail) VALUES ('A01', 'Lin', 'lin@example.com')",
             "INSERT INTO mmsGroupName (msgGroupNo, msgGroupName) VALUES (1, 'Staff')", "INSERT INTO mmsGroupMember (msgGroupNo, payCode) VALUES (1, 'A01')",
