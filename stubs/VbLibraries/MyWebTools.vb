@@ -1,6 +1,9 @@
 ' Stand-in for the maker's MyWebTools library (the original is not available): the members the
-' parts call, filling System.Web's own WebForms controls.
+' parts call, filling System.Web's own WebForms controls, writing into the current response and
+' reading the configuration file.
+Imports System.Configuration
 Imports System.Data
+Imports System.Web
 Imports System.Web.UI.WebControls
 
 Namespace MyWebTools
@@ -33,6 +36,26 @@ Namespace MyWebTools
             Next
             Return -1
         End Function
+
+    End Class
+
+    Public Class ConfigTool
+
+        ''' <summary>The appSettings value of the key; Nothing when the key is missing.</summary>
+        Public Shared Function GetAppSettingVal(ByVal parKey As String) As String
+            Return ConfigurationManager.AppSettings(parKey)
+        End Function
+
+    End Class
+
+    Public Class WebMsgBox
+
+        ''' <summary>Writes a client-side alert with the message into the current response. A caller with
+        ''' no current request gets no alert.</summary>
+        Public Shared Sub Show(ByVal parMessage As String)
+            If HttpContext.Current Is Nothing Then Return
+            HttpContext.Current.Response.Write("<script type=""text/javascript"">alert(" & HttpUtility.JavaScriptStringEncode(parMessage, True) & ");</script>")
+        End Sub
 
     End Class
 
