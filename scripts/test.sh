@@ -10,7 +10,7 @@ for dll in tests/*/bin/Debug/*Tests.dll; do
   # -parallel none and a time limit: xunit's console runner under Mono now and then hangs (known), and only a
   # run that hangs is started once more.
   for try in 1 2; do
-    out=$(timeout -k 10 600 mono "$runner" "$dll" -noshadow -parallel none 2>&1); code=$?
+    out=$(timeout -k 10 180 mono "$runner" "$dll" -noshadow -parallel none 2>&1); code=$?
     [ $code -eq 124 ] || break
     echo "$dll: the runner hung; running it again"
   done

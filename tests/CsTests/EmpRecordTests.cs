@@ -88,8 +88,9 @@ namespace CsTests
             var dt = Crud.basEmployee.SelectData(null, "AND 1=2", null);
             Add(dt, ("empCode", "E9"), ("empNum", "N9"), ("empName", "趙九"), ("empDepCode", "D2"), ("empBirthday", new DateTime(1990, 1, 2)));
             Assert.Equal(1, Crud.basEmployee.InsertData(dt));
-            Assert.Equal("E4,N4;E9,N9", Rows(Crud.basEmployee.SelectData(null, "D2"), "empCode", "empNum"));
-            Assert.Equal("E1;E2;E4;E9", Rows(Crud.basEmployee.SelectData(false), "empCode"));
+            // No order is asked for: the rows are compared sorted.
+            Assert.Equal("E4,N4;E9,N9", string.Join(";", Rows(Crud.basEmployee.SelectData(null, "D2"), "empCode", "empNum").Split(';').OrderBy(r => r)));
+            Assert.Equal("E1;E2;E4;E9", string.Join(";", Rows(Crud.basEmployee.SelectData(false), "empCode").Split(';').OrderBy(r => r)));
             Assert.Equal("E1,N1 王一;E2,N2 李二", Rows(Crud.basEmployee.SelectDDLData("D1"), "value", "text"));
 
             dt.AcceptChanges();
