@@ -88,7 +88,7 @@ static class TSql
             }
             foreach (var t in toks)
                 if (t.Kind is K.Ident or K.Quoted) st.Spellings.TryAdd(Unquote(t.Text), Unquote(t.Text));
-            var stmt = first.Is("UPDATE") ? UpdateFrom(toks) : first.Is("DELETE") ? DeleteFrom(toks) : first.Is("SELECT") ? SelectInto(toks) : toks;
+            var stmt = WithinGroup(first.Is("UPDATE") ? UpdateFrom(toks) : first.Is("DELETE") ? DeleteFrom(toks) : first.Is("SELECT") ? SelectInto(toks) : toks);
             st.DefinesTable = first.Is("CREATE") && sig.Count > 1 && sig[1].Is("TABLE");
             if (st.DefinesTable) lock (Schema) foreach (var kv in st.Spellings) Schema[kv.Key] = kv.Value;
             st.Sql = Rewrite(stmt, ddl, name =>
@@ -237,6 +237,26 @@ static class TSql
         over.Add(new Tok(K.Space, ")"));
         result.RemoveRange(top[id], top[id + 2] - top[id] + 1);
         result.InsertRange(top[id], over);
+        return result;
+    }
+
+    // STRING_AGG(x, sep) WITHIN GROUP (ORDER BY o): PostgreSQL takes the order inside the call, string_agg(x, sep ORDER BY o).
+    static List<Tok> WithinGroup(List<Tok> toks)
+    {
+        var result = new List<Tok>(toks);
+        for (int i = result.FindIndex(t => t.Is("WITHIN")); i > 0; i = result.FindIndex(i + 1, t => t.Is("WITHIN")))
+        {
+            int open = Next(result, Next(result, i)), close = open, depth = 0, call = i - 1;
+            if (!result[Next(result, i)].Is("GROUP") || result[open].Text != "(") continue;
+            for (; close < result.Count; close++)
+                if (result[close].Text == "(") depth++;
+                else if (result[close].Text == ")" && --depth == 0) break;
+            while (!result[call].Sig) call--;
+            var order = result.GetRange(open + 1, close - open - 1);
+            result.RemoveRange(call + 1, close - call);
+            result.InsertRange(call, order.Prepend(new Tok(K.Space, " ")));
+            i = call;
+        }
         return result;
     }
 

@@ -32,7 +32,7 @@ namespace CsTests
                 "INSERT INTO actPayVisa (acmYear, acmNo, acvNo, acpPayYear, acpPayNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney, acvDesc, acvMoneyPer)"
                     + " VALUES (113, 10, 1, 113, 1, '10101', 113, '5101', 6000, 'County A', 0.6), (113, 10, 2, 113, 1, '10101', 113, '5102', 4000, '', 0.4),"
                     + " (113, 10, 1, 113, 2, 'A01', 113, '5101', 5000, '', 1)",
-                "INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName) VALUES (113, '1', 'General'), (113, '101', 'Admin'), (113, '10101', 'HQ##Office')",
+                "INSERT INTO codPlanCode (codCodeVer, plnPlanCode, plnPlanName) VALUES (113, '1', 'General'), (113, '101', 'Admin'), (113, '10101', 'Office')",
                 "INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES (113, '5101', 'Travel'), (113, '5102', 'Meals')",
                 "INSERT INTO actPayAttPaidFrom (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv, acpOption, acpWho, acpWho2, acpWho3, acpFullTxt)"
                     + " VALUES (113, 10, 1, 113, 1, 0, 1, '0', 'cheque', NULL, NULL, 'Paid by cheque'), (113, 10, 1, 113, 1, 0, 1, '6', '1', '10000', 'first', 'Paid by cheque'),"
@@ -141,10 +141,44 @@ namespace CsTests
         {
             var rows = BLRptGen03.GetPrintData(113, 10, 113, 1, 1, 1, 0, null).Tables[0].Rows.Cast<DataRow>().ToList();
             Assert.Equal("1,2", Col(rows[0].Table, "DataNo"));
-            Assert.Equal("Office", rows[0]["計畫名稱"]);
+            Assert.Equal("Admin\rOffice", rows[0]["計畫名稱"]);
             Assert.Equal("10000", decimal.Parse(rows[1]["CTotalMoney"].ToString()).ToString("0"));
             Assert.Equal("113 年 3 月 5 日|113 年度 3 月份|Meals", rows[1]["acpPayDate"] + "|" + rows[1]["DataYearMonth"] + "|" + rows[1]["用途別名稱"]);
             Assert.Equal(0, BLRptGen03.GetPrintData(113, 10, 113, 2, 2, 1, 0, null).Tables[0].Rows.Count);
+        }
+
+        [Fact]
+        public void VoucherRowIsOnePaymentWhateverItsPlans()
+        {
+            Db.Exec("INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpPayNoPrv, acpMoney, acpType, acpMarkDate, acpPrePayName)"
+                    + " VALUES (113, 10, 113, 3, 1, 3, 9800, '1', '2024-05-02', 'Wu')",
+                "INSERT INTO actPayVisa (acmYear, acmNo, acvNo, acpPayYear, acpPayNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney)"
+                    + " VALUES (113, 10, 1, 113, 3, '10101', 113, '5101', 6300), (113, 10, 2, 113, 3, '10102', 113, '5101', 3500)");
+            var r = BLRptGen01.GetPrintData(113, 10, 113, 3, 3, 1, 0, null).Tables[0].Rows.Cast<DataRow>().Single();
+            Assert.Equal("詳支出科目分攤表|0089$|(暫付)|3", r["計畫科目"] + "|" + Digits(r) + "|" + r["類型"] + "|" + r["GroupNo"]);
+            Assert.Equal(9800m, decimal.Parse(BLRptGen06.GetPrintData(113, 10, 113, 3, 3, 1, 0).Tables[0].Rows.Cast<DataRow>().Single()["CMoney"].ToString()));
+        }
+
+        [Fact]
+        public void SubCaseStatementKeepsItsOwnPartAndTotal()
+        {
+            Db.Exec("INSERT INTO actMain2 (acmYear, acmNo, acmNo1, acmNo2, acmProdCaseNum, acmProdCaseName, acmProdCaseMoney) VALUES (113, 10, 2, 1, 'K-2', 'Dam', 120000)",
+                "INSERT INTO actVisa2 (acmYear, acmNo, acmNo1, acmNo2, acvNo, acvNo1, acvNo2, acvMoney) VALUES (113, 10, 2, 1, 1, 1, 1, 120000)",
+                "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acmNo2, acpPayNoPrv, acpMoney, acpMarkDate) VALUES (113, 10, 113, 3, 2, 1, 3, 4100, '2024-06-03')");
+            var r = BLRptGen02.GetPrintData("W-10", 113, 10, 2, 1, 113, 3, 0, 0).Tables[0].Rows.Cast<DataRow>().Single();
+            Assert.Equal("K-2|Dam|120000|4100|4100", string.Join("|", r["案號"], r["案名"], decimal.Parse(r["acmMoney"].ToString()).ToString("0"),
+                decimal.Parse(r["PayThisTime"].ToString()).ToString("0"), decimal.Parse(r["TotalPay"].ToString()).ToString("0")));
+        }
+
+        [Fact]
+        public void LinesFiledUnderTheCaseThroughAcmNoPrvBelongToIt()
+        {
+            Db.Exec("INSERT INTO actPayVisa (acmYear, acmNo, acmNoPrv, acvNo, acpPayYear, acpPayNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney)"
+                    + " VALUES (113, 11, 10, 1, 113, 1, '10101', 113, '5101', 2500)",
+                "INSERT INTO actVisa2 (acmYear, acmNo, acmNoPrv, acmNo1, acmNo2, acvNo, acvNo1, acvNo2, acvMoney) VALUES (113, 11, 10, 1, 0, 1, 1, 1, 2500)");
+            var dt = BLRptGen11.GetPrintData(113, 10, 113, 1, 1, 1, 0, null).Tables[0];
+            Assert.Equal("Travel,Meals|12500", Col(dt, "用途別名稱") + "|" + decimal.Parse(dt.Rows[0]["CTotalMoney"].ToString()).ToString("0"));
+            Assert.Equal("K-1,K-1", Col(C.MainStage.SelectMainVisa2Data(113, 10, 1), "acmProdCaseNum"));
         }
 
         [Fact]

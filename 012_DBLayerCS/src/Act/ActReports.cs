@@ -9,31 +9,34 @@ namespace DB.Act.DAT.SQL
 {
     internal static class ActQuery
     {
-        /// <summary>One row per payment line: the payment (P), its case (M), its visa line (V), subject names and unit.
+        /// <summary>One row per payment line: the payment (P), its case (M), its visa line (V, filed under the payment's case through
+        /// ISNULL(acmNoPrv, acmNo)), subject names, unit, and the plan's level names joined by "##", level 1 first.
         /// Type: the payment's kind, '1' provisional (暫付), '2' payment, '3' settlement of a provisional payment (沖暫付).</summary>
         internal const string Lines = "SELECT ISNULL(P.acpType, '2') AS Type, P.acmYear, P.acmNo, P.acmNo AS acmNoTop, P.acmNo1, P.acpPayYear, P.acpPayNo,"
             + " P.acpPayNoPrv, P.acpMarkDate, MONTH(P.acpMarkDate) AS acpPayMonth, DAY(P.acpMarkDate) AS acpPayDay, M.acmWordNum AS BarCode,"
             + " P.acpMemo, P.acpSubMemo, P.acpEtcPayment, P.acpEtcPayWordNum, P.acpProdVisaKind, P.acpPrePayName, M.acmSubMemo, M.acmWorkUserNo,"
-            + " M.acmAgentName AS AgentName, D.dptName, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, O.oulOutlayName, C.plnPlanName AS 業務計畫名稱,"
+            + " M.acmAgentName AS AgentName, D.dptName, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, O.oulOutlayName,"
+            + " (SELECT STRING_AGG(C.plnPlanName, '##') WITHIN GROUP (ORDER BY LEN(C.plnPlanCode)) FROM codPlanCode C WHERE C.codCodeVer = V.acvOutlayYear"
+            + " AND C.plnPlanCode <> '' AND V.acvPlanCode LIKE C.plnPlanCode + '%') AS 業務計畫名稱,"
             + " V.acvMemo, V.acvDesc, V.acvMoneyPer, V.acvMoney, V.acvPlanCode AS GroupField"
             + " FROM actPay P JOIN actMain M ON M.acmYear = P.acmYear AND M.acmNo = P.acmNo"
-            + " JOIN actPayVisa V ON V.acmYear = P.acmYear AND V.acmNo = P.acmNo AND V.acpPayYear = P.acpPayYear AND V.acpPayNo = P.acpPayNo"
+            + " JOIN actPayVisa V ON V.acmYear = P.acmYear AND ISNULL(V.acmNoPrv, V.acmNo) = P.acmNo AND V.acpPayYear = P.acpPayYear AND V.acpPayNo = P.acpPayNo"
             + " LEFT JOIN codOutlayCode O ON O.codCodeVer = V.acvOutlayYear AND O.oulOutlayCode = V.acvOutlayCode"
-            + " LEFT JOIN codPlanCode C ON C.codCodeVer = V.acvOutlayYear AND C.plnPlanCode = V.acvPlanCode"
             + " LEFT JOIN codDepartName D ON D.dptCode = M.acmWorkUnitNo";
 
-        /// <summary>The columns of a payment as one voucher row (grouped by payment).</summary>
+        /// <summary>The columns of a payment as one voucher row (grouped by payment); its GroupField is the payment number.</summary>
         internal const string Voucher = "A.acmYear, A.acmNoTop, A.acpPayYear, A.acpPayNo, A.acpEtcPayWordNum, A.BarCode, A.acpSubMemo, A.acpMemo, A.acpEtcPayment,"
-            + " A.acpProdVisaKind, A.GroupField, A.AgentName";
+            + " A.acpProdVisaKind, A.AgentName";
 
         internal static DataTable Select(string pBase, string pSELECT, string pWHERE, string pORDER, string pGROUP, string pType, params (string Col, object Val)[] pKeys)
         {
             var pc = new DBBaseTool.ParameterCollection();
             string sql = "SELECT " + (pSELECT ?? "A.*") + " FROM (" + pBase + ") A WHERE 1=1";
-            foreach (var k in pKeys.Where(k => k.Val != null))
+            for (int i = 0; i < pKeys.Length; i++)
             {
-                sql += " AND " + k.Col.Replace("@", "@" + k.Col.Split('.', ' ')[1]);
-                pc.Add(new SqlParameter("@" + k.Col.Split('.', ' ')[1], k.Val));
+                if (pKeys[i].Val == null) continue;
+                sql += " AND " + pKeys[i].Col.Replace("@", "@Key" + i);
+                pc.Add(new SqlParameter("@Key" + i, pKeys[i].Val));
             }
             if (pType != null)
             {
@@ -60,7 +63,7 @@ namespace DB.Act.DAT.SQL
 
     public static class RptGen
     {
-        const string Counts = "COUNT(DISTINCT A.acvPlanCode) AS 計畫個數, COUNT(DISTINCT A.acvOutlayCode) AS 用途別個數, SUM(A.acvMoney) AS acvMoney";
+        const string Counts = "A.acpPayNo AS GroupField, COUNT(DISTINCT A.acvPlanCode) AS 計畫個數, COUNT(DISTINCT A.acvOutlayCode) AS 用途別個數, SUM(A.acvMoney) AS acvMoney";
 
         /// <summary>Voucher rows: one per payment and Type, with the plan code its lines share ("" when they differ).</summary>
         public static DataTable SelectGen01_4Data(string pSELECT, string pWHERE, string pORDER, int? pacmYear, int? pacmNo, int? pacpPayYear, int? pacpPayNo, int? pacpPayNoPrv, string pType, string pTableName = null)
@@ -108,11 +111,11 @@ namespace DB.Act.DAT.SQL
     public static class MainStage
     {
         /// <summary>The visa lines of a case (Type '1'), its sub-cases (actVisa1, Type '2') and their parts (actVisa2, Type '3', with the
-        /// contract of actMain2).</summary>
-        const string Visas = "SELECT '3' AS Type, V.acmYear, V.acmNo, V.acmNo AS acmNoTop, V.acmNo1, V.acmNo2, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode,"
-            + " V.acvMoney, M.acmProdCaseNum, M.acmProdCaseName, M.acmProdCaseMoney FROM actVisa2 V"
-            + " LEFT JOIN actMain2 M ON M.acmYear = V.acmYear AND M.acmNo = V.acmNo AND M.acmNo1 = V.acmNo1 AND M.acmNo2 = V.acmNo2"
-            + " UNION ALL SELECT '2', V.acmYear, V.acmNo, V.acmNo, V.acmNo1, 0, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, V.acvMoney, NULL, NULL, NULL FROM actVisa1 V"
+        /// contract of actMain2); acmNoTop is the case a line is filed under, ISNULL(acmNoPrv, acmNo).</summary>
+        const string Visas = "SELECT '3' AS Type, V.acmYear, V.acmNo, ISNULL(V.acmNoPrv, V.acmNo) AS acmNoTop, V.acmNo1, V.acmNo2, V.acvNo, V.acvPlanCode, V.acvOutlayYear,"
+            + " V.acvOutlayCode, V.acvMoney, M.acmProdCaseNum, M.acmProdCaseName, M.acmProdCaseMoney FROM actVisa2 V"
+            + " LEFT JOIN actMain2 M ON M.acmYear = V.acmYear AND M.acmNo = ISNULL(V.acmNoPrv, V.acmNo) AND M.acmNo1 = V.acmNo1 AND M.acmNo2 = V.acmNo2"
+            + " UNION ALL SELECT '2', V.acmYear, V.acmNo, ISNULL(V.acmNoPrv, V.acmNo), V.acmNo1, 0, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, V.acvMoney, NULL, NULL, NULL FROM actVisa1 V"
             + " UNION ALL SELECT '1', V.acmYear, V.acmNo, V.acmNo, 0, 0, V.acvNo, V.acvPlanCode, V.acvOutlayYear, V.acvOutlayCode, V.acvMoney, NULL, NULL, NULL FROM actVisa V";
 
         public static DataTable SelectBaseData(string pSELECT, string pWHERE, string pORDER, int? pacmYear, int? pacmNoTop, int? pacmNo, int? pacmNo1, int? pacmNo2, string pTableName = null)
