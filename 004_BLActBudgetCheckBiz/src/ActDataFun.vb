@@ -246,7 +246,7 @@ Public Class ActDataFun
       "                   And P.acmYear=PV.acmYear And P.acmNo=IsNull(PV.acmNoPrv, PV.acmNo) " & vbNewLine & _
       "                   And P.acpPayYear=PV.acpPayYear And P.acpPayNo=PV.acpPayNo " & vbNewLine & _
       "           Left Join actMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo " & vbNewLine & _
-      "           Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo " & vbNewLine & _
+      "           Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo And M1.acmNo1=PV.acmNo1 " & vbNewLine & _
       "       Where PV.acmYear=@parAcmYear And PV.acmNo=@parAcmNo " & vbNewLine & _
       "           And PV.acpPayYear=@parAcpPayYear And PV.acpPayNo=@parAcpPayNo " & vbNewLine & _
       "           And (Not PV.acvPlanCode Like 'A%') " & vbNewLine
@@ -393,17 +393,20 @@ Public Class ActDataFun
          .Append(" Union All " & " " & vbNewLine)
 
          ' The sub-payment branch matches the pay year on acpPayYear1 when it is set, and falls
-         ' back to acpPayYear.
+         ' back to acpPayYear. A code left blank on a sub line is taken from its payment line.
          .Append( _
          "   Select Distinct " & vbNewLine & _
-         "          PV1.acmYear, acvPlanCode, acvOutlayYear, acvOutlayCode " & vbNewLine & _
-         "         , acvBgtSourceCode, acvAccKind, acvBizCode " & vbNewLine & _
-         "         , acvBgtDepCode, acvBgtDepCode As acmBgtDepCode " & vbNewLine & _
-         "         , acvMoney  " & vbNewLine & _
+         "          PV1.acmYear, IsNull(PV1.acvPlanCode, PV.acvPlanCode), IsNull(PV1.acvOutlayYear, PV.acvOutlayYear), IsNull(PV1.acvOutlayCode, PV.acvOutlayCode) " & vbNewLine & _
+         "         , IsNull(PV1.acvBgtSourceCode, PV.acvBgtSourceCode), IsNull(PV1.acvAccKind, PV.acvAccKind), IsNull(PV1.acvBizCode, PV.acvBizCode) " & vbNewLine & _
+         "         , IsNull(PV1.acvBgtDepCode, PV.acvBgtDepCode), IsNull(PV1.acvBgtDepCode, PV.acvBgtDepCode) As acmBgtDepCode " & vbNewLine & _
+         "         , PV1.acvMoney  " & vbNewLine & _
          "         , PV1.acmNo, PV1.acmNo1, PV1.acmNoPrv  " & vbNewLine & _
          "         From actPayVisa1 PV1  " & vbNewLine & _
          "             Join actPay1 P1 On P1.acmYear=PV1.acmYear And P1.acmNo=IsNull(PV1.acmNoPrv, PV1.acmNo) " & vbNewLine & _
          "                 And P1.acpPayYear=PV1.acpPayYear And P1.acpPayNo=PV1.acpPayNo And P1.acpPayNoPrv=PV1.acpPayNoPrv " & vbNewLine & _
+         "             Left Join actPayVisa PV On PV1.acmYear=PV.acmYear And PV1.acmNo=PV.acmNo And PV1.acvNo=PV.acvNo " & vbNewLine & _
+         "                 And PV1.acmNo1=PV.acmNo1 And PV1.acvNo1=PV.acvNo1 And PV1.acmNo2=PV.acmNo2 And PV1.acvNo2=PV.acvNo2 " & vbNewLine & _
+         "                 And PV1.acpPayYear=PV.acpPayYear And PV1.acpPayNo=PV.acpPayNo And PV1.acvSubNo=PV.acvSubNo " & vbNewLine & _
          "         Where PV1.acmYear=@parAcmYear And PV1.acmNo=@parAcmNo " & vbNewLine & _
          "             And IsNull(P1.acpPayYear1, P1.acpPayYear)=@parAcpPayYear And PV1.acpPayNoPrv=@parAcpPayNoPrv " & vbNewLine)
          If parAdjMoneyFlag Then
@@ -416,6 +419,7 @@ Public Class ActDataFun
          .Append( _
          "             Left Join actMain M On M.acmYear=DS.acmYear And M.acmNo=IsNull(DS.acmNoPrv, DS.acmNo) " & vbNewLine & _
          "             Left Join actMain1 M1 On M1.acmYear=DS.acmYear And M1.acmNo=IsNull(DS.acmNoPrv, DS.acmNo) And M1.acmNo1=DS.acmNo1" & vbNewLine & _
+         "       Where (Not DS.acvPlanCode Like 'A%') " & vbNewLine & _
          "       Group By " & vbNewLine & _
          "         DS.acmYear, DS.acvPlanCode, DS.acvOutlayYear, DS.acvOutlayCode " & vbNewLine & _
          "       , DS.acvBgtSourceCode, DS.acvAccKind, DS.acvBizCode " & vbNewLine & _

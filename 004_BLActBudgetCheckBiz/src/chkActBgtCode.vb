@@ -76,6 +76,9 @@ Public Class chkActBgtCode
             ' always matches. When no rule fits, C stays all NULL and the line keeps its own
             ' codes.
             .AppendLine("            Left Join chkActBgtCode C On 1=1")
+            ' Only rules of stage 'M' (or of no stage) join. A line that no rule of its stage fits keeps
+            ' its own codes.
+            .AppendLine("            And (C.chkActStage Is Null Or C.chkActStage = 'M') ")
             ' A rule with no code version applies to every year. Otherwise the version has to
             ' equal the voucher year.
             .AppendLine("            And        V.acmYear=IsNull(C.codCodeVer, V.acmYear)  ")
@@ -100,10 +103,6 @@ Public Class chkActBgtCode
             .AppendLine("            AND ISNULL(V.acvAccKind, '')=ISNULL(ISNULL(NULLIF(C.chkAccKind, ''), V.acvAccKind), '')")
             .AppendLine("            AND ISNULL(V.acvBgtDepCode, '')=ISNULL(ISNULL(NULLIF(C.chkBgtDepCode, ''), V.acvBgtDepCode), '')")
             .AppendLine("       Where V.acmYear=@parAcmYear And V.acmNo=@parAcmNo")
-            ' The IS NULL branch keeps lines that matched no rule. The stage test sits in the
-            ' WHERE clause after the left join, so a line whose only matching rules belong to
-            ' another stage returns no row at all.
-            .AppendLine("           And (C.chkActStage Is Null Or C.chkActStage = 'M') ")
 
             ' With the adjusted-amount flag set, this level always returns an empty table that
             ' still carries the full column set.
@@ -177,6 +176,9 @@ Public Class chkActBgtCode
             ' then come from the sub line alone.
             .AppendLine("     LEFT JOIN actVisa V ON V.acmYear=V1.acmYear AND V.acmNo=V1.acmNo AND V.acvNo=V1.acvNo ")
             .AppendLine("       Left Join chkActBgtCode C On 1=1")
+            ' Only rules of stage 'M1' (or of no stage) join. A line that no rule of its stage fits keeps
+            ' its own codes.
+            .AppendLine("            And (C.chkActStage Is Null Or C.chkActStage = 'M1') ")
             .AppendLine("            And                                    V.acmYear               =       IsNull(C.codCodeVer, V.acmYear)  ")
 
             ' Each rule field is compared with the resolved value, taking the sub line first and
@@ -194,9 +196,6 @@ Public Class chkActBgtCode
 
 
             .AppendLine("     Where 1=1 ")
-            ' Only rules for stage 'M1' apply here. The IS NULL branch keeps sub lines that
-            ' matched no rule.
-            .AppendLine("           And (C.chkActStage Is Null Or C.chkActStage = 'M1') ")
 
         End With
 
@@ -311,7 +310,6 @@ Public Class chkActBgtCode
         Dim sb As New StringBuilder
         With sb
             .AppendLine(" Select Distinct ")
-            .AppendLine("        PV.acmYear,")
             .AppendLine("         ISNULL(C.codCodeVer,      PV.acmYear)             AS acmYear")
             .AppendLine("       , ISNULL(C.chkAccKind,      PV.acvAccKind)          AS acvAccKind")
             .AppendLine("       , ISNULL(C.chkBgtSourCode,  PV.acvBgtSourceCode)    AS acvBgtSourceCode")
@@ -334,6 +332,9 @@ Public Class chkActBgtCode
             .AppendLine("           Left Join actMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo ")
             .AppendLine("           Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo ")
             .AppendLine("       Left Join chkActBgtCode C On 1=1")
+            ' Only rules of stage 'P' (or of no stage) join. A line that no rule of its stage fits keeps
+            ' its own codes.
+            .AppendLine("            And (C.chkActStage Is Null Or C.chkActStage = 'P') ")
             .AppendLine("            And        PV.acmYear              =       IsNull(C.codCodeVer, PV.acmYear)  ")
 
             .AppendLine("            AND ISNULL(PV.acvOutlayYear, 0)    =       IsNull(IsNull(NULLIF(C.chkOulYear, 0),      PV.acvOutlayYear), 0)")
@@ -352,9 +353,6 @@ Public Class chkActBgtCode
                 ' NULL counts as 0.
                 .AppendLine("            And IsNull(PV.acvAdjustMoney,0) > 0 ")
             End If
-            ' Only rules for stage 'P' apply here. The IS NULL branch keeps lines that matched no
-            ' rule.
-            .AppendLine("           And (C.chkActStage Is Null Or C.chkActStage = 'P') ")
         End With
 
         Dim paramCol As New ParameterCollection
@@ -428,6 +426,9 @@ Public Class chkActBgtCode
             .AppendLine("           Left Join actMain M On M.acmYear=P1.acmYear And M.acmNo=P1.acmNo ")
             .AppendLine("           Left Join actMain1 M1 On M1.acmYear=P1.acmYear And M1.acmNo=P1.acmNo And M1.acmNo1=PV1.acmNo1")
             .AppendLine("       Left Join chkActBgtCode C On 1=1")
+            ' Only rules of stage 'P1' (or of no stage) join. A line that no rule of its stage fits keeps
+            ' its own codes.
+            .AppendLine("            And (C.chkActStage Is Null Or C.chkActStage = 'P1') ")
             ' With no code version on the rule, this test compares the line's year to itself and
             ' always passes.
             .AppendLine("            And ISNULL(IsNull(PV1.acmYear,	            PV.acmYear), 0)             =       IsNull(C.codCodeVer, PV1.acmYear)  ")
@@ -446,9 +447,6 @@ Public Class chkActBgtCode
             ' differs.
             .AppendLine("       Where PV1.acmYear=@parAcmYear And IsNull(PV1.acmNoPrv, PV1.acmNo)=@parAcmNo ")
             .AppendLine("           And PV1.acpPayYear=@parAcpPayYear And PV1.acpPayNo=@parAcpPayNo And PV1.acpPayNo1=@parAcpPayNo1 ")
-            ' Only rules for stage 'P1' apply here. The IS NULL branch keeps sub lines that
-            ' matched no rule.
-            .AppendLine("           And (C.chkActStage Is Null Or C.chkActStage = 'P1') ")
         End With
 
         Dim paramCol As New ParameterCollection

@@ -34,9 +34,9 @@ Public Class ActBudgetCheckTests
         Assert.Equal("P1/O2/U1 P1/O3/U1", Codes(ActDataFun.GetActVisa1DT(113, 1, 1)))
         Assert.Equal("P1/O2/U1", Codes(ActDataFun.GetActVisa1DT(113, 1, 1, True)))
         Assert.Equal("P1/O2/U1", Codes(ActDataFun.GetActVisa2DT(113, 1, 1, 1)))
-        Assert.Equal("P1/O11/U1", Codes(ActDataFun.GetActPayVisaDT(113, 1, 113, 1)))
+        Assert.Equal("P1/O11/W0", Codes(ActDataFun.GetActPayVisaDT(113, 1, 113, 1)))
         Assert.Equal("P1/O4/W0", Codes(ActDataFun.GetActPayVisa1DT(113, 1, 113, 1, 1)))
-        Assert.Equal("/O4/ P1/O11/D", Codes(ActDataFun.GetActPayVisaMixDT(113, 1, 113, 1)))
+        Assert.Equal("P1/O11/D P1/O4/D", Codes(ActDataFun.GetActPayVisaMixDT(113, 1, 113, 1)))
     End Sub
 
     <Fact>
@@ -49,6 +49,30 @@ Public Class ActBudgetCheckTests
         Assert.Equal("P1/O1/RP", Codes(chkActBgtCode.GetActPayVisaDT(113, 1, 113, 1)))
         Assert.Equal("P1/O4/W0", Codes(chkActBgtCode.GetActPayVisa1DT(113, 1, 113, 1, 1)))
         Assert.Equal("P1/O1/RM P1/O1/RP P1/O4/D", Codes(chkActBgtCode.GetActPayVisaMixDT(113, 1, 113, 1)))
+    End Sub
+
+    <Fact>
+    Public Sub PaymentSets_KeepTheirSubCaseLeaveAPlansOutAndMatchRulesOfTheirOwnStage()
+        Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmBgtUnitNo, acmWorkUnitNo) VALUES (113, 1, 2, 'U2', 'W2')",
+                "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode) VALUES (113, 1, 3, 'P3', 113, 'O31', 'B', 'D')",
+                "INSERT INTO actVisa1 (acmYear, acmNo, acmNo1, acvNo, acvNo1) VALUES (113, 1, 1, 3, 1)",
+                "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNoPrv) VALUES (113, 1, 113, 2, 2)",
+                "INSERT INTO actPayVisa (acmYear, acmNo, acmNo1, acvNo, acpPayYear, acpPayNo, acpPayNoPrv, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode) " &
+                "VALUES (113, 1, 1, 1, 113, 2, 2, 'P5', 113, 'O51', 'B', 'D'), (113, 1, 0, 2, 113, 1, 1, 'A200', 113, 'O11', 'B', 'D')",
+                "INSERT INTO actPay1 (acmYear, acmNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv) VALUES (113, 1, 113, 2, 1, 2)",
+                "INSERT INTO actPayVisa1 (acmYear, acmNo, acmNo1, acvNo, acpPayYear, acpPayNo, acpPayNo1, acpPayNoPrv) VALUES (113, 1, 1, 1, 113, 2, 1, 2)",
+                "INSERT INTO chkActBgtCode (codCodeVer, chsNo, chkNo, chkActStage, chkPlanCode, chkBgtUnitNo) VALUES (113, 4, 1, 'P', 'P3', 'RQ'), (113, 5, 1, 'M', 'P5', 'RQ')")
+        ' A sub-case's payment line: the unit of that sub-case alone.
+        Assert.Equal("P5/O51/U1", Codes(ActDataFun.GetActPayVisaDT(113, 1, 113, 2)))
+        ' No A plan; the sub line's blank codes come from its payment line.
+        Assert.Equal("P1/O11/D P1/O4/D", Codes(ActDataFun.GetActPayVisaMixDT(113, 1, 113, 1)))
+        ' Lines that only rules of other stages fit keep their own codes.
+        Assert.Equal("A9/X9/W0 P1/O1/RM P3/O31/W0", Codes(chkActBgtCode.GetActVisaDT(113, 1)))
+        Assert.Equal("P1/O2/U1 P1/O3/U1 P3/O31/U1", Codes(chkActBgtCode.GetActVisa1DT(113, 1, 1)))
+        Dim pay = chkActBgtCode.GetActPayVisaDT(113, 1, 113, 2)
+        Assert.Equal("P5/O51/W0", Codes(pay))
+        Assert.False(pay.Columns.Contains("acmYear1"))
+        Assert.Equal("P5/O51/U1", Codes(chkActBgtCode.GetActPayVisa1DT(113, 1, 113, 2, 1)))
     End Sub
 
     <Fact>
