@@ -162,6 +162,8 @@ namespace BL.Emp.BIZ
             if (rptTable != null && rptTable.Rows.Count > 0)
             {
                 Table = rptTable.Clone(); //複製資料結構
+                // The total is written back as formatted text, so its column holds text.
+                Table.Columns["總金額"].DataType = typeof(string);
 
                 foreach (DataRow Row in rptTable.Rows)
                 {

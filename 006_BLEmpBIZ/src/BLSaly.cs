@@ -400,10 +400,11 @@ namespace BL.Emp.BIZ
             string whereSQL = "";
 
             // Takes the first three digits of the highest BankNo among the settings in use. This
-            // is the paying bank that fees and the same-bank filter are compared against.
+            // is the paying bank that fees and the same-bank filter are compared against. With no
+            // setting in use, MAX gives one row of NULL: that is no layout either.
             DataTable dtB = CRUD.basBankDFTop.SelectAnyData("SUBSTRING(MAX(BankNo), 1, 3)", "AND ISNULL(UseFlag, '0')='1'", null);
 
-            if (dtB != null && dtB.Rows.Count > 0)
+            if (dtB != null && dtB.Rows.Count > 0 && !string.IsNullOrEmpty(dtB.Rows[0][0].ToString()))
             {
                 bankNo = dtB.Rows[0][0].ToString();
             }

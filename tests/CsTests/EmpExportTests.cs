@@ -88,6 +88,15 @@ namespace CsTests
         }
 
         [Fact]
+        public void TransferFile_NoLayoutInUse_StopsAndStampsNothing()
+        {
+            Db.Exec("UPDATE basBankDFTop SET UseFlag = '0'");
+            bool doubleBytes;
+            Assert.Equal("請聯絡系統管理員設定電子匯款帳戶！", Assert.Throws<Exception>(() => BLSaly.ExportData(Batch("010", ""), out doubleBytes)).Message);
+            Assert.Equal("", Val("SELECT MAX(empRemitNO) FROM salyMainData"));
+        }
+
+        [Fact]
         public void RemittanceSheet_RowsAndTotalInTheResponse()
         {
             BLSaly.PrintData(Batch("010", ""));

@@ -67,12 +67,13 @@ namespace CsTests
             Add(dt, ("traNo", "T2"), ("traGroupNo", "G1"), ("empCode", "E2"), ("traDate", new DateTime(2024, 3, 1)), ("traKind", "1"), ("traName", "Excel"), ("traMoney", 500m));
             BLEmpTraing.InsertData(ds);
             Assert.Equal("T1,N1,王一;T2,N2,李二", Rows(Crud.basEmpTraing.SelectDataWithSearch(new Dictionary<string, string> { { "traName", "xc" } }), "traNo", "empNum", "empName"));
+            Assert.Equal("T2", Rows(Crud.basEmpTraing.SelectDataWithSearch(new Dictionary<string, string> { { "empName", "李" } }), "traNo"));
 
             dt.Rows.RemoveAt(1);
             dt.Rows[0]["traName"] = "Word";
             BLEmpTraing.UpdateData(ds);
             Assert.Equal("T1,Word", Rows(Crud.basEmpTraing.SelectData(), "traNo", "traName"));
-            Assert.Equal("N1,12345", Rows(BLEmpTraing.RptTrainging(new Dictionary<string, string> { { "empNum", "N1" } }), "empNum", "總金額"));
+            Assert.Equal("N1,12,345", Rows(BLEmpTraing.RptTrainging(new Dictionary<string, string> { { "empNum", "N1" } }), "empNum", "總金額"));
 
             BLEmpTraing.DeleteData("T1");
             Assert.Empty(Crud.basEmpTraing.SelectData().Rows);
@@ -108,8 +109,8 @@ namespace CsTests
         {
             Db.Exec("INSERT INTO codDepMgr (dptCode, payCode) VALUES ('D1', 'P1'), ('D2', 'P4')");
             Assert.True(Crud.codDepMgr.IsDepMgr("P1"));
-            Assert.Equal("E1,N1 王一;E2,N2 李二;E3,N3 陳三;E4,N4 林四【主管】", Rows(Crud.basEmployee.SelectDDLatmAgentEmpData("E1", "D1"), "value", "text"));
-            Assert.Equal("E1;E2;E3", Rows(Crud.basEmployee.SelectDDLatmAgentEmpData("E2", "D1"), "value"));
+            Assert.Equal("E1,N1 王一;E2,N2 李二;E4,N4 林四【主管】", Rows(Crud.basEmployee.SelectDDLatmAgentEmpData("E1", "D1"), "value", "text"));
+            Assert.Equal("E1;E2;E3", Rows(Crud.basEmployee.SelectDDLatmAgentEmpData("E2", "D1", true), "value"));
         }
 
         [Fact]
@@ -160,7 +161,11 @@ namespace CsTests
             Add(dt, ("dptCode", "D2"), ("payCode", "P4"));
             Assert.Equal(1, Crud.codDepMgr.InsertData(dt));
             Assert.Equal("D2,P4,E4,林四", Rows(Crud.codDepMgr.SelectExtData("D2"), "dptCode", "payCode", "empCode", "empName"));
-            Assert.Equal(1, Crud.codDepMgr.DeleteData("D2", "P4"));
+            dt.AcceptChanges();
+            dt.Rows[0]["payCode"] = "P1";
+            Assert.Equal(1, Crud.codDepMgr.UpdateData(dt));
+            Assert.Equal("D2,P1,E1,王一", Rows(Crud.codDepMgr.SelectExtData("D2"), "dptCode", "payCode", "empCode", "empName"));
+            Assert.Equal(1, Crud.codDepMgr.DeleteData("D2", "P1"));
             Assert.Empty(Crud.codDepMgr.SelectData().Rows);
         }
 

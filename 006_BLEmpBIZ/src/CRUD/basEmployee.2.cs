@@ -24,7 +24,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectDDLatmAgentEmpData(string pEmpCode, string pempDepCode, bool pIsContainLeave)
         {
-            DataTable dtEmp = SelectDDLData(pempDepCode, true);
+            DataTable dtEmp = SelectDDLData(pempDepCode, pIsContainLeave);
 
             DataTable dtPayName = CRUD.basPayName.SelectDataByEmpCode(pEmpCode);
             if (dtPayName != null && dtPayName.Rows.Count > 0)

@@ -75,13 +75,16 @@ namespace DB.Emp.DAT.SQL
             return DBSQLTool.GetDBExec("INSERT INTO " + pTable + " (" + string.Join(", ", cols) + ") VALUES (@" + string.Join(", @", cols) + ")", pc, pCn, pTr);
         }
 
-        /// <summary>UPDATE pTable SET pSet (the row's columns when null) WHERE each of pMatch equals the row's value.</summary>
+        /// <summary>UPDATE pTable SET pSet (the row's columns when null) WHERE each of pMatch equals the row's value. A table whose
+        /// columns are all pMatch columns sets them from the row and finds the row by its original values.</summary>
         internal static int Update(string pTable, DataRow pDr, string[] pMatch, string[] pSet = null, SqlConnection pCn = null, SqlTransaction pTr = null)
         {
             var pc = new DBBaseTool.ParameterCollection();
             var set = (pSet ?? Cols(pTable, pDr).Where(c => !pMatch.Contains(c, StringComparer.OrdinalIgnoreCase)).ToArray());
+            var version = set.Length == 0 && pDr.HasVersion(DataRowVersion.Original) ? DataRowVersion.Original : DataRowVersion.Current;
+            if (set.Length == 0) set = pMatch;
             foreach (var c in set) pc.Add(Param(pTable, c, pDr[c]));
-            foreach (var c in pMatch) pc.Add(Param(pTable, c, pDr[c], "k_" + c));
+            foreach (var c in pMatch) pc.Add(Param(pTable, c, pDr[c, version], "k_" + c));
             return DBSQLTool.GetDBExec("UPDATE " + pTable + " SET " + string.Join(", ", set.Select(c => c + " = @" + c))
                 + " WHERE " + string.Join(" AND ", pMatch.Select(c => c + " = @k_" + c)), pc, pCn, pTr);
         }

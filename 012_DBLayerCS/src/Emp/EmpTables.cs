@@ -202,7 +202,8 @@ namespace DB.Emp.DAT.SQL
     {
         protected override string[] Keys => new[] { "traNo", "empCode", "traGroupNo" };
         protected override string[] Pk => new[] { "traNo" };
-        protected override string From => "(SELECT T.*, E.empNum, E.empName FROM basEmpTraing T LEFT JOIN basEmployee E ON E.empCode = T.empCode) A";
+        protected override string From => "(SELECT T.*, E.empNum, E.empName FROM basEmpTraing T LEFT JOIN basEmployee E ON E.empCode = T.empCode) A"
+            + " LEFT JOIN basEmployee E ON E.empCode = A.empCode";
 
         /// <summary>The training report: each record with the employee and its cost as 總金額 (the callers filter on A. and E.).</summary>
         public static DataTable SelectRptTrainingData(string pSELECT, string pWHERE, string pORDER) =>
