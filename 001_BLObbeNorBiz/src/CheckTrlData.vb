@@ -484,7 +484,7 @@ Public Class CheckTrlData
         ' The reset and the set run as one batch in this order, so stale '1' flags are cleared and
         ' only records that still match a stage row end up '1'.
         Try
-            DBSQLTool.GetDBExec(Sbr)
+            DBSQLTool.GetDBExec(Sbr, Nothing, parSqlCn, parSqlTrans)
         Catch ex As Exception
             WebMsgBox.Show(ex.Message)
         End Try
@@ -560,7 +560,7 @@ Public Class CheckTrlData
 
 
         Try
-            DBSQLTool.GetDBExec(Sbr)
+            DBSQLTool.GetDBExec(Sbr, Nothing, parSqlCn, parSqlTrans)
         Catch ex As Exception
             WebMsgBox.Show(ex.Message)
         End Try

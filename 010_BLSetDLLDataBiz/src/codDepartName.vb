@@ -97,7 +97,7 @@ Public Class codDepartName
     Public Shared Sub LoadDDLDepName(ByRef parDDL As System.Web.UI.WebControls.DropDownList, _
                                     ByVal parEmptyTxtFlag As Boolean)
 
-        ' The empty mode flag is non-admin, so the lookup is filtered by an empty department code.
+        ' The empty mode flag is non-admin, so the lookup takes the empty department code: every department.
         LoadDDLDepName(parDDL, "", "", parEmptyTxtFlag, False)
 
     End Sub

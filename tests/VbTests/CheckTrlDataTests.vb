@@ -90,6 +90,23 @@ Public Class CheckTrlDataTests
         Assert.Equal("1", Db.Value("SELECT acpReadyFlag FROM actPay"))
     End Sub
 
+    <Fact>
+    Public Sub ReadyFlags_SetOnRowsOfTheCallersTransaction()
+        Db.Exec("INSERT INTO actMainStage (stgNo, acmKidNum) VALUES (1, '')", "INSERT INTO actPayStage (stgNo, acmKidNum) VALUES (1, '')")
+        Using cn As New SqlConnection(Db.ConnStr)
+            cn.Open()
+            Dim tr = cn.BeginTransaction()
+            Using cm As New SqlCommand("INSERT INTO actMain (acmYear, acmNo, acmReadyFlag) VALUES (112, 2, '0'); " &
+                                       "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpReadyFlag) VALUES (112, 2, 112, 1, 0, '0')", cn, tr)
+                cm.ExecuteNonQuery()
+            End Using
+            CheckTrlData.UpdateActReadyFlag("actMainStage", "actMain", 112, 2, parSqlCn:=cn, parSqlTrans:=tr)
+            CheckTrlData.UpdatePayReadyFlag("actPayStage", "actPay", 112, 2, parSqlCn:=cn, parSqlTrans:=tr)
+            tr.Commit()
+        End Using
+        Assert.Equal("1 1", Db.Value("SELECT acmReadyFlag FROM actMain WHERE acmNo = 2") & " " & Db.Value("SELECT acpReadyFlag FROM actPay WHERE acmNo = 2"))
+    End Sub
+
     Private Shared Function Kinds() As String
         Return String.Join(" ", Db.Value("SELECT acpProdVisaKind FROM actPay"), Db.Value("SELECT acpProcessType FROM actPay"),
                            Db.Value("SELECT acmProdVisaKind FROM actMain"), Db.Value("SELECT acmProcessType FROM actMain"))

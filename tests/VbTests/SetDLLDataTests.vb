@@ -67,9 +67,9 @@ Public Class SetDLLDataTests
         codDepartName.LoadDDLDepName(ddl, "1", "D02", True, True)
         Assert.Equal({"|", "D02|Personnel"}, Items(ddl))
         Assert.Equal(1, ddl.SelectedIndex)
-        ' The two-argument overload filters on the empty department code.
+        ' The two-argument overload lists every department.
         codDepartName.LoadDDLDepName(ddl, True)
-        Assert.Equal({"|"}, Items(ddl))
+        Assert.Equal({"|", "D01|Accounting", "D02|Personnel", "D03|General"}, Items(ddl))
     End Sub
 
     <Fact>

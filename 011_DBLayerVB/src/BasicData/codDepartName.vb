@@ -15,7 +15,7 @@ Namespace DB.BasicData.DAT
 
         ''' <summary>
         ''' Departments as Code (dptCode) and Name, ordered by code: every department when parDepCode is
-        ''' Nothing, else the department parDepCode. The positions the callers leave Nothing (2-6) do not
+        ''' Nothing or "", else the department parDepCode. The positions the callers leave Nothing (2-6) do not
         ''' change the query.
         ''' </summary>
         Public Shared Function GetUserDepNameDT(ByVal parDepCode As String, _
@@ -26,7 +26,7 @@ Namespace DB.BasicData.DAT
             Dim prm As New DBBaseTool.ParameterCollection
             Dim sqlStr As String = "SELECT dptCode AS Code, dptName AS Name FROM codDepartName"
 
-            If parDepCode IsNot Nothing Then
+            If parDepCode <> "" Then
                 sqlStr &= " WHERE dptCode = @dptCode"
                 prm.Add(GetSqlParameter("@dptCode", parDepCode, SqlDbType.VarChar))
             End If
