@@ -44,10 +44,11 @@ namespace BL.Message.BIZ
         }
 
         /// <summary>
-        /// Static and shared by every call and thread. Each public entry point overwrites it with
-        /// its own recipient table just before sending, so it only holds meaning inside that one
-        /// call.
+        /// One per thread, so calls running at the same time keep their own recipients. Each public
+        /// entry point overwrites it with its own recipient table just before sending, so it only
+        /// holds meaning inside that one call.
         /// </summary>
+        [ThreadStatic]
         private static DataTable gDt = null;
 
         /// <summary>

@@ -74,6 +74,18 @@ namespace CsTests
         }
 
         [Fact]
+        public void SendMailByMmtNo_CalledFromSeveralThreadsAtOnce_SendsEachCallToItsOwnRecipients()
+        {
+            var calls = Enumerable.Range(0, 8).Select(i => System.Threading.Tasks.Task.Run(() =>
+                BLMail.SendMailByMmtNo(new List<MailAddress> { new MailAddress("u" + i + "@x.tw", "U" + i) }, "S" + i, 5))).ToArray();
+            System.Threading.Tasks.Task.WaitAll(calls);
+
+            var mails = Mails();
+            Assert.Equal(8, mails.Count);
+            Assert.All(mails, m => Assert.Equal(new[] { "u" + m.Subject.Substring(1) + "@x.tw" }, m.To));
+        }
+
+        [Fact]
         public void SendMailByTemplateFile_SendsTheFileToEachRecipient_AndRefusesNoPathOrNoFile()
         {
             string path = Path.Combine(MailDir, "..", "template.txt");
