@@ -211,11 +211,12 @@ Public Class MediaFileFun
         For k = 0 To parDataDT.Rows.Count - 1
             tempStr = ""
             For i = 0 To dt.DefaultView.Count - 1
+                tempStrPara = ""
                 If dt.DefaultView.Item(i)("rmdDefValue").ToString <> "" Then
                     tempStrPara = dt.DefaultView.Item(i)("rmdDefValue").ToString
                 Else
                     If dt.DefaultView.Item(i)("rmdMainTableFlag") & "" = "1" Then
-                        tempStrPara = parDataDT.Rows(k).Item(dt.DefaultView.Item(i)("rmdDBFieldName"))
+                        tempStrPara = parDataDT.Rows(k).Item(dt.DefaultView.Item(i)("rmdDBFieldName")) & ""
                     ElseIf (dt.DefaultView.Item(i)("rmdDBFieldName") & "") <> "" Then
                         If parDataDT.Columns.Contains(dt.DefaultView.Item(i)("rmdDBFieldName")) Then
                             tempStrPara = parDataDT.Rows(k).Item(dt.DefaultView.Item(i)("rmdDBFieldName")).ToString
@@ -225,8 +226,7 @@ Public Class MediaFileFun
 
                 If dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger > 0 Then
                     If IsNumeric(tempStrPara) Then
-                        tempStrPara = Microsoft.VisualBasic.Format(tempStrPara.ToMyDouble, "#0")
-                        tempStrPara = tempStrPara & "." & New String("0", dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger)
+                        tempStrPara = Microsoft.VisualBasic.Format(tempStrPara.ToMyDouble, "#0." & New String("0", dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger))
                     ElseIf tempStrPara.Trim = "" Then
                         tempStrPara = "0." & New String("0", dt.DefaultView.Item(i)("rmdDecimalDigits").ToString.ToMyInteger)
                     End If
@@ -269,10 +269,10 @@ Public Class MediaFileFun
         If parDRSetting("rmdDefValue").ToString <> "" Then
             result = parDRSetting("rmdDefValue").ToString
         Else
-            ' With the main-table flag the column is read directly, so it has to exist; otherwise
-            ' a missing column leaves the field empty.
+            ' With the main-table flag the column is read directly, so it has to exist (a NULL gives
+            ' an empty field); otherwise a missing column leaves the field empty.
             If parDRSetting("rmdMainTableFlag") & "" = "1" Then
-                result = parDRPayee.Item(parDRSetting("rmdDBFieldName"))
+                result = parDRPayee.Item(parDRSetting("rmdDBFieldName")) & ""
             ElseIf (parDRSetting("rmdDBFieldName") & "") <> "" Then
                 If parDRPayee.Table.Columns.Contains(parDRSetting("rmdDBFieldName")) Then
                     result = parDRPayee.Item(parDRSetting("rmdDBFieldName")).ToString

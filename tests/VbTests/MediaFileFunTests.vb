@@ -48,12 +48,12 @@ Public Class MediaFileFunTests
     ' One field of layout setting: the value v of the payee row, or the default value.
     Private Shared Function Field(value As String, dataType As String, decimals As Integer, length As Integer, Optional fill As String = "",
                                   Optional align As String = "", Optional yearFormat As Integer = 0, Optional defValue As String = "",
-                                  Optional column As String = "v") As String
+                                  Optional column As String = "v", Optional mainTable As String = "") As String
         Dim setting As New DataTable()
         For Each c As String In {"rmfYearFormat", "rmdDefValue", "rmdMainTableFlag", "rmdDBFieldName", "rmdDataType", "rmdDecimalDigits", "rmdFieldLength", "rmdFillContent", "rmdAlignment"}
             setting.Columns.Add(c)
         Next
-        setting.Rows.Add(yearFormat, defValue, "", column, dataType, decimals, length, fill, align)
+        setting.Rows.Add(yearFormat, defValue, mainTable, column, dataType, decimals, length, fill, align)
         Dim payee As New DataTable()
         payee.Columns.Add("v")
         payee.Rows.Add(value)
@@ -86,6 +86,8 @@ Public Class MediaFileFunTests
         Assert.Equal("34567", Field("1234567", "", 0, 5, "0", "2"))
         Assert.Equal("12345", Field("1234567", "", 0, 5, "0"))
         Assert.Equal("----", Field("ab", "", 0, 4, "-", column:="missing"))
+        ' A main-table column that holds NULL is an empty field.
+        Assert.Equal("----", Field(Nothing, "", 0, 4, "-", mainTable:="1"))
     End Sub
 
     <Fact>
