@@ -52,6 +52,18 @@ Public Class ActBudgetCheckTests
     End Sub
 
     <Fact>
+    Public Sub ChkActBgtCode_ARulesZeroYearAndEmptyCodesKeepTheLineValues()
+        ' A rule of every stage as the PN seed writes it: outlay year 0 and empty codes match any line.
+        Db.Exec("DELETE FROM chkActBgtCode",
+                "INSERT INTO chkActBgtCode (codCodeVer, chsNo, chkNo, chkOulYear, chkPlanCode, chkOulCode, chkPlanCodePN, chkOulCodePN, chkBizCode, chkBgtSourCode, chkAccKind, chkBgtDepCode, chkBgtUnitNo) " &
+                "VALUES (113, 1, 1, 0, '', '', '', '', '', '', '', '', 'RW')")
+        Dim sets = {chkActBgtCode.GetActVisaDT(113, 1), chkActBgtCode.GetActVisa1DT(113, 1, 1), chkActBgtCode.GetActPayVisaDT(113, 1, 113, 1),
+                    chkActBgtCode.GetActPayVisa1DT(113, 1, 113, 1, 1), chkActBgtCode.GetActPayVisaMixDT(113, 1, 113, 1)}
+        Assert.Equal({"A9/X9/RW P1/O11/RW", "P1/O2/RW P1/O3/RW", "P1/O11/RW", "P1/O4/RW", "P1/O11/RW P1/O4/RW"}, sets.Select(Function(dt) Codes(dt)))
+        Assert.All(sets.SelectMany(Function(dt) dt.Rows.Cast(Of DataRow)), Sub(r) Assert.Equal("113/B/D", r("acvOutlayYear") & "/" & r("acvBizCode") & "/" & r("acvBgtDepCode")))
+    End Sub
+
+    <Fact>
     Public Sub PaymentSets_KeepTheirSubCaseLeaveAPlansOutAndMatchRulesOfTheirOwnStage()
         Db.Exec("INSERT INTO actMain1 (acmYear, acmNo, acmNo1, acmBgtUnitNo, acmWorkUnitNo) VALUES (113, 1, 2, 'U2', 'W2')",
                 "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvPlanCode, acvOutlayYear, acvOutlayCode, acvBizCode, acvBgtDepCode) VALUES (113, 1, 3, 'P3', 113, 'O31', 'B', 'D')",
