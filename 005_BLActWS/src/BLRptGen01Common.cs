@@ -75,12 +75,13 @@ namespace BL.Act.WS
                 {
                     string strPlanCodes = string.Empty;
                     string strOutlaysCode = string.Empty;
+                    strVisa = string.Empty;
 
-                    // The same DefaultView is reused for every voucher row, so the filter is
-                    // cleared and the sort reset each pass; the view is not narrowed to the
-                    // current row.
+                    // The same DefaultView is reused for every voucher row, so the filter and the
+                    // sort are set anew each pass: the view holds the stage rows of the row's own
+                    // payment.
                     DataView dv = pdtPayStage.DefaultView;
-                    dv.RowFilter = "";
+                    dv.RowFilter = string.Format("acpPayYear={0} AND acpPayNo={1}", drGen01["acpPayYear"], drGen01["acpPayNo"]);
                     dv.Sort = "acvOutlayYear, acvOutlayCode";
 
                     if (dv.Count > 0)
@@ -106,9 +107,7 @@ namespace BL.Act.WS
                         {
                             strOutlaysCode = string.Join("\n", dv.ToTable().AsEnumerable().Select(xxDr => xxDr["acvOutlayCode"].ToString() + " " + xxDr["oulOutlayName"].ToString()).Distinct().ToArray());
                         }
-                        // strVisa is declared outside the loop and never reset, so once any row
-                        // sets it, every later row whose type falls to the else branch also shows
-                        // it.
+                        // strVisa is set anew for each row, from that row's own stage rows.
                         if (dv.ToTable().AsEnumerable().Any(xxDr => xxDr["Type"].ToString() == "1"))
                         {
                             strVisa = "(暫付)";

@@ -88,7 +88,7 @@ namespace CsTests
         [Fact]
         public void ActMeetingMeal()
         {
-            C.actMeetingMeal.InsertData(Rows(C.actMeetingMeal.SelectEmptyDataByStringType(), "acmYear=113;acmNo=1;acmNo1=1;acmMealPlace=Hall A;acmMealDTime=2024/03/01;acmAtt1=1",
+            C.actMeetingMeal.InsertData(Rows(C.actMeetingMeal.SelectEmptyDataByStringType(), "acmYear=113;acmNo=1;acmNo1=1;acmMealPlace=Hall A;acmMealDTime=2024/03/01 12:30;acmAtt1=1",
                 "acmYear=113;acmNo=1;acmNo1=2;acmMealPlace=Hall B;acmMealDTime=2024/06/01"));
             Assert.Equal("Hall B", C.actMeetingMeal.SelectData(113, 1, 2).Rows[0]["acmMealPlace"]);
             Assert.Equal("1", Col(C.actMeetingMeal.SelectDataWithSearch(S("acmMealPlace=Hall;acmMealDTimeS=2024/02/01;acmMealDTimeE=2024/03/01;acmAtt1=1")), "acmNo1"));
@@ -142,6 +142,11 @@ namespace CsTests
             Assert.Equal("5,51,5101", Col(C.codOutlayCode.SelectAllLevelData(113, "5101"), "oulOutlayCode"));
             Assert.Equal("Costs-Staff-Travel", C.codOutlayCode.GetLevelConcatName(113, "5101", null, null));
             Assert.Equal("Staff/Travel", C.codOutlayCode.GetLevelConcatName(113, "5101", new List<int> { 2, 3 }, "/"));
+            // A level counted from the end is worked out anew for each code, and the caller's list stays as given.
+            var last = new List<int> { -1 };
+            Assert.Equal("Travel", C.codOutlayCode.GetLevelConcatName(113, "5101", last));
+            Assert.Equal("Staff", C.codOutlayCode.GetLevelConcatName(113, "51", last));
+            Assert.Equal(new[] { -1 }, last);
             Assert.Equal("5101", Col(C.codOutlayCode.SelectDataWithSearch(S("codCodeVer=113;oulOutlayName=rav;oulCreateDateS=2024/02/01;oulCreateDateE=2024/02/01")), "oulOutlayCode"));
             var dt = C.codOutlayCode.SelectData(113, "6");
             dt.Rows[0]["oulOutlayName"] = "Misc";
@@ -192,6 +197,10 @@ namespace CsTests
                 "codCodeVer=113;plnPlanCode=101;plnPlanName=Admin;plnCreateDate=2024/01/01", "codCodeVer=113;plnPlanCode=10101;plnPlanName=Office;plnCreateDate=2024/04/01"));
             Assert.Equal("1,101,10101", Col(C.codPlanCode.SelectAllLevelData(113, "10101"), "plnPlanCode"));
             Assert.Equal("Admin\nOffice", C.codPlanCode.GetLevelConcatName(113, "10101", new List<int> { 2, 3 }, "\n"));
+            var last = new List<int> { -1 };
+            Assert.Equal("Office", C.codPlanCode.GetLevelConcatName(113, "10101", last, "\n"));
+            Assert.Equal("Admin", C.codPlanCode.GetLevelConcatName(113, "101", last, "\n"));
+            Assert.Equal(new[] { -1 }, last);
             Assert.Equal("10101", Col(C.codPlanCode.SelectDataWithSearch(S("codCodeVer=113;plnPlanName=ff;plnCreateDateS=113/03/01;plnCreateDateE=113/04/30")), "plnPlanCode"));
             var dt = C.codPlanCode.SelectData(113, "101");
             dt.Rows[0]["plnPlanName"] = "Administration";
@@ -209,6 +218,9 @@ namespace CsTests
             Assert.Equal("P-2", C.codPlanCodeDtl.SelectData(113, "102").Rows[0]["plnProdNum"]);
             Assert.Equal("102", Col(C.codPlanCodeDtl.SelectDataWithSearch(S("codCodeVer=113;plnProdNum=P-;plnPrjSDateS=2024/05/01;plnPrjSDateE=2024/06/30")), "plnPlanCode"));
             Assert.Equal("102", Col(C.codPlanCodeDtl.SelectDataWithSearch(S("plnPrjBudget=25")), "plnPlanCode"));
+            // The end date of the modification time takes in the whole day.
+            Db.Exec("UPDATE codPlanCodeDtl SET ModifyDTime = '2024/07/01 09:30' WHERE plnPlanCode = '102'");
+            Assert.Equal("102", Col(C.codPlanCodeDtl.SelectDataWithSearch(S("ModifyDTimeS=2024/07/01;ModifyDTimeE=2024/07/01")), "plnPlanCode"));
             var dt = C.codPlanCodeDtl.SelectData(113, "101");
             dt.Rows[0]["plnProdNum"] = "P-9";
             C.codPlanCodeDtl.UpdateData(dt);

@@ -367,8 +367,8 @@ namespace BL.Act.WS.CRUD
                 if (pSearchValue.ContainsKey(_strKey) 
                     && !string.IsNullOrEmpty(pSearchValue[_strKey]))
                 {
-                    // Only the meal time has a range. Both bounds are inclusive, and either one
-                    // can be given alone.
+                    // Only the meal time has a range. Both bounds are inclusive (the end date takes
+                    // in that whole day), and either one can be given alone.
                     _strWHERE += "AND A.acmMealDTime >= '" + WebDateFun.StrToDate(pSearchValue[_strKey], 0) + "' " + System.Environment.NewLine;
                 }
                 
@@ -376,7 +376,7 @@ namespace BL.Act.WS.CRUD
                 if (pSearchValue.ContainsKey(_strKey) 
                     && !string.IsNullOrEmpty(pSearchValue[_strKey]))
                 {
-                    _strWHERE += "AND A.acmMealDTime <= '" + WebDateFun.StrToDate(pSearchValue[_strKey], 0) + "' " + System.Environment.NewLine;
+                    _strWHERE += "AND A.acmMealDTime <= '" + WebDateFun.StrToDate(pSearchValue[_strKey], 0) + " 23:59:59.997' " + System.Environment.NewLine;
                 }
                 
                 _strKey = "acmMealPlace";

@@ -722,6 +722,8 @@ namespace BL.Act.WS.CRUD
 
             if (pLevel != null)
             {
+                // Works on a copy, so the caller's list stays as given.
+                pLevel = new List<int>(pLevel);
                 List<int> _intLevelCopy = pLevel.Take(pLevel.Count).ToList();
 
                 if (pLevel.Count > 0)

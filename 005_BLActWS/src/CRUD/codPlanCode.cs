@@ -803,9 +803,10 @@ namespace BL.Act.WS.CRUD
 
             if (pLevel != null)
             {
-                // This copy is needed because the loop below writes into pLevel, and changing a
-                // List while a foreach walks it would throw. Note that pLevel belongs to the
-                // caller and is changed in place here (negatives replaced, then sorted).
+                // pLevel is itself a copy, so the caller's list stays as given. This second copy is
+                // needed because the loop below writes into pLevel, and changing a List while a
+                // foreach walks it would throw.
+                pLevel = new List<int>(pLevel);
                 List<int> negativeList = (from x in pLevel.Take(pLevel.Count)
                                           select x).ToList<int>();
                 if (pLevel.Count > 0)

@@ -542,13 +542,14 @@ namespace BL.Act.WS.CRUD
                 pColumn = "ModifyDTimeS";
                 if (pSearchValue.ContainsKey(pColumn) && !string.IsNullOrEmpty(pSearchValue[pColumn]))
                 {
-                    // The same inclusive S/E range pattern applies to ModifyDTime.
+                    // The same inclusive S/E range pattern applies to ModifyDTime; the column holds a
+                    // time of day, so the end date takes in that whole day.
                     pWhere += "AND A.ModifyDTime >= '" + WebDateFun.StrToDate(pSearchValue[pColumn], 0) + "' " + Environment.NewLine;
                 }
                 pColumn = "ModifyDTimeE";
                 if (pSearchValue.ContainsKey(pColumn) && !string.IsNullOrEmpty(pSearchValue[pColumn]))
                 {
-                    pWhere += "AND A.ModifyDTime <= '" + WebDateFun.StrToDate(pSearchValue[pColumn], 0) + "' " + Environment.NewLine;
+                    pWhere += "AND A.ModifyDTime <= '" + WebDateFun.StrToDate(pSearchValue[pColumn], 0) + " 23:59:59.997' " + Environment.NewLine;
                 }
                 pColumn = "ModifyUser";
                 if (pSearchValue.ContainsKey(pColumn) && !string.IsNullOrEmpty(pSearchValue[pColumn]))

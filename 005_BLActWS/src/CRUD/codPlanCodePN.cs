@@ -598,8 +598,8 @@ namespace BL.Act.WS.CRUD
         /// Joins the plnPlanName of each level row into one label, in row order. pLevel holds
         /// 1-based level numbers. A negative value counts back from the last level, and 99 means
         /// "the earlier chosen level through the last level". When pLevel is null, every level is
-        /// joined. Note that pLevel is changed in place: its negative entries are rewritten and the
-        /// list is sorted.
+        /// joined. The caller's pLevel is left as given: a copy has its negative entries rewritten
+        /// and is sorted.
         /// </summary>
         public static string GetLevelConcatName(int pcodCodeVer, string pplnPlanCode, List<int> pLevel, string pSeperator)
         {
@@ -610,6 +610,7 @@ namespace BL.Act.WS.CRUD
             int endChildIdx = -1;
             if (pLevel != null)
             {
+                pLevel = new List<int>(pLevel);
                 // Loops over a copy, because the loop body writes into pLevel itself.
                 var oLevel = pLevel.Take(pLevel.Count).ToList();
                 if (pLevel.Count > 0)  //有輸入的科目層數
