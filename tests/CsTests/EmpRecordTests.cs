@@ -121,6 +121,9 @@ namespace CsTests
             dt.Rows[0]["empLeaveFlag"] = "1";
             Assert.Equal(1, Crud.basEmployee.UpdateSysBaseUserLeaveData(dt));
             Assert.Equal("$$pw$$", Val("SELECT usrPwd FROM sysBaseUser WHERE PK_usrNo = 1"));
+            // Saved again while the employee is still gone: the login stays locked once.
+            Crud.basEmployee.UpdateSysBaseUserLeaveData(dt);
+            Assert.Equal("$$pw$$", Val("SELECT usrPwd FROM sysBaseUser WHERE PK_usrNo = 1"));
 
             dt.Rows[0]["empLeaveFlag"] = "0";
             Crud.basEmployee.UpdateSysBaseUserLeaveData(dt.Rows[0]);
@@ -208,6 +211,11 @@ namespace CsTests
             Assert.Equal(1, Crud.basEmpRPData.UpdateEmailFlagData(list.Rows[0]));
             Assert.Single(Crud.basEmpRPData.SelectSendMailListData().Rows);
             Assert.Single(Crud.basEmpRPData.SelectSendMailListData("N1", "王", "D1", "", "0").Rows.Cast<DataRow>().Where(r => r["RPEmailFlag"].ToString() == "1"));
+
+            // A row the database refuses (a flag longer than its column) is an error, not a row skipped.
+            list = Crud.basEmpRPData.SelectSendMailListData();
+            list.Rows[0]["RPEmailFlag"] = new string('1', 51);
+            Assert.Throws<System.Data.SqlClient.SqlException>(() => Crud.basEmpRPData.UpdateEmailFlagData(list));
         }
 
         [Fact]

@@ -130,6 +130,10 @@ namespace BL.Emp.BIZ.CRUD
                             if (sqle.Number == 3609)//3609表示Transaction Expect，即查无此资料故Update不成功
                             {
                             }
+                            else
+                            {
+                                throw;
+                            }
                         }
 
 

@@ -504,7 +504,10 @@ namespace BL.Emp.BIZ.CRUD
                     {
                         if (pempLeaveFlag)
                         {
-                            count += UpdateAnyData("usrPwd='$$' + usrPwd + '$$'", "AND empCode='" + EscapeSqlValue(psysBaseUser.empCode) + "'", null, null);
+                            // A password already wrapped (the row saved again) is not wrapped twice.
+                            count += UpdateAnyData("usrPwd='$$' + usrPwd + '$$'", "AND empCode='" + EscapeSqlValue(psysBaseUser.empCode) + "'" +
+                                                                                                Environment.NewLine
+                                                                                                + "AND NOT (SUBSTRING(usrPwd, 1, 2)='$$' AND SUBSTRING(usrPwd, LEN(usrPwd)-1, 2)='$$')", null, null);
                         }
                         else
                         {
