@@ -71,6 +71,10 @@ namespace BL.Budget.BIZ
                     tx.Rollback();
                     throw;
                 }
+                finally
+                {
+                    conn.Close();
+                }
             }
         }
         public static void InitCheckOverBgtConfigDataByOutlayCodePN()
@@ -121,6 +125,10 @@ namespace BL.Budget.BIZ
                     tx.Rollback();
                     throw;
                 }
+                finally
+                {
+                    conn.Close();
+                }
             }
         }
         public static void InsertCheckOverBgtConfigData(DataTable pDt)
@@ -164,6 +172,10 @@ namespace BL.Budget.BIZ
                 {
                     tx.Rollback();
                     throw;
+                }
+                finally
+                {
+                    conn.Close();
                 }
             }
         }

@@ -74,6 +74,25 @@ namespace CsTests
             Assert.Equal("此預算已經不是管制項目，不用再刪除！", Assert.Throws<Exception>(() => BLBudget.DeleteCheckOverBgtConfigData(PageRow("5101"))).Message);
         }
 
+        /// <summary>Connections open to the stand-in now; the pool keeps a closed one open for the next call.</summary>
+        static int OpenConnections()
+        {
+            string port = ":" + int.Parse(new SqlConnectionStringBuilder(Db.ConnStr).DataSource.Split(',')[1]).ToString("X4");
+            return System.IO.File.ReadLines("/proc/net/tcp").Skip(1).Select(l => l.Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
+                .Count(f => f[2].EndsWith(port) && f[3] == "01");
+        }
+
+        [Fact]
+        public void SeedsAndAdd_CloseTheirConnections_AlsoWhenRefused()
+        {
+            Action[] calls = { BLBudget.InitCheckOverBgtConfigDataByOutlayCode, BLBudget.InitCheckOverBgtConfigDataByOutlayCodePN,
+                () => Assert.ThrowsAny<Exception>(() => BLBudget.InsertCheckOverBgtConfigData(PageRow("5101"))) };
+            foreach (var call in calls) call();
+            int open = OpenConnections();
+            foreach (var call in calls) call();
+            Assert.Equal(open, OpenConnections());
+        }
+
         [Fact]
         public void Crud_InsertsUpdatesFindsAndDeletesRules()
         {
