@@ -354,7 +354,8 @@ Public Class CheckTrlData
             If strMsg <> "" Then
                 WebMsgBox.Show(strMsg)
             End If
-        Catch ex As Exception
+        Finally
+            ' An error goes on to the caller once the connection opened here is closed.
             If LocalSqlCn Then
                 MyDBTools.DBSQLTool.CloseCn(parSqlCn, Nothing, parSqlTrans)
             End If
@@ -487,6 +488,7 @@ Public Class CheckTrlData
             DBSQLTool.GetDBExec(Sbr, Nothing, parSqlCn, parSqlTrans)
         Catch ex As Exception
             WebMsgBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub
@@ -563,6 +565,7 @@ Public Class CheckTrlData
             DBSQLTool.GetDBExec(Sbr, Nothing, parSqlCn, parSqlTrans)
         Catch ex As Exception
             WebMsgBox.Show(ex.Message)
+            Throw
         End Try
 
     End Sub

@@ -69,6 +69,31 @@ Public Class CheckTrlDataTests
         Assert.DoesNotContain("alert", page.ToString())
     End Sub
 
+    ' Connections open to the stand-in now; the pool keeps a closed one open for the next call.
+    Private Shared Function OpenConnections() As Integer
+        Dim port As String = ":" & CInt(New SqlConnectionStringBuilder(Db.ConnStr).DataSource.Split(","c)(1)).ToString("X4")
+        Return File.ReadLines("/proc/net/tcp").Skip(1).Select(Function(l) l.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)).
+            Count(Function(f) f(2).EndsWith(port) AndAlso f(3) = "01")
+    End Function
+
+    <Fact>
+    Public Sub ChkTrl1Process_ClosesItsOwnConnection_AndReportsAFailedUpdate()
+        Web.Begin()
+        CheckTrlData.ChkTrl1Process(112, 1, 112, 1)
+        Dim open As Integer = OpenConnections()
+        CheckTrlData.ChkTrl1Process(112, 1, 112, 1)
+        CheckTrlData.ChkTrl1Process(112, 1, 112, 1)
+        Assert.Equal(open, OpenConnections())
+
+        Db.Exec("UPDATE actPay SET acpProdVisaKind = '0'", "ALTER TABLE actPay ADD CONSTRAINT CK_actPay_test CHECK (acpProdVisaKind <> '1')")
+        Try
+            Assert.Throws(Of SqlException)(Sub() CheckTrlData.ChkTrl1Process(112, 1, 112, 1))
+        Finally
+            Db.Exec("ALTER TABLE actPay DROP CONSTRAINT CK_actPay_test")
+        End Try
+        Assert.Equal(open, OpenConnections())
+    End Sub
+
     <Fact>
     Public Sub UpdateActReadyFlag_SetsTheFlagWhereAStageRowMatchesWithBlankWildcards()
         Db.Exec("UPDATE actMain SET acmReadyFlag = '1', acmKidNum = 'K1'", "INSERT INTO actMainStage (stgNo, acmKidNum, acmProdKind) VALUES (1, 'K9', '')")
