@@ -232,7 +232,8 @@ Public Class MediaFileFun
                     End If
                 End If
 
-                Dim tempChar As String = New String(CChar(dt.DefaultView.Item(i)("rmdFillContent").ToString), dt.DefaultView.Item(i)("rmdFieldLength"))
+                ' As in GetMediaFileFieldTxt, an empty fill setting falls back to a space.
+                Dim tempChar As String = New String(CChar(IIf(dt.DefaultView.Item(i)("rmdFillContent").ToString = "", " ", dt.DefaultView.Item(i)("rmdFillContent").ToString)), dt.DefaultView.Item(i)("rmdFieldLength"))
                 If dt.DefaultView.Item(i)("rmdAlignment").ToString = "2" Then
                     tempStrPara = tempChar & tempStrPara
                     tempStrPara = Microsoft.VisualBasic.Right(tempStrPara, dt.DefaultView.Item(i)("rmdFieldLength"))

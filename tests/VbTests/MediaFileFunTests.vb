@@ -92,13 +92,16 @@ Public Class MediaFileFunTests
 
     <Fact>
     Public Sub GetMediaFileV1_ReturnsTheTextItBuilds()
+        ' A field with no fill setting is filled with spaces.
+        Db.Exec("INSERT INTO rmtMediaDetail (rmfNo, rmdNo, rmdRowPosition, rmdDBFieldName, rmdDecimalDigits, rmdFieldLength) VALUES (1, 9, '3', 'memo', 0, 3)")
         Dim payees As New DataTable()
         payees.Columns.Add("payDate")
         payees.Columns.Add("total")
-        payees.Rows.Add("1120315", "1234")
-        payees.Rows.Add("1120401", "")
+        payees.Columns.Add("memo")
+        payees.Rows.Add("1120315", "1234", "ab")
+        payees.Rows.Add("1120401", "", "")
         Try
-            Assert.Equal("H11203150001234.00" & vbCrLf & "H11204010000000.00" & vbCrLf, MediaFileFun.GetMediaFileV1(1, payees))
+            Assert.Equal("H11203150001234.00ab " & vbCrLf & "H11204010000000.00   " & vbCrLf, MediaFileFun.GetMediaFileV1(1, payees))
         Finally
             File.Delete("D:\aaaa.txt")
         End Try
