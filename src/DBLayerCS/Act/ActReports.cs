@@ -3,7 +3,7 @@ using System.Data.SqlClient;
 using System.Linq;
 using MyDBTools;
 
-// The stage and report-data queries of 005 (PayStage, RptGen, RptCash, MainStage, ServerFuncs). Each selects from a base set
+// The stage and report-data queries of BL.Act.WS (PayStage, RptGen, RptCash, MainStage, ServerFuncs). Each selects from a base set
 // of rows aliased A: the given keys (non-null ones) and the type list ("1,2": Type IN) filter it, then the caller's fragments.
 namespace DB.Act.DAT.SQL
 {

@@ -8,7 +8,7 @@ using System.Linq;
 using System.Reflection;
 using MyDBTools;
 
-// The case/payment and code tables of 005 (DB.Act.DAT.SQL.<table>): one shared piece of table access; each table class names
+// The case/payment and code tables of BL.Act.WS (DB.Act.DAT.SQL.<table>): one shared piece of table access; each table class names
 // its key columns (static field Keys, in the order of its key arguments) and, where it has one, its "Ext" query (static field
 // Ext). The callers' SELECT, WHERE (starting with AND, on alias A) and ORDER fragments are used as given; values go in as
 // parameters. Reads and writes go through DBSQLTool, so they join an ambient TransactionScope. pTableName (the trailing

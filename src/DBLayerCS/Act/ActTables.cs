@@ -3,7 +3,7 @@ using System.Data;
 using System.Data.SqlClient;
 using MyDBTools;
 
-// The thirteen tables of 005 on the shared ActTable access: key arguments in the order of Keys.
+// The thirteen tables of BL.Act.WS on the shared ActTable access: key arguments in the order of Keys.
 namespace DB.Act.DAT.SQL
 {
     using W = Dictionary<string, object>;

@@ -5,7 +5,7 @@ using System.Data.SqlClient;
 using System.Linq;
 using MyDBTools;
 
-// The budget-control tables (007): the over-budget rules chkActBgtCode and the budgets bgtBudget. The callers' SELECT, WHERE
+// The budget-control tables (BL.Budget.BIZ): the over-budget rules chkActBgtCode and the budgets bgtBudget. The callers' SELECT, WHERE
 // (starting with AND, on alias A) and ORDER fragments are appended as given; values go in as parameters. Reads and writes
 // go through DBSQLTool, so they join an ambient TransactionScope.
 namespace DB.BudgetCS.DAT.SQL

@@ -6,7 +6,7 @@ using System.Globalization;
 using System.Linq;
 using MyDBTools;
 
-// The HR and payroll tables (006). One shared piece serves them all: a table is its name, its key columns (in the order the
+// The HR and payroll tables (BL.Emp.BIZ). One shared piece serves them all: a table is its name, its key columns (in the order the
 // callers pass them) and, for a view, the FROM it reads. The callers' SELECT, WHERE (starting with AND, on alias A) and ORDER
 // fragments are appended as given; values go in as parameters, typed as the table's columns. Reads and writes go through
 // DBSQLTool, so they join an ambient TransactionScope (or the caller's connection and transaction).
@@ -110,7 +110,7 @@ namespace DB.Emp.DAT.SQL
         }
     }
 
-    /// <summary>A table of 006: T's name is the table's; Keys are the key columns in the callers' order, Pk the primary key.</summary>
+    /// <summary>A table of BL.Emp.BIZ: T's name is the table's; Keys are the key columns in the callers' order, Pk the primary key.</summary>
     public abstract class EmpTable<T> where T : EmpTable<T>, new()
     {
         protected abstract string[] Keys { get; }

@@ -3,7 +3,7 @@ using System.Data;
 using System.Data.SqlClient;
 using MyDBTools;
 
-// 006's tables on the shared EmpTable piece: each names its key columns, a view its FROM, plus the named queries it has.
+// BL.Emp.BIZ's tables on the shared EmpTable piece: each names its key columns, a view its FROM, plus the named queries it has.
 namespace DB.Emp.DAT.SQL
 {
     public class basBankDFTop : EmpTable<basBankDFTop>

@@ -1,7 +1,7 @@
 using System.Data;
 using MyDBTools;
 
-// The message tables (002): the message log and its recipients, the templates, the delivery groups and
+// The message tables (BL.Message.BIZ): the message log and its recipients, the templates, the delivery groups and
 // the payees they send to. Reads and writes go through DBSQLTool, so they join an ambient TransactionScope.
 namespace DB.Message.DAT.SQL
 {

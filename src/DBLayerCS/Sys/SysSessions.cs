@@ -9,7 +9,7 @@ namespace Sys.BusinessLayer.Info
         /// <summary>The working year (ROC), session key "default_Year".</summary>
         public static int default_Year => Convert.ToInt32(HttpContext.Current.Session["default_Year"]);
 
-        // 006 (BLSaly, salyMainData)
+        // Read by BL.Emp.BIZ (BLSaly, salyMainData)
         /// <summary>The working month, session key "default_Month".</summary>
         public static int default_Month => Convert.ToInt32(HttpContext.Current.Session["default_Month"]);
 
