@@ -129,8 +129,8 @@ namespace DB.Act.DAT.SQL
         public static DataTable fn_GetActSourPayDTData(string pSELECT, string pWHERE, string pORDER, string pacmWordNum, int? pacmNo1, int? pacmNo2, int? pacpPayYear, int? pacpPayNo)
         {
             var pc = new DBBaseTool.ParameterCollection { new SqlParameter("@acmWordNum", (object)pacmWordNum ?? System.DBNull.Value) };
-            foreach (var p in new (string, int?)[] { ("@acmNo1", pacmNo1), ("@acmNo2", pacmNo2), ("@acpPayYear", pacpPayYear), ("@acpPayNo", pacpPayNo) })
-                pc.Add(DBSQLTool.GetSqlParameter(p.Item1, (object)p.Item2 ?? System.DBNull.Value, SqlDbType.Int));
+            foreach (var p in new (string Name, int? Value)[] { ("@acmNo1", pacmNo1), ("@acmNo2", pacmNo2), ("@acpPayYear", pacpPayYear), ("@acpPayNo", pacpPayNo) })
+                pc.Add(DBSQLTool.GetSqlParameter(p.Name, (object)p.Value ?? System.DBNull.Value, SqlDbType.Int));
             return DBSQLTool.GetDBTable("SELECT " + (pSELECT ?? "A.*") + " FROM dbo.fn_GetActSourPayDT(@acmWordNum, CAST(@acmNo1 AS int), CAST(@acmNo2 AS int), CAST(@acpPayYear AS int), CAST(@acpPayNo AS int)) A WHERE 1=1 " + pWHERE
                 + (string.IsNullOrWhiteSpace(pORDER) ? "" : " ORDER BY " + pORDER), pc);
         }

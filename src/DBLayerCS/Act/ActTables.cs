@@ -6,8 +6,6 @@ using MyDBTools;
 // The thirteen tables of BL.Act.WS on the shared ActTable access: key arguments in the order of Keys.
 namespace DB.Act.DAT.SQL
 {
-    using W = Dictionary<string, object>;
-
     public class actFee : ActExtTable<actFee>
     {
         static readonly string[] Keys = { "acmYear", "acpFeeNo" };
@@ -16,7 +14,7 @@ namespace DB.Act.DAT.SQL
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacpFeeNo);
         public static DataTable SelectExtData(string pSELECT = null, string pWHERE = null, string pORDER = null, int? pacmYear = null, int? pacpFeeNo = null, string pTableName = null)
             => Select(true, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacpFeeNo);
-        public static int DeleteData(string pWHERE = null, W pParameters = null, string[] pMoneyField = null, int? pacmYear = null, int? pacpFeeNo = null, string pTableName = null)
+        public static int DeleteData(string pWHERE = null, Dictionary<string, object> pParameters = null, string[] pMoneyField = null, int? pacmYear = null, int? pacpFeeNo = null, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pacmYear, pacpFeeNo);
     }
 
@@ -28,7 +26,7 @@ namespace DB.Act.DAT.SQL
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacpStdNo);
         public static DataTable SelectExtData(string pSELECT, string pWHERE, string pORDER, int? pacmYear, int? pacpStdNo, string pTableName = null)
             => Select(true, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacpStdNo);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pacmYear, int? pacpStdNo, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pacmYear, int? pacpStdNo, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pacmYear, pacpStdNo);
     }
 
@@ -40,7 +38,7 @@ namespace DB.Act.DAT.SQL
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacpTaxiNo, pacpTaxiDNo);
         public static DataTable SelectExtData(string pSELECT, string pWHERE, string pORDER, int? pacmYear, int? pacpTaxiNo, int? pacpTaxiDNo, string pTableName = null)
             => Select(true, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacpTaxiNo, pacpTaxiDNo);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pacmYear, int? pacpTaxiNo, int? pacpTaxiDNo, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pacmYear, int? pacpTaxiNo, int? pacpTaxiDNo, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pacmYear, pacpTaxiNo, pacpTaxiDNo);
     }
 
@@ -49,7 +47,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "acmYear", "acmNo", "acmNo1" };
         public static DataTable SelectData(string pSELECT = null, string pWHERE = null, string pORDER = null, int? pacmYear = null, int? pacmNo = null, int? pacmNo1 = null, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacmNo, pacmNo1);
-        public static int DeleteData(string pWHERE = null, W pParameters = null, string[] pMoneyField = null, int? pacmYear = null, int? pacmNo = null, int? pacmNo1 = null, string pTableName = null)
+        public static int DeleteData(string pWHERE = null, Dictionary<string, object> pParameters = null, string[] pMoneyField = null, int? pacmYear = null, int? pacmNo = null, int? pacmNo1 = null, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pacmYear, pacmNo, pacmNo1);
     }
 
@@ -59,7 +57,7 @@ namespace DB.Act.DAT.SQL
         public static DataTable SelectData(string pSELECT = null, string pWHERE = null, string pORDER = null, int? pacmYear = null, int? pacmNo = null, int? pacmNo1 = null,
             int? pacpPayYear = null, int? pacpPayNo = null, int? pacpPayNo1 = null, int? pacpPayNoPrv = null, string pacpOption = null, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pacmYear, pacmNo, pacmNo1, pacpPayYear, pacpPayNo, pacpPayNo1, pacpPayNoPrv, pacpOption);
-        public static int DeleteData(string pWHERE = null, W pParameters = null, string[] pMoneyField = null, int? pacmYear = null, int? pacmNo = null, int? pacmNo1 = null,
+        public static int DeleteData(string pWHERE = null, Dictionary<string, object> pParameters = null, string[] pMoneyField = null, int? pacmYear = null, int? pacmNo = null, int? pacmNo1 = null,
             int? pacpPayYear = null, int? pacpPayNo = null, int? pacpPayNo1 = null, int? pacpPayNoPrv = null, string pacpOption = null, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pacmYear, pacmNo, pacmNo1, pacpPayYear, pacpPayNo, pacpPayNo1, pacpPayNoPrv, pacpOption);
     }
@@ -69,7 +67,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "acmKidNum", "SubKid", "acvOutlayYear", "acvOutlayCode" };
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER, string pacmKidNum, string pSubKid, int? pacvOutlayYear, string pacvOutlayCode, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pacmKidNum, pSubKid, pacvOutlayYear, pacvOutlayCode);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, string pacmKidNum, string pSubKid, int? pacvOutlayYear, string pacvOutlayCode, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, string pacmKidNum, string pSubKid, int? pacvOutlayYear, string pacvOutlayCode, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pacmKidNum, pSubKid, pacvOutlayYear, pacvOutlayCode);
     }
 
@@ -78,7 +76,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "codCodeVer", "oulOutlayCode" };
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER, int? pcodCodeVer, string poulOutlayCode, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pcodCodeVer, poulOutlayCode);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pcodCodeVer, string poulOutlayCode, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pcodCodeVer, string poulOutlayCode, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pcodCodeVer, poulOutlayCode);
         /// <summary>The code and the codes above it (its prefixes) of the version, top level first.</summary>
         public static DataTable SelectAllLevelData(string pSELECT, string pWHERE, string pORDER, int pcodCodeVer, string poulOutlayCode, string pTableName = null)
@@ -97,7 +95,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "codCodeVer", "oulOutlayCode" };
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER, int? pcodCodeVer, string poulOutlayCode, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pcodCodeVer, poulOutlayCode);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pcodCodeVer, string poulOutlayCode, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pcodCodeVer, string poulOutlayCode, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pcodCodeVer, poulOutlayCode);
     }
 
@@ -110,7 +108,7 @@ namespace DB.Act.DAT.SQL
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pcpfNo);
         public static DataTable SelectExtData(string pSELECT, string pWHERE, string pORDER, int? pcpfNo, string pTableName = null)
             => Select(true, pSELECT, pWHERE, pORDER, pTableName, pcpfNo);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pcpfNo, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pcpfNo, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pcpfNo);
     }
 
@@ -119,7 +117,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "codCodeVer", "plnPlanCode" };
         public static DataTable SelectData(string pSELECT = null, string pWHERE = null, string pORDER = null, int? pcodCodeVer = null, string pplnPlanCode = null, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pcodCodeVer, pplnPlanCode);
-        public static int DeleteData(string pWHERE = null, W pParameters = null, string[] pMoneyField = null, int? pcodCodeVer = null, string pplnPlanCode = null, string pTableName = null)
+        public static int DeleteData(string pWHERE = null, Dictionary<string, object> pParameters = null, string[] pMoneyField = null, int? pcodCodeVer = null, string pplnPlanCode = null, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pcodCodeVer, pplnPlanCode);
         /// <summary>The code and the codes above it (its prefixes) of the version, top level first.</summary>
         public static DataTable SelectAllLevelData(string pSELECT, string pWHERE, string pORDER, int pcodCodeVer, string pplnPlanCode, string pTableName = null)
@@ -131,7 +129,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "codCodeVer", "plnPlanCode" };
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER, int? pcodCodeVer, string pplnPlanCode, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pcodCodeVer, pplnPlanCode);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pcodCodeVer, string pplnPlanCode, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pcodCodeVer, string pplnPlanCode, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pcodCodeVer, pplnPlanCode);
     }
 
@@ -140,7 +138,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "codCodeVer", "plnPlanCode" };
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER, int? pcodCodeVer, string pplnPlanCode, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName, pcodCodeVer, pplnPlanCode);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, int? pcodCodeVer, string pplnPlanCode, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, int? pcodCodeVer, string pplnPlanCode, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName, pcodCodeVer, pplnPlanCode);
     }
 
@@ -149,7 +147,7 @@ namespace DB.Act.DAT.SQL
         static readonly string[] Keys = { "pid" };
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER, string pTableName = null)
             => Select(false, pSELECT, pWHERE, pORDER, pTableName);
-        public static int DeleteData(string pWHERE, W pParameters, string[] pMoneyField, string pTableName = null)
+        public static int DeleteData(string pWHERE, Dictionary<string, object> pParameters, string[] pMoneyField, string pTableName = null)
             => Delete(pWHERE, pParameters, pMoneyField, pTableName);
     }
 }

@@ -80,7 +80,7 @@ namespace DB.Emp.DAT.SQL
         internal static int Update(string pTable, DataRow pDr, string[] pMatch, string[] pSet = null, SqlConnection pCn = null, SqlTransaction pTr = null)
         {
             var pc = new DBBaseTool.ParameterCollection();
-            var set = (pSet ?? Cols(pTable, pDr).Where(c => !pMatch.Contains(c, StringComparer.OrdinalIgnoreCase)).ToArray());
+            var set = pSet ?? Cols(pTable, pDr).Where(c => !pMatch.Contains(c, StringComparer.OrdinalIgnoreCase)).ToArray();
             var version = set.Length == 0 && pDr.HasVersion(DataRowVersion.Original) ? DataRowVersion.Original : DataRowVersion.Current;
             if (set.Length == 0) set = pMatch;
             foreach (var c in set) pc.Add(Param(pTable, c, pDr[c]));
