@@ -450,7 +450,6 @@ Public Class ActDataFun
                           (ByVal parBgtYear As Integer, ByVal parPlanCode As String, Optional ByVal parOulCode As String = Nothing, _
                            Optional ByVal parAccKind As String = Nothing, Optional ByVal parBgtSourCode As String = Nothing, _
                            Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing) As String
-      Dim tmpReturn As String
       Dim fOYear As Integer
       Dim fOCode As String = parOulCode, fPCode As String
 
@@ -500,10 +499,7 @@ Public Class ActDataFun
       prmCol.Add(DBSQLTool.GetSqlParameter("@parBgtYear", parBgtYear, SqlDbType.SmallInt))
       prmCol.Add(DBSQLTool.GetSqlParameter("@parPlanCode", fPCode, SqlDbType.VarChar))
       ' Distinct folds several matching budget rows that share a plan code.
-      tmpReturn = CStr(DBSQLTool.GetDBVal(strSQL, prmCol, parSqlCn, parSqlTrans))
-
-
-      Return tmpReturn
+      Return CStr(DBSQLTool.GetDBVal(strSQL, prmCol, parSqlCn, parSqlTrans))
 
    End Function
 

@@ -21,11 +21,9 @@ Public Class BgtDataFun
         ' is checked before the query is built.
         CheckTableName(parTableName)
 
-        'sql exists
-        Dim sqlExists As String
+        Dim strSQL As String
 
-        'sql exists
-        sqlExists = _
+        strSQL = _
             " Select Distinct " & vbCrLf & _
             "        B.bgtYear As acmYear, B.bgtPlanCode As acvPlanCode, B.bgtOutlayYear As acvOutlayYear, B.bgtOutlayCode As acvOutlayCode " & vbCrLf & _
             "       , B.bgtBgtSourceCode As acvBgtSourceCode, B.bgtAccKind As acvAccKind, B.bgtBizCode As acvBizCode " & vbCrLf & _
@@ -41,7 +39,7 @@ Public Class BgtDataFun
         End With
 
         '傳回查詢的結果。
-        Return DBSQLTool.GetDBTable(sqlExists, myParameters, parSqlCn, parSqlTrans)
+        Return DBSQLTool.GetDBTable(strSQL, myParameters, parSqlCn, parSqlTrans)
 
     End Function
 
@@ -57,11 +55,9 @@ Public Class BgtDataFun
 
         CheckTableName(parTableName)
 
-        'sql exists
-        Dim sqlExists As String
+        Dim strSQL As String
 
-        'sql exists
-        sqlExists = _
+        strSQL = _
             " Select Distinct " & vbCrLf & _
             "        B.bgtYear As acmYear, B.bgtPlanCode As acvPlanCode, B.bgtOutlayYear As acvOutlayYear, B.bgtOutlayCode As acvOutlayCode " & vbCrLf & _
             "       , B.bgtBgtSourceCode As acvBgtSourceCode, B.bgtAccKind As acvAccKind, B.bgtBizCode As acvBizCode " & vbCrLf & _
@@ -77,7 +73,7 @@ Public Class BgtDataFun
         End With
 
         '傳回查詢的結果。
-        Return DBSQLTool.GetDBTable(sqlExists, myParameters, parSqlCn, parSqlTrans)
+        Return DBSQLTool.GetDBTable(strSQL, myParameters, parSqlCn, parSqlTrans)
 
     End Function
 

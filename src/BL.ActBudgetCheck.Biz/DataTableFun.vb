@@ -1,16 +1,16 @@
 Imports System.Data
 Public Class DataTableFun
     Public Shared Function GetDistinctDT(ByVal parDT As DataTable) As DataTable
-        Dim parColumnName As String = ""
+        Dim columnList As String = ""
         For Each itemColumn As DataColumn In parDT.Columns
-            If parColumnName <> "" Then
-                parColumnName &= ","
+            If columnList <> "" Then
+                columnList &= ","
             End If
-            parColumnName &= itemColumn.ColumnName.Trim
+            columnList &= itemColumn.ColumnName.Trim
         Next
-        Dim parColumnNameAry As String() = parColumnName.Split(",")
+        Dim columnNames As String() = columnList.Split(",")
         ' Rows count as duplicates only when every column matches, and any RowFilter or Sort on
         ' DefaultView shapes the result.
-        Return parDT.DefaultView.ToTable(True, True, parColumnNameAry)
+        Return parDT.DefaultView.ToTable(True, True, columnNames)
     End Function
 End Class
