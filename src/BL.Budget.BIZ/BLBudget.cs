@@ -144,18 +144,18 @@ namespace BL.Budget.BIZ
                     // ever used.
                     if ((pDt != null) && (pDt.Rows.Count > 0))
                     {
-                        DataRow obj_Data_Row = pDt.Rows[0];
+                        DataRow configRow = pDt.Rows[0];
                         // chsNo is written into the row before SetValue, so the model and the
                         // inserted row carry the same number.
-                        obj_Data_Row["chsNo"] = MsDbFun.GetDbTableYearInc("chkActBgtCode", "codCodeVer", SysSessions.default_Year
+                        configRow["chsNo"] = MsDbFun.GetDbTableYearInc("chkActBgtCode", "codCodeVer", SysSessions.default_Year
                                 , "chsNo", 1, false
                                 , ref conn, ref tx);
-                        BL.Budget.BIZ.DataModel.chkActBgtCode obj_Data
+                        BL.Budget.BIZ.DataModel.chkActBgtCode configKey
                             = new BL.Budget.BIZ.DataModel.chkActBgtCode();
-                        obj_Data.SetValue(obj_Data_Row);
+                        configKey.SetValue(configRow);
 
                         DataTable dt;
-                        dt = CRUD.chkActBgtCode.SelectDataByUnique(obj_Data);
+                        dt = CRUD.chkActBgtCode.SelectDataByUnique(configKey);
                         // A matching entry aborts the insert. The exception reaches the catch,
                         // which rolls back the drawn chsNo.
                         if ((dt != null) && (dt.Rows.Count > 0))
@@ -163,7 +163,7 @@ namespace BL.Budget.BIZ
                             throw new Exception("此預算已經是管制項目，不用再設定！");
                         }
                             
-                        CRUD.chkActBgtCode.InsertData(obj_Data_Row);
+                        CRUD.chkActBgtCode.InsertData(configRow);
                     }
                     tx.Commit();
                     ts.Complete();
@@ -189,18 +189,18 @@ namespace BL.Budget.BIZ
                 {
                     if ((pDt != null) && (pDt.Rows.Count > 0))
                     {
-                        DataRow obj_Data_Row = pDt.Rows[0];
-                        BL.Budget.BIZ.DataModel.chkActBgtCode obj_Data
+                        DataRow configRow = pDt.Rows[0];
+                        BL.Budget.BIZ.DataModel.chkActBgtCode configKey
                             = new BL.Budget.BIZ.DataModel.chkActBgtCode();
-                        obj_Data.SetValue(obj_Data_Row);
+                        configKey.SetValue(configRow);
 
                         DataTable dt;
-                        dt = CRUD.chkActBgtCode.SelectDataByUnique(obj_Data);
+                        dt = CRUD.chkActBgtCode.SelectDataByUnique(configKey);
                         // Removing an entry that is not present is refused with an exception
                         // rather than ignored.
                         if ((dt != null) && (dt.Rows.Count > 0))
                         {
-                            CRUD.chkActBgtCode.DeleteDataByUnique(obj_Data);
+                            CRUD.chkActBgtCode.DeleteDataByUnique(configKey);
                         }
                         else
                         {

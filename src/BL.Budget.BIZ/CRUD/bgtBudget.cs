@@ -16,9 +16,7 @@ namespace BL.Budget.BIZ.CRUD
        /// <param name="pTableName"></param>
        private static System.Data.DataTable SelectAnyData(string pSELECT, string pWHERE, string pORDER, string pTableName)
        {
-           System.Data.DataTable myDataTable = 
-               DB.BudgetCS.DAT.SQL.bgtBudget.SelectData(pSELECT, pWHERE, pORDER, null, null, pTableName);
-           return myDataTable;
+           return DB.BudgetCS.DAT.SQL.bgtBudget.SelectData(pSELECT, pWHERE, pORDER, null, null, pTableName);
        }
        /// <summary>
        /// 通过关键字查询单一预算数据

@@ -537,13 +537,9 @@ namespace BL.Budget.BIZ.CRUD
         public static System.Data.DataTable SelectCheckOverBgtData(BL.Budget.BIZ.DataModel.OverBgtObject pObj, System.Data.SqlClient.SqlConnection parSqlCn, System.Data.SqlClient.SqlTransaction parSqlTrans)
         {
 
-            System.Data.DataTable tblRtn = null;
+            string tempTable = MyLibrary.DataBaseExt.GetTempTable(pObj);
 
-            string tmpWhere = MyLibrary.DataBaseExt.GetTempTable(pObj);
-
-            tblRtn = DB.BudgetCS.DAT.SQL.chkActBgtCode.SelectCheckOverBgtData(null, null, null, tmpWhere, parSqlCn, parSqlTrans);
-
-            return tblRtn;
+            return DB.BudgetCS.DAT.SQL.chkActBgtCode.SelectCheckOverBgtData(null, null, null, tempTable, parSqlCn, parSqlTrans);
         }
 
 
