@@ -301,9 +301,7 @@ namespace BL.Message.BIZ
         /// <param name="pBody">內容</param>
         public static string SendMail(int pMsgGroupNo, string pSubject, string pBody)
         {
-            int lToType = (int)ToType.MsgGroupNo;
-
-            gDt = GetToData((ToType)lToType, pMsgGroupNo);
+            gDt = GetToData(ToType.MsgGroupNo, pMsgGroupNo);
 
             return SendMail(gDt, null, null, null, pSubject, pBody, null, pMsgGroupNo);
         }
@@ -327,35 +325,27 @@ namespace BL.Message.BIZ
         /// <param name="pBody">內容</param>
         public static string SendMail(List<MailAddress> pMailAddress, string pSubject, string pBody)
         {
-            int lToType = (int)ToType.MailAddress;
-
-            gDt = GetToData((ToType)lToType, pMailAddress);
+            gDt = GetToData(ToType.MailAddress, pMailAddress);
 
             return SendMail(gDt, null, null, null, pSubject, pBody, null, null);
         }
         private static string SendMail(DataTable pDt, string pName, string pEmail, string pCode, string pSubject, string pBody)
         {
-            int lToType = (int)ToType.Dt;
-
-            gDt = GetToData((ToType)lToType, pDt, pName, pEmail, pCode);
+            gDt = GetToData(ToType.Dt, pDt, pName, pEmail, pCode);
 
             return SendMail(gDt, null, null, null, pSubject, pBody, null, null);
         }
         public static string SendMail(DataTable pDt, string pEmail, string pSubject, string pBody)
         {
-            int lToType = (int)ToType.Dt;
-
             // The same column serves as both name and address, so every display name equals the
             // e-mail address.
-            gDt = GetToData((ToType)lToType, pDt, pEmail, pEmail, null);
+            gDt = GetToData(ToType.Dt, pDt, pEmail, pEmail, null);
 
             return SendMail(pDt, pEmail, pEmail, null, pSubject, pBody, null, null);
         }
         public static string SendMail(DataTable pDt, string pName, string pEmail, string pSubject, string pBody)
         {
-            int lToType = (int)ToType.Dt;
-
-            gDt = GetToData((ToType)lToType, pDt, pName, pEmail, null);
+            gDt = GetToData(ToType.Dt, pDt, pName, pEmail, null);
 
             return SendMail(gDt, null, null, null, pSubject, pBody, null, null);
         }
@@ -385,15 +375,13 @@ namespace BL.Message.BIZ
             // a caller value with the same key. For example, mode "x=1" with caller x=2 sends 1.
             Dictionary<string, string> lVariable = new Dictionary<string, string>();
 
-            int lToType = (int)ToType.MsgGroupNo;
             object[] lObject = new object[] { pMsgGroupNo };
-            gDt = GetToData((ToType)lToType, lObject);
+            gDt = GetToData(ToType.MsgGroupNo, lObject);
 
-            int lBodyType = (int)BodyType.MmtNo;
             lObject = new object[] { pMmtNo, lVariable };
             // GetBodyData adds the template defaults into lVariable as a side effect; the
             // following merge depends on that having happened first.
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.MmtNo, lObject);
 
             if (pVariable != null)
             {
@@ -434,9 +422,8 @@ namespace BL.Message.BIZ
 
             gDt = GetToData(ToType.PayCode, pPayCode);
 
-            int lBodyType = (int)BodyType.MmtNo;
             object[] lObject = new object[] { pMmtNo, lVariable };
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.MmtNo, lObject);
 
             if (pVariable != null)
             {
@@ -473,13 +460,11 @@ namespace BL.Message.BIZ
             string lBody = "";
             Dictionary<string, string> lVariable = new Dictionary<string, string>();
 
-            int lToType = (int)ToType.MailAddress;
             object[] lObject = new object[] { pMailAddress };
-            gDt = GetToData((ToType)lToType, lObject);
+            gDt = GetToData(ToType.MailAddress, lObject);
 
-            int lBodyType = (int)BodyType.MmtNo;
             lObject = new object[] { pMmtNo, lVariable };
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.MmtNo, lObject);
 
             if (pVariable != null)
             {
@@ -507,13 +492,11 @@ namespace BL.Message.BIZ
             string lBody = "";
             Dictionary<string, string> lVariable = new Dictionary<string, string>();
 
-            int lToType = (int)ToType.Dt;
             object[] lObject = new object[] { pDt, pName, pEmail, pCode };
-            gDt = GetToData((ToType)lToType, lObject);
+            gDt = GetToData(ToType.Dt, lObject);
 
-            int lBodyType = (int)BodyType.MmtNo;
             lObject = new object[] { pMmtNo, lVariable };
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.MmtNo, lObject);
 
             if (pVariable != null)
             {
@@ -571,14 +554,12 @@ namespace BL.Message.BIZ
             string lBody = "";
             Dictionary<string, string> lVariable = new Dictionary<string, string>();
 
-            int lToType = (int)ToType.MsgGroupNo;
             object[] lObject = new object[] { pMsgGroupNo };
-            gDt = GetToData((ToType)lToType, lObject);
+            gDt = GetToData(ToType.MsgGroupNo, lObject);
 
-            int lBodyType = (int)BodyType.TemplatePath;
             lObject = new object[] { pTemplatePath };
             // Throws if the path is empty or the file does not exist, before anything is sent.
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.TemplatePath, lObject);
 
             if (pVariable != null)
             {
@@ -618,9 +599,8 @@ namespace BL.Message.BIZ
 
             gDt = GetToData(ToType.PayCode, pPayCode);
 
-            int lBodyType = (int)BodyType.TemplatePath;
             object[] lObject = new object[] { pTemplatePath };
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.TemplatePath, lObject);
 
             if (pVariable != null)
             {
@@ -657,13 +637,11 @@ namespace BL.Message.BIZ
             string lBody = "";
             Dictionary<string, string> lVariable = new Dictionary<string, string>();
 
-            int lToType = (int)ToType.MailAddress;
             object[] lObject = new object[] { pMailAddress };
-            gDt = GetToData((ToType)lToType, lObject);
+            gDt = GetToData(ToType.MailAddress, lObject);
 
-            int lBodyType = (int)BodyType.TemplatePath;
             lObject = new object[] { pTemplatePath };
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.TemplatePath, lObject);
 
             if (pVariable != null)
             {
@@ -687,13 +665,11 @@ namespace BL.Message.BIZ
             string lBody = "";
             Dictionary<string, string> lVariable = new Dictionary<string, string>();
 
-            int lToType = (int)ToType.Dt;
             object[] lObject = new object[] { pDt, pName, pEmail, pCode };
-            gDt = GetToData((ToType)lToType, lObject);
+            gDt = GetToData(ToType.Dt, lObject);
 
-            int lBodyType = (int)BodyType.TemplatePath;
             lObject = new object[] { pTemplatePath };
-            lBody = GetBodyData((BodyType)lBodyType, lObject);
+            lBody = GetBodyData(BodyType.TemplatePath, lObject);
 
             if (pVariable != null)
             {
