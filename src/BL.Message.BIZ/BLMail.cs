@@ -95,12 +95,12 @@ namespace BL.Message.BIZ
                     // other type throws InvalidCastException.
                     List<MailAddress> MailAddressList = (List<MailAddress>)pObject[0];
 
-                    foreach (MailAddress Temp in MailAddressList)
+                    foreach (MailAddress Recipient in MailAddressList)
                     {
                         DataRow Row = lReturnDt.NewRow();
                         // payCode is left empty because a plain address carries no payer code.
-                        Row["payEMail"] = Temp.Address;
-                        Row["payName"] = Temp.DisplayName;
+                        Row["payEMail"] = Recipient.Address;
+                        Row["payName"] = Recipient.DisplayName;
                         lReturnDt.Rows.Add(Row);
                     }
                 }
@@ -145,14 +145,14 @@ namespace BL.Message.BIZ
                 // so the caller reads the template's default variables from it afterwards.
                 if (pObject.Length > 1)
                 {
-                    int pMmtNo = 0;
+                    int lMmtNo = 0;
                     string lMode = "";
-                    Dictionary<string, string> pVariable = null;
+                    Dictionary<string, string> lVariable = null;
                     // A number that does not parse becomes 0 and is still looked up.
-                    int.TryParse(pObject[0].ToString(), out pMmtNo);
-                    pVariable = (Dictionary<string, string>)pObject[1];
+                    int.TryParse(pObject[0].ToString(), out lMmtNo);
+                    lVariable = (Dictionary<string, string>)pObject[1];
 
-                    DataTable lDt = BLMmsMsgTemplate.SelectData(pMmtNo);
+                    DataTable lDt = BLMmsMsgTemplate.SelectData(lMmtNo);
                     // When no template row exists, the body stays null and the mode stays empty,
                     // so no defaults are added.
                     if (lDt.Rows.Count > 0)
@@ -171,9 +171,9 @@ namespace BL.Message.BIZ
                             // The first occurrence of a key wins. Keys already in the caller's
                             // dictionary are kept, and a later repeat in the mode string is
                             // ignored.
-                            if (!pVariable.ContainsKey(M.Groups[1].Value))
+                            if (!lVariable.ContainsKey(M.Groups[1].Value))
                             {
-                                pVariable.Add(M.Groups[1].Value, M.Groups[2].Value);
+                                lVariable.Add(M.Groups[1].Value, M.Groups[2].Value);
                             }
                         }
                     }
@@ -970,11 +970,11 @@ namespace BL.Message.BIZ
             gDt.Columns.Add("payName");
             gDt.Columns.Add("payCode");
 
-            foreach (MailAddress Temp in pMailAddress)
+            foreach (MailAddress Recipient in pMailAddress)
             {
                 DataRow Row = gDt.NewRow();
-                Row["payEMail"] = Temp.Address;
-                Row["payName"] = Temp.DisplayName;
+                Row["payEMail"] = Recipient.Address;
+                Row["payName"] = Recipient.DisplayName;
                 gDt.Rows.Add(Row);
             }
 
