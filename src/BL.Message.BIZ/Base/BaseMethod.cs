@@ -24,10 +24,10 @@ namespace BL.Message.BIZ.Base
         /// ]]></example> 
         public static void CopyColumn(this DataTable pSourceDt, string[] pSourceColumn, string[] pTargetColumn)
         {
-            int columnCount = pSourceColumn.Length;
-            int pTargetCount = pTargetColumn.Length;
+            int sourceCount = pSourceColumn.Length;
+            int targetCount = pTargetColumn.Length;
             // Pairs run only up to the shorter array, so extra source or target names are ignored.
-            int actualCount = columnCount > pTargetCount ? pTargetCount : columnCount;
+            int actualCount = sourceCount > targetCount ? targetCount : sourceCount;
             // A null table does nothing.
             if (pSourceDt != null)
             {
