@@ -24,24 +24,24 @@ namespace BL.Message.BIZ
                 try
                 {
                     // 検索結果格納用DataTableの作成
-                    DataTable dt1 = new DataTable();
+                    DataTable resultDt = new DataTable();
 
                     // DB処理結果DataTable
-                    DataTable dt2 = null;
+                    DataTable payNameDt = null;
 
                     // String配列の各要素に対して
-                    foreach (string s in pPayCode)
+                    foreach (string payCode in pPayCode)
                     {
                         // One query per code; an empty array returns an empty table, and a null
                         // array throws.
-                        dt2 = SQL.basPayName.SelectData(s);
+                        payNameDt = SQL.basPayName.SelectData(payCode);
                         // 検索結果をマージ
-                        dt1.Merge(dt2);
+                        resultDt.Merge(payNameDt);
                     }
                     ts.Complete();
 
                     // Returning inside the scope still disposes it after Complete has run.
-                    return dt1;
+                    return resultDt;
                 }
                 catch (Exception)
                 {
