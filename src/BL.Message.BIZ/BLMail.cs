@@ -734,7 +734,7 @@ namespace BL.Message.BIZ
                         //取得備份資料
                         DataTable mmsMessageInformation = BLMmsMessage.SelectData(0, 0);
                         // These two lookups supply the tables the new rows are added to.
-                        DataTable mmsSendedInfromation = BLMmsSended.SelectData(0, 0);
+                        DataTable mmsSendedInformation = BLMmsSended.SelectData(0, 0);
                         //取得序號
                         InsertMsm = MsDbFun.GetDbTableYearInc("mmsMessage", "msmYear", SysSessions.default_Year, "msmNo", 1, false, ref conn, ref tran_sq);
                         //創建信件資料
@@ -755,24 +755,24 @@ namespace BL.Message.BIZ
                         rw["msmAttachment"] = "";
                         mmsMessageInformation.Rows.Add(rw);
                         //製作傳送訊息檔
-                        DataRow rw1;
+                        DataRow rwSended;
                         // Recipients and codes pair up by index. payCode needs at least as many
                         // entries as pTo, or an index exception is caught and returned as the
                         // error text.
                         for (int j = 0; j < pTo.Count; j++)
                         {
-                            rw1 = mmsSendedInfromation.NewRow();
-                            rw1["msmYear"] = SysSessions.default_Year;
-                            rw1["msmNo"] = InsertMsm;
-                            rw1["payCode"] = payCode[j].ToString();
-                            rw1["msgGroupNo"] = msgGroupNo;
-                            rw1["msmEMail"] = pTo[j].Address;
-                            rw1["msmName"] = pTo[j].DisplayName;
-                            mmsSendedInfromation.Rows.Add(rw1);
+                            rwSended = mmsSendedInformation.NewRow();
+                            rwSended["msmYear"] = SysSessions.default_Year;
+                            rwSended["msmNo"] = InsertMsm;
+                            rwSended["payCode"] = payCode[j].ToString();
+                            rwSended["msgGroupNo"] = msgGroupNo;
+                            rwSended["msmEMail"] = pTo[j].Address;
+                            rwSended["msmName"] = pTo[j].DisplayName;
+                            mmsSendedInformation.Rows.Add(rwSended);
                         }
                         //備份
                         BLMmsMessage.InsertData(mmsMessageInformation);
-                        BLMmsSended.InsertData(mmsSendedInfromation);
+                        BLMmsSended.InsertData(mmsSendedInformation);
                         // Commits the SQL transaction first and then completes the scope. Any
                         // exception before Complete makes the scope roll back when it is disposed.
                         tran_sq.Commit();
