@@ -1,7 +1,7 @@
 using System.Transactions;
 
 
-using SSOBiz = DB.SSO.DAT;
+using SSODat = DB.SSO.DAT;
 
 namespace BL.SSO.Biz
 {
@@ -20,7 +20,7 @@ namespace BL.SSO.Biz
             bool is_exists = false;
             // The result comes straight from the data layer; this class adds no check of its own
             // on sEmpNo.
-            is_exists = new SSOBiz.SingleSignOnDB().Check_sysBaseUser_Exists_SSOUser(sEmpNo);
+            is_exists = new SSODat.SingleSignOnDB().Check_sysBaseUser_Exists_SSOUser(sEmpNo);
             return is_exists;
         }
         /// <summary>
@@ -32,7 +32,7 @@ namespace BL.SSO.Biz
             string excDepartNo = "";
             // Callers treat an empty string as "no mapping found", so the data layer's not-found
             // value must stay "" for SSOControlBiz to work.
-            excDepartNo = new SSOBiz.SingleSignOnDB().Check_codExchangeDepCode_Exists_excDepCode(excDepCode);
+            excDepartNo = new SSODat.SingleSignOnDB().Check_codExchangeDepCode_Exists_excDepCode(excDepCode);
             return excDepartNo;
         }
         /// <summary>
@@ -43,7 +43,7 @@ namespace BL.SSO.Biz
         {
             string sSaveDepNo = "";
             // Same rule as the exchange lookup: "" means the department name was not found.
-            sSaveDepNo = new SSOBiz.SingleSignOnDB().Check_codDepartName_Exists_DepName(sDepName);
+            sSaveDepNo = new SSODat.SingleSignOnDB().Check_codDepartName_Exists_DepName(sDepName);
             return sSaveDepNo;
         }
         /// <summary>
@@ -54,7 +54,7 @@ namespace BL.SSO.Biz
         {
             // The connection string is passed in by the caller, unlike the Check methods, which
             // take none.
-            new SSOBiz.SingleSignOnDB().Insert_sysBaseUser(tmpConnectionTxt, sSsoNo, sEmpNo, sEmpName, depCode);
+            new SSODat.SingleSignOnDB().Insert_sysBaseUser(tmpConnectionTxt, sSsoNo, sEmpNo, sEmpName, depCode);
         }
         /// <summary>
         /// 寫入 basPayName 
@@ -62,7 +62,7 @@ namespace BL.SSO.Biz
         /// <returns>沒有回傳值</returns>
         public void Insert_basPayName(string tmpConnectionTxt, string sSsoNo, string sEmpNo, string sEmpName, string depCode)
         {
-            new SSOBiz.SingleSignOnDB().Insert_basPayName(tmpConnectionTxt, sSsoNo, sEmpNo, sEmpName, depCode);
+            new SSODat.SingleSignOnDB().Insert_basPayName(tmpConnectionTxt, sSsoNo, sEmpNo, sEmpName, depCode);
         }
         /// <summary>
         /// 寫入 codDepartName 
@@ -71,7 +71,7 @@ namespace BL.SSO.Biz
         public void Insert_codDepartName(string tmpConnectionTxt, string sEmpName)
         {
             // The parameter named sEmpName is what gets written into codDepartName.
-            new SSOBiz.SingleSignOnDB().Insert_codDepartName(tmpConnectionTxt, sEmpName);
+            new SSODat.SingleSignOnDB().Insert_codDepartName(tmpConnectionTxt, sEmpName);
         }
         /// <summary>
         /// 寫入 codExchangeDepCode 
@@ -80,7 +80,7 @@ namespace BL.SSO.Biz
         public void Insert_codExchangeDepCode(string tmpConnectionTxt, string sEmpNo, string sEmpName)
         {
             // The two strings are passed to the data layer in the same order they arrive.
-            new SSOBiz.SingleSignOnDB().Insert_codExchangeDepCode(tmpConnectionTxt, sEmpNo, sEmpName);
+            new SSODat.SingleSignOnDB().Insert_codExchangeDepCode(tmpConnectionTxt, sEmpNo, sEmpName);
         }
     }
 }
