@@ -17,11 +17,9 @@ namespace BL.SSO.Biz
         /// <returns>Check Yes Or No.</returns>
         public bool Check_sysBaseUser_Exists_SSOUser(string sEmpNo)
         {
-            bool is_exists = false;
             // The result comes straight from the data layer; this class adds no check of its own
             // on sEmpNo.
-            is_exists = new SSODat.SingleSignOnDB().Check_sysBaseUser_Exists_SSOUser(sEmpNo);
-            return is_exists;
+            return new SSODat.SingleSignOnDB().Check_sysBaseUser_Exists_SSOUser(sEmpNo);
         }
         /// <summary>
         /// 檢核是否存在 excDepCode 
@@ -29,11 +27,9 @@ namespace BL.SSO.Biz
         /// <returns>對應的部門代碼</returns>
         public string Check_codExchangeDepCode_Exists_excDepCode(string excDepCode)
         {
-            string excDepartNo = "";
             // Callers treat an empty string as "no mapping found", so the data layer's not-found
             // value must stay "" for SSOControlBiz to work.
-            excDepartNo = new SSODat.SingleSignOnDB().Check_codExchangeDepCode_Exists_excDepCode(excDepCode);
-            return excDepartNo;
+            return new SSODat.SingleSignOnDB().Check_codExchangeDepCode_Exists_excDepCode(excDepCode);
         }
         /// <summary>
         /// 檢核是否存在 DepName 
@@ -41,10 +37,8 @@ namespace BL.SSO.Biz
         /// <returns>對應的部門代碼</returns>
         public string Check_codDepartName_Exists_DepName(string sDepName)
         {
-            string sSaveDepNo = "";
             // Same rule as the exchange lookup: "" means the department name was not found.
-            sSaveDepNo = new SSODat.SingleSignOnDB().Check_codDepartName_Exists_DepName(sDepName);
-            return sSaveDepNo;
+            return new SSODat.SingleSignOnDB().Check_codDepartName_Exists_DepName(sDepName);
         }
         /// <summary>
         /// 寫入 sysBaseUser 
