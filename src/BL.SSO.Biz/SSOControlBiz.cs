@@ -92,7 +92,7 @@ namespace BL.SSO.Biz
         /// </returns>
         public bool CheckSSOUser_And_InsertData(string sSsoNo, string sEmpNo, string sEmpName, string sDepNo, string sDepName)
         {
-            bool flag = false;
+            bool blResult = false;
             bool IsSsoUser = false;
             string exchangeDepNo = "";
             using (TransactionScope ts = new TransactionScope())
@@ -113,7 +113,7 @@ namespace BL.SSO.Biz
                     // Complete is reached both when a user was inserted and when one already
                     // existed, so true means "user present afterwards", not "inserted".
                     ts.Complete();
-                    flag = true;
+                    blResult = true;
                 }
                 catch (Exception)
                 {
@@ -121,7 +121,7 @@ namespace BL.SSO.Biz
                     // disposed.
                     throw;
                 }
-                return flag;
+                return blResult;
             }
         }
     }
