@@ -416,9 +416,7 @@ Public Class CheckTrlData
         mPcc.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         mPcc.Add(GetSqlParameter("@parAcpPayNo", parAcpPayNo, SqlDbType.SmallInt))
         
-        Dim dt As DataTable = GetDBTable(StrCm.ToString, mPcc, parSqlCn, parSqlTrans)
-
-        Return dt
+        Return GetDBTable(StrCm.ToString, mPcc, parSqlCn, parSqlTrans)
     End Function
 
     '更新派件資料的就緒代碼
