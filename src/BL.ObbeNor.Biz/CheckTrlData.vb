@@ -19,8 +19,8 @@ Public Class CheckTrlData
     ''' </summary>
     Public Shared Sub ChkTotalMoneyTrl2(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcmNo1 As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNoPrv As Integer, ByRef parTrlTotalMoney As Double ,Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing) 
         Dim strCm As String
-        Dim intAcpTrlMoney As Double = 0
-        Dim intTotalMoney As Double = 0
+        Dim dblAcpTrlMoney As Double = 0
+        Dim dblTotalMoney As Double = 0
         Dim mParameters As ParameterCollection
         
         strCm = " Select Sum(AcvMoney) From actPayVisa PV Where PV.acmYear=@parAcmYear And PV.acmNo=@parAcmNo And PV.acmNo1=@parAcmNo1 And PV.acpPayYear=@parAcpPayYear And PV.acpPayNoPrv=@parAcpPayNoPrv"
@@ -76,7 +76,7 @@ Public Class CheckTrlData
         mParameters.Add(GetSqlParameter("@parAcpPayNoPrv", parAcpPayNoPrv, SqlDbType.SmallInt))
 
         ' Appending "" before Val makes an empty or null result read as 0.
-        intTotalMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
+        dblTotalMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
 
 
         
@@ -150,19 +150,19 @@ Public Class CheckTrlData
         mParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         mParameters.Add(GetSqlParameter("@parAcpPayNoPrv", parAcpPayNoPrv, SqlDbType.SmallInt))
 
-        intAcpTrlMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
+        dblAcpTrlMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
 
         '> 回傳出差旅費總和到外部
-        parTrlTotalMoney = intAcpTrlMoney
+        parTrlTotalMoney = dblAcpTrlMoney
         
         ' parTrlTotalMoney is already set when this throws. Mismatch is tested first, so two zero
         ' totals pass here and are caught by the zero test below.
-        If intAcpTrlMoney <> intTotalMoney Then
+        If dblAcpTrlMoney <> dblTotalMoney Then
             Throw New Exception("出差旅費與動支金額不相等，請修改資料後再存檔。")
         End If
 
         ' After the equality test, one side being zero means both are.
-        If intAcpTrlMoney = 0 OrElse intTotalMoney = 0 Then
+        If dblAcpTrlMoney = 0 OrElse dblTotalMoney = 0 Then
             Throw New Exception("出差旅費和動支金額不得為零，請修改資料後再存檔。")
         End If
     End Sub
@@ -223,8 +223,8 @@ Public Class CheckTrlData
     Public Shared Sub ChkTotalMoney(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing)
       
         Dim strCm As String
-        Dim intAcpTrlMoney As Double = 0
-        Dim intTotalMoney As Double = 0
+        Dim dblAcpTrlMoney As Double = 0
+        Dim dblTotalMoney As Double = 0
         Dim mParameters As ParameterCollection
         
         strCm = " Select Sum(AcvMoney) From actPayVisa PV Where PV.acmYear=@parAcmYear And PV.acmNo=@parAcmNo And PV.acpPayYear=@parAcpPayYear And PV.acpPayNo=@parAcpPayNo"
@@ -235,7 +235,7 @@ Public Class CheckTrlData
         mParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         mParameters.Add(GetSqlParameter("@parAcpPayNo", parAcpPayNo, SqlDbType.SmallInt))
 
-        intTotalMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
+        dblTotalMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
 
         strCm = " Select Sum(acdMoney) From actPayDtlTrl PV Where PV.acmYear=@parAcmYear And PV.acmNo=@parAcmNo And PV.acpPayYear=@parAcpPayYear And PV.acpPayNo=@parAcpPayNo"
 
@@ -245,13 +245,13 @@ Public Class CheckTrlData
         mParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         mParameters.Add(GetSqlParameter("@parAcpPayNo", parAcpPayNo, SqlDbType.SmallInt))
 
-        intAcpTrlMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
+        dblAcpTrlMoney = Val(GetDBVal(strCm, mParameters, parSqlCn, parSqlTrans) & "")
 
-        If intAcpTrlMoney <> intTotalMoney Then
+        If dblAcpTrlMoney <> dblTotalMoney Then
             Throw New Exception("出差旅費與動支金額不相等，請修改資料後在存檔。")
         End If
 
-        If intAcpTrlMoney = 0 OrElse intTotalMoney = 0 Then
+        If dblAcpTrlMoney = 0 OrElse dblTotalMoney = 0 Then
             Throw New Exception("出差旅費和動支金額不得為零，請修改資料後在存檔。")
         End If
 
@@ -306,7 +306,7 @@ Public Class CheckTrlData
          
         '動支金額
         StrCm = " Select Sum(AcvMoney) From actPayVisa PV Where PV.acmYear=@parAcmYear And PV.acmNo=@parAcmNo And PV.acpPayYear=@parAcpPayYear And PV.acpPayNo=@parAcpPayNo"
-        Dim sngVisaMoney As Double = 0
+        Dim dblVisaMoney As Double = 0
         Dim mParameters As New ParameterCollection
 
         Dim strMsg As String = ""
@@ -315,7 +315,7 @@ Public Class CheckTrlData
         mParameters.Add(GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
         mParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         mParameters.Add(GetSqlParameter("@parAcpPayNo", parAcpPayNo, SqlDbType.SmallInt))
-        sngVisaMoney = GetDBVal(StrCm, mParameters, parSqlCn, parSqlTrans)
+        dblVisaMoney = GetDBVal(StrCm, mParameters, parSqlCn, parSqlTrans)
          
 
         '先查員工銀行帳號
@@ -338,7 +338,7 @@ Public Class CheckTrlData
         If HaveAccNo = False Then
             ' The limit is inclusive: 10000 goes to petty cash, while 10000.01 keeps kind "0".
             ' Without an account the process type is "0" whatever the amount.
-            If sngVisaMoney <= 10000 Then '小於等於一萬時，轉入零用金系統
+            If dblVisaMoney <= 10000 Then '小於等於一萬時，轉入零用金系統
                 AcpProdVisaKind_ = "1"
                 strMsg = "因為出差人員沒有銀行帳號(員工編號)，因此本筆資料將會進入零用金流程。"
             End If
