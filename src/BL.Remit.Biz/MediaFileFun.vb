@@ -285,7 +285,7 @@ Public Class MediaFileFun
         ' stays "12.50".
         If parDRSetting("rmdDataType").ToString = "1" Then
             '取小数点后的小数字符串，由于小数位数为0，因此取整数部分
-            tempStr = CStr(result).Split(".")
+            tempStr = result.Split(".")
             If tempStr.Length > 1 AndAlso Val(tempStr(1)) > 0 Then
                 result = tempStr(0) & "." & tempStr(1)
             Else
@@ -320,7 +320,7 @@ Public Class MediaFileFun
         ' value just gets the zeros appended, so an empty value gives "00".
         If parDRSetting("rmdDecimalDigits").ToString.ToMyInteger > 0 Then
             If IsNumeric(result) Then
-                tempStr = CStr(result).Split(".")
+                tempStr = result.Split(".")
                 If tempStr.Length > 1 AndAlso Val(tempStr(1)) > 0 Then
                     result = tempStr(0) & Left(tempStr(1) & New String("0", parDRSetting("rmdDecimalDigits").ToString.ToMyInteger), parDRSetting("rmdDecimalDigits").ToString.ToMyInteger)
                 Else
