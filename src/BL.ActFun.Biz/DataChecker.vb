@@ -19,11 +19,11 @@ Public Class DataChecker
                                                          ByVal parAcvBgtDepCode As String, _
                                                          Optional ByVal parSqlCn As System.Data.SqlClient.SqlConnection = Nothing, _
                                                          Optional ByVal parSqlTrans As System.Data.SqlClient.SqlTransaction = Nothing) As Integer
-        Dim tmpStr As String = Nothing
+        Dim sqlStr As String = Nothing
 
         ' Rows whose acvBgtDepCode is null fail the <> test and are not counted. The result is 0
         ' when no other unit has a row for the batch.
-        tmpStr = " Select * From actVisa Where acmYear=@parAcmYear And acmNo=@parAcmNo And acvBgtDepCode<>@parAcvBgtDepCode "
+        sqlStr = " Select * From actVisa Where acmYear=@parAcmYear And acmNo=@parAcmNo And acvBgtDepCode<>@parAcvBgtDepCode "
 
      
         Dim pc As New DBBaseTool.ParameterCollection
@@ -31,7 +31,7 @@ Public Class DataChecker
         pc.Add(DBSQLTool.GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
         pc.Add(DBSQLTool.GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
         pc.Add(DBSQLTool.GetSqlParameter("@parAcvBgtDepCode", parAcvBgtDepCode, SqlDbType.VarChar))
-        Dim mTable As DataTable = DBSQLTool.GetDBTable(tmpStr, pc, parSqlCn, parSqlTrans)
+        Dim mTable As DataTable = DBSQLTool.GetDBTable(sqlStr, pc, parSqlCn, parSqlTrans)
 
         ' Every matching row is loaded only to return the count.
         Return mTable.Rows.Count
@@ -47,11 +47,11 @@ Public Class DataChecker
                                                   ByVal parAcvBgtDepCode As String, _
                                                   Optional ByVal parSqlCn As System.Data.SqlClient.SqlConnection = Nothing, _
                                                   Optional ByVal parSqlTrans As System.Data.SqlClient.SqlTransaction = Nothing) As Integer
-        Dim tmpStr As String = Nothing
+        Dim sqlStr As String = Nothing
 
         ' A null unit-pass flag counts as not passed. Rows with a null acvBgtDepCode fail the <>
         ' test and are left out.
-        tmpStr = " Select * From actVisa V " & vbCrLf & _
+        sqlStr = " Select * From actVisa V " & vbCrLf & _
                  "       Join actMain M On V.acmYear=@parAcmYear And M.acmYear=@parAcmYear " & vbCrLf & _
                  "                       And V.acmYear=M.acmYear And V.acmNo=M.acmNo" & vbCrLf & _
                  "           Where V.acmYear=@parAcmYear And V.acmNo=@parAcmNo " & vbCrLf & _
@@ -61,7 +61,7 @@ Public Class DataChecker
         pc.Add(DBSQLTool.GetSqlParameter("@parAcmYear", parAcmYear, SqlDbType.SmallInt))
         pc.Add(DBSQLTool.GetSqlParameter("@parAcmNo", parAcmNo, SqlDbType.Int))
         pc.Add(DBSQLTool.GetSqlParameter("@parAcvBgtDepCode", parAcvBgtDepCode, SqlDbType.VarChar))
-        Dim mTable As DataTable = DBSQLTool.GetDBTable(tmpStr, pc, parSqlCn, parSqlTrans)
+        Dim mTable As DataTable = DBSQLTool.GetDBTable(sqlStr, pc, parSqlCn, parSqlTrans)
 
         Return mTable.Rows.Count
 
