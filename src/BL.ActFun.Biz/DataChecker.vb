@@ -71,8 +71,6 @@ Public Class DataChecker
                                                ByVal parActAddPrvFlag As Integer, _
                                                ByVal parUsrNo As Integer, _
                                                ByVal parUsePowerNo As Integer, ByVal parUseDate As String) As Integer
-        Dim tmpRetVal As Integer
-
         ' The integer arguments are written into the SQL text. Only the two strings are sent as
         ' VarChar parameters.
         Dim totalStr As String = "SELECT dbo.fn_ChkActNotPowerCnt(" & parAcmYear & ", @parAcmWordNum," & _
@@ -88,8 +86,7 @@ Public Class DataChecker
         Dim tmpSqlCn As SqlConnection = Nothing
         Dim tmpSqlTrans As SqlTransaction = Nothing
 
-        tmpRetVal = StrFun.atoi(MsDbFun.GetDbVal(totalStr, pc, tmpSqlCn, tmpSqlTrans, -1))
-        Return tmpRetVal
+        Return StrFun.atoi(MsDbFun.GetDbVal(totalStr, pc, tmpSqlCn, tmpSqlTrans, -1))
     End Function
 
 End Class
