@@ -69,21 +69,21 @@ Public Class codDepartName
         End If
 
 
-        Dim dt_Month As DataTable
+        Dim dt As DataTable
 
         ' Modes "2" and "3" load every department; any other mode loads only the rows for
         ' parDepCode.
         If isAdmin Then
-            dt_Month = DB.BasicData.DAT.codDepartName.GetUserDepNameDT(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.Name)
+            dt = DB.BasicData.DAT.codDepartName.GetUserDepNameDT(Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.Name)
         Else
-            dt_Month = DB.BasicData.DAT.codDepartName.GetUserDepNameDT(parDepCode, Nothing, Nothing, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.Name)
+            dt = DB.BasicData.DAT.codDepartName.GetUserDepNameDT(parDepCode, Nothing, Nothing, Nothing, Nothing, Nothing, DB.BasicData.DAT.codDepartName.ShowNameType.Name)
         End If
 
 
         If parEmptyTxtFlag = True Then
-            BindData(parDDL, dt_Month, CTRL_EMPTY_TEXT, Nothing, False, False)
+            BindData(parDDL, dt, CTRL_EMPTY_TEXT, Nothing, False, False)
         Else
-            BindData(parDDL, dt_Month, Nothing, Nothing, False, False)
+            BindData(parDDL, dt, Nothing, Nothing, False, False)
         End If
 
 
