@@ -20,7 +20,7 @@ Public Class codOutlayCode
         Dim parFields As String = " DISTINCT  LTRIM(STR(A.codCodeVer))+':'+A.oulOutlayCode as Code, A.oulOutlayCode+ '   '+ A.oulOutlayName as Name "
 
         ' Only outlays of Default_Year are listed.
-        dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(parFields, Default_Year, Nothing, Nothing, Nothing, Nothing, Nothing, ":", False, CStr(1), Nothing, Nothing)
+        dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(parFields, Default_Year, Nothing, Nothing, Nothing, Nothing, Nothing, ":", False, "1", Nothing, Nothing)
 
         If parEmptyTxtFlag = True Then
             BindData(parDDL, dt, CTRL_EMPTY_TEXT, Nothing, False, False)
@@ -40,7 +40,7 @@ Public Class codOutlayCode
         Dim dt As DataTable
         Dim parFields As String = " DISTINCT  LTRIM(STR(A.codCodeVer))+':'+A.oulOutlayCode as Code, A.oulOutlayCode+ '   '+ A.oulOutlayName as Name "
 
-        dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(parFields, Default_Year, Nothing, Nothing, Nothing, Nothing, Nothing, ":", False, CStr(1), parWhereTxt, Nothing)
+        dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanOutlayDT(parFields, Default_Year, Nothing, Nothing, Nothing, Nothing, Nothing, ":", False, "1", parWhereTxt, Nothing)
 
         If parEmptyTxtFlag = True Then
             BindData(parDDL, dt, CTRL_EMPTY_TEXT, Nothing, False, False)

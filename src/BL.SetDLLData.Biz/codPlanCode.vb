@@ -19,7 +19,7 @@ Public Class codPlanCode
 
         ' "_" matches exactly one character, so categories need at least two characters ending in
         ' "2". "A2" matches, "2" alone does not. parWhere is empty and adds nothing.
-        dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanDT(Nothing, Default_Year, Nothing, Nothing, Nothing, Nothing, ":", False, CStr(1), " A.plnCategory Like '%_2'" & parWhere, Nothing, False, False)
+        dt = DB.LSBAct.DAT.BaseCodeDT.GetDepPlanDT(Nothing, Default_Year, Nothing, Nothing, Nothing, Nothing, ":", False, "1", " A.plnCategory Like '%_2'" & parWhere, Nothing, False, False)
 
         If parEmptyTxtFlag = True Then
             BindData(parDDL, dt, CTRL_EMPTY_TEXT, Nothing, False, False)
