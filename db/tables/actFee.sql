@@ -1,4 +1,4 @@
--- Fee applications (005 actFee DataModel), keyed by year and fee number; acmNo links the case.
+-- Fee applications (BL.Act.WS actFee DataModel), keyed by year and fee number; acmNo links the case.
 CREATE TABLE actFee (
     acmYear int NOT NULL,
     acpFeeNo int NOT NULL,

@@ -1,4 +1,4 @@
--- Meeting meals of a case (005 actMeetingMeal DataModel).
+-- Meeting meals of a case (BL.Act.WS actMeetingMeal DataModel).
 CREATE TABLE actMeetingMeal (
     acmYear int NOT NULL,
     acmNo int NOT NULL,

@@ -1,4 +1,4 @@
--- Payment methods of a payment (005 actPayAttPaidFrom DataModel): acpOption 0-10, 6 = instalment (acpWho its number, acpWho2 the amount, acpWho3 the memo).
+-- Payment methods of a payment (BL.Act.WS actPayAttPaidFrom DataModel): acpOption 0-10, 6 = instalment (acpWho its number, acpWho2 the amount, acpWho3 the memo).
 CREATE TABLE actPayAttPaidFrom (
     acmYear int NOT NULL,
     acmNo int NOT NULL,

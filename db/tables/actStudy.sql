@@ -1,4 +1,4 @@
--- Study-subsidy applications (005 actStudy DataModel), keyed by year and application number.
+-- Study-subsidy applications (BL.Act.WS actStudy DataModel), keyed by year and application number.
 CREATE TABLE actStudy (
     acmYear int NOT NULL,
     acpStdNo int NOT NULL,

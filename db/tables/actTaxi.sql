@@ -1,4 +1,4 @@
--- Taxi-fare claims (005 actTaxi DataModel): claim and detail line per year.
+-- Taxi-fare claims (BL.Act.WS actTaxi DataModel): claim and detail line per year.
 CREATE TABLE actTaxi (
     acmYear int NOT NULL,
     acpTaxiNo int NOT NULL,

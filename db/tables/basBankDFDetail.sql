@@ -1,4 +1,4 @@
--- Bank transfer-file layouts: the fields of each line (006).
+-- Bank transfer-file layouts: the fields of each line (BL.Emp.BIZ).
 CREATE TABLE basBankDFDetail (
     BankNo varchar(50) NOT NULL,
     OrderNo int NOT NULL,

@@ -1,4 +1,4 @@
--- Bank transfer-file layouts: the header of each bank's layout (006).
+-- Bank transfer-file layouts: the header of each bank's layout (BL.Emp.BIZ).
 CREATE TABLE basBankDFTop (
     BankNo varchar(50) NOT NULL,
     BankName nvarchar(100) NULL,

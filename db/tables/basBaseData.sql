@@ -1,4 +1,4 @@
--- The organisation's base data (006).
+-- The organisation's base data (BL.Emp.BIZ).
 CREATE TABLE basBaseData (
     basCode varchar(10) NOT NULL,
     basName nvarchar(100) NULL,

@@ -1,4 +1,4 @@
--- Rewards and punishments of employees (006).
+-- Rewards and punishments of employees (BL.Emp.BIZ).
 CREATE TABLE basEmpRPData (
     empCode varchar(50) NOT NULL,
     RPDate datetime NOT NULL,

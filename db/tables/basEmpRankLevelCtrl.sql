@@ -1,4 +1,4 @@
--- Rank-level control: the rate (rlcRate, a fraction) of a rank and level (006).
+-- Rank-level control: the rate (rlcRate, a fraction) of a rank and level (BL.Emp.BIZ).
 CREATE TABLE basEmpRankLevelCtrl (
     rlcRankCode varchar(10) NOT NULL,
     rlcLevelCode varchar(10) NOT NULL,

@@ -1,4 +1,4 @@
--- Training records of employees; a group (traGroupNo) is entered together (006).
+-- Training records of employees; a group (traGroupNo) is entered together (BL.Emp.BIZ).
 CREATE TABLE basEmpTraing (
     traNo varchar(20) NOT NULL,
     traGroupNo varchar(20) NULL,

@@ -1,4 +1,4 @@
--- Employees (006).
+-- Employees (BL.Emp.BIZ).
 CREATE TABLE basEmployee (
     empCode varchar(50) NOT NULL,
     empName nvarchar(100) NULL,

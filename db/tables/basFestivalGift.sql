@@ -1,4 +1,4 @@
--- Festival gifts (006).
+-- Festival gifts (BL.Emp.BIZ).
 CREATE TABLE basFestivalGift (
     formYearMon varchar(50) NOT NULL,
     empCode varchar(50) NOT NULL,

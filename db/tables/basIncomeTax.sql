@@ -1,4 +1,4 @@
--- Income-tax index (本國人所得索引檔): one row per year, payee, income class and tax kind, as the withholding media file reports it (006).
+-- Income-tax index (本國人所得索引檔): one row per year, payee, income class and tax kind, as the withholding media file reports it (BL.Emp.BIZ).
 CREATE TABLE basIncomeTax (
     IncomYear varchar(4) NOT NULL,
     IncomID varchar(20) NOT NULL,

@@ -1,4 +1,4 @@
--- Payment details of the withholding statements (本國人給付扣繳憑單明細檔), per month (IncomYearMon, yyyyMM) (006).
+-- Payment details of the withholding statements (本國人給付扣繳憑單明細檔), per month (IncomYearMon, yyyyMM) (BL.Emp.BIZ).
 CREATE TABLE basIncomeTaxDetail (
     IncomYearMon varchar(6) NOT NULL,
     IncomID varchar(20) NOT NULL,

@@ -1,4 +1,4 @@
--- Insurance payments per month, kind and insured member (006).
+-- Insurance payments per month, kind and insured member (BL.Emp.BIZ).
 CREATE TABLE basInsPayData (
     YearMon varchar(6) NOT NULL,
     InsKind varchar(10) NOT NULL,

@@ -1,4 +1,4 @@
--- Pay kinds: 010 binds SELECT * to a list, the first column as value, the second as text.
+-- Pay kinds: BL.SetDLLData.Biz binds SELECT * to a list, the first column as value, the second as text.
 CREATE TABLE basPayKindName (
     pknPayKind varchar(10) NOT NULL,
     pknPayKindName nvarchar(50) NULL,

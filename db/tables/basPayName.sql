@@ -1,4 +1,4 @@
--- Payees: pay names and their period (columns of 006's DataModel basPayName).
+-- Payees: pay names and their period (columns of BL.Emp.BIZ's DataModel basPayName).
 CREATE TABLE basPayName (
     payCode varchar(20) NOT NULL,
     empCode varchar(20) NULL,

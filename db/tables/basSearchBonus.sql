@@ -1,4 +1,4 @@
--- Annual bonus query table (006).
+-- Annual bonus query table (BL.Emp.BIZ).
 CREATE TABLE basSearchBonus (
     formYearMon varchar(50) NOT NULL,
     empCode varchar(50) NOT NULL,

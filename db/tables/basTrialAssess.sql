@@ -1,4 +1,4 @@
--- Probation assessments: per month (formYearMon), employee and assessment number (trlNo) (006).
+-- Probation assessments: per month (formYearMon), employee and assessment number (trlNo) (BL.Emp.BIZ).
 CREATE TABLE basTrialAssess (
     formYearMon varchar(6) NOT NULL,
     empCode varchar(50) NOT NULL,

@@ -1,4 +1,4 @@
--- Over-budget control rules (007 writes them, 004 reads them): one rule per (codCodeVer, chsNo, chkNo);
+-- Over-budget control rules (BL.Budget.BIZ writes them, BL.ActBudgetCheck.Biz reads them): one rule per (codCodeVer, chsNo, chkNo);
 -- a blank or NULL code matches any value.
 CREATE TABLE chkActBgtCode (
     codCodeVer int NOT NULL,

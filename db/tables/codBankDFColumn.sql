@@ -1,4 +1,4 @@
--- Field codes of the bank transfer-file layouts (006).
+-- Field codes of the bank transfer-file layouts (BL.Emp.BIZ).
 CREATE TABLE codBankDFColumn (
     cbcCode varchar(50) NOT NULL,
     cbcName nvarchar(100) NULL,

@@ -1,4 +1,4 @@
--- Appraisal-category codes (006).
+-- Appraisal-category codes (BL.Emp.BIZ).
 CREATE TABLE codClassData (
     clsCode varchar(10) NOT NULL,
     clsName nvarchar(100) NULL,

@@ -1,4 +1,4 @@
--- Countries (006).
+-- Countries (BL.Emp.BIZ).
 CREATE TABLE codCountryData (
     ctryCode varchar(10) NOT NULL,
     ctryName nvarchar(100) NULL,

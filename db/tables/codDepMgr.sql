@@ -1,4 +1,4 @@
--- Department managers (006).
+-- Department managers (BL.Emp.BIZ).
 CREATE TABLE codDepMgr (
     dptCode varchar(50) NOT NULL,
     payCode varchar(50) NOT NULL,

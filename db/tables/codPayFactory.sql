@@ -1,4 +1,4 @@
--- Vendors (005 codPayFactory DataModel); cpfCode (tax ID) is kept unique by BLPayFactory.
+-- Vendors (BL.Act.WS codPayFactory DataModel); cpfCode (tax ID) is kept unique by BLPayFactory.
 CREATE TABLE codPayFactory (
     cpfNo int NOT NULL,
     cpfCode nvarchar(255) NULL,

@@ -1,4 +1,4 @@
--- Project details of a plan code (005 codPlanCodeDtl DataModel).
+-- Project details of a plan code (BL.Act.WS codPlanCodeDtl DataModel).
 CREATE TABLE codPlanCodeDtl (
     codCodeVer int NOT NULL,
     plnPlanCode nvarchar(20) NOT NULL,

@@ -1,4 +1,4 @@
--- Reward and punishment codes (006).
+-- Reward and punishment codes (BL.Emp.BIZ).
 CREATE TABLE codRPData (
     RPCode varchar(50) NOT NULL,
     RPName nvarchar(100) NULL,

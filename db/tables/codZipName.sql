@@ -1,4 +1,4 @@
--- Postal codes and their places by level (006).
+-- Postal codes and their places by level (BL.Emp.BIZ).
 CREATE TABLE codZipName (
     zipCode varchar(10) NOT NULL,
     zipLevel varchar(10) NULL,

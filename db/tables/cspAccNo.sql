@@ -1,4 +1,4 @@
--- Paying bank accounts and their default transfer fee (006).
+-- Paying bank accounts and their default transfer fee (BL.Emp.BIZ).
 CREATE TABLE cspAccNo (
     AccNo varchar(10) NOT NULL,
     accName nvarchar(100) NULL,

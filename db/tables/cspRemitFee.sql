@@ -1,4 +1,4 @@
--- Transfer fee of a paying bank per payee bank (006).
+-- Transfer fee of a paying bank per payee bank (BL.Emp.BIZ).
 CREATE TABLE cspRemitFee (
     AccNo varchar(10) NOT NULL,
     BillBankNo varchar(10) NOT NULL,

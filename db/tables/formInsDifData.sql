@@ -1,4 +1,4 @@
--- Insurance differences (險別參加起訖異動檔) per month, kind and insured member, with the salary batch that settled them (006).
+-- Insurance differences (險別參加起訖異動檔) per month, kind and insured member, with the salary batch that settled them (BL.Emp.BIZ).
 CREATE TABLE formInsDifData (
     YearMon varchar(6) NOT NULL,
     InsKind varchar(10) NOT NULL,

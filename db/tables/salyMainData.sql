@@ -1,4 +1,4 @@
--- Salary master: one row per month (empYearMon, yyyyMM), employee and salary batch (SalaryCode 'kkk-bb'), with the payee's bank and the remittance (006).
+-- Salary master: one row per month (empYearMon, yyyyMM), employee and salary batch (SalaryCode 'kkk-bb'), with the payee's bank and the remittance (BL.Emp.BIZ).
 CREATE TABLE salyMainData (
     empYearMon varchar(6) NOT NULL,
     empCode varchar(50) NOT NULL,

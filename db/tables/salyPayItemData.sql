@@ -1,4 +1,4 @@
--- Salary pay items of each salary row (payItemNO, its source payItemNOSour, the amount) (006).
+-- Salary pay items of each salary row (payItemNO, its source payItemNOSour, the amount) (BL.Emp.BIZ).
 CREATE TABLE salyPayItemData (
     empYearMon varchar(6) NOT NULL,
     empCode varchar(50) NOT NULL,

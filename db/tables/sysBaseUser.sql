@@ -1,4 +1,4 @@
--- Login users (columns of 006's DataModel sysBaseUser).
+-- Login users (columns of BL.Emp.BIZ's DataModel sysBaseUser).
 CREATE TABLE sysBaseUser (
     PK_usrNo int NOT NULL,
     usrAlias nvarchar(50) NULL,

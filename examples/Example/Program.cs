@@ -19,31 +19,31 @@ static class Program
             "INSERT INTO actMain (acmYear, acmNo, acmWordNum, acmUnitPassFlag) VALUES (112, 1, 'W-1', '1')",
             "INSERT INTO actVisa (acmYear, acmNo, acvNo, acvBgtDepCode, acvPlanCode, acvOutlayYear, acvOutlayCode, acvMoney) VALUES " +
             "(112, 1, 1, 'D01', 'P1', 112, '5101', 600), (112, 1, 2, 'D02', 'P1', 112, '5102', 400)");
-        Console.WriteLine("008 other units' lines of voucher 112-1 for D01: " + BL.ActFun.Biz.DataChecker.CheckAutoDepPassByDepUser(112, 1, "D01"));
+        Console.WriteLine("BL.ActFun.Biz: other units' lines of voucher 112-1 for D01: " + BL.ActFun.Biz.DataChecker.CheckAutoDepPassByDepUser(112, 1, "D01"));
 
         Sql("DELETE FROM codDepartName", "INSERT INTO codDepartName (dptCode, dptName) VALUES ('D01', 'Accounting'), ('D02', 'Personnel')");
         var ddl = new DropDownList();
         BL.SetDLLData.Biz.codDepartName.LoadDDLDepName(ref ddl, "2", "D02", true);
-        Console.WriteLine("010 departments: " + string.Join(", ", ddl.Items.Cast<ListItem>().Select(i => i.Value + "=" + i.Text)) + "; selected " + ddl.SelectedValue);
+        Console.WriteLine("BL.SetDLLData.Biz: departments: " + string.Join(", ", ddl.Items.Cast<ListItem>().Select(i => i.Value + "=" + i.Text)) + "; selected " + ddl.SelectedValue);
 
         Sql("DELETE FROM actPayVisa", "DELETE FROM actPayDtlTrl",
             "INSERT INTO actPayVisa (acmYear, acmNo, acmNo1, acvNo, acpPayYear, acpPayNo, acpPayNoPrv, acvMoney) VALUES (112, 1, 0, 1, 112, 1, 1, 1000)",
             "INSERT INTO actPayDtlTrl (acmYear, acmNo, acmNo1, acpPayYear, acpPayNo, acpPayNoPrv, acpTrlNo, acdNo, acdTrlTAir, acdTrlStay) VALUES (112, 1, 0, 112, 1, 1, 1, 1, 700, 300)");
         double trl = 0;
         BL.ObbeNor.Biz.CheckTrlData.ChkTotalMoneyTrl2(112, 1, 0, 112, 1, ref trl);
-        Console.WriteLine("001 travel total of pay 112-1 equals its visas: " + trl);
+        Console.WriteLine("BL.ObbeNor.Biz: travel total of pay 112-1 equals its visas: " + trl);
 
         var codes = BL.ActBudgetCheck.Biz.ActDataFun.GetActVisaDT(112, 1);
-        Console.WriteLine("004 budget-code set of case 112-1: " + string.Join("; ", codes.Rows.Cast<DataRow>().Select(r => r["acvPlanCode"] + "/" + r["acvOutlayCode"] + "/" + r["acvBgtDepCode"])));
+        Console.WriteLine("BL.ActBudgetCheck.Biz: budget-code set of case 112-1: " + string.Join("; ", codes.Rows.Cast<DataRow>().Select(r => r["acvPlanCode"] + "/" + r["acvOutlayCode"] + "/" + r["acvBgtDepCode"])));
 
         Sql("DELETE FROM chkActBgtCode", "DELETE FROM codOutlayCode", "INSERT INTO codOutlayCode (codCodeVer, oulOutlayCode, oulOutlayName) VALUES (112, '5101', 'Travel')");
         BL.Budget.BIZ.BLBudget.InitCheckOverBgtConfigDataByOutlayCode();
-        Console.WriteLine("007 seeded control rule: " + Sql1("SELECT CAST(codCodeVer AS varchar) + '-' + CAST(chsNo AS varchar) + ' ' + chkOulCode FROM chkActBgtCode"));
+        Console.WriteLine("BL.Budget.BIZ: seeded control rule: " + Sql1("SELECT CAST(codCodeVer AS varchar) + '-' + CAST(chsNo AS varchar) + ' ' + chkOulCode FROM chkActBgtCode"));
 
         Sql("DELETE FROM actPay", "INSERT INTO actPay (acmYear, acmNo, acpPayYear, acpPayNo, acmNo1, acpPayNoPrv, acpMoney, acpType) VALUES (112, 1, 112, 1, 0, 1, 1000, '2')",
             "UPDATE actPayVisa SET acvOutlayYear = 112, acvOutlayCode = '5101'");
         var list = BL.Act.WS.BLRptGen11.GetPrintData(112, 1, 112, 1, 1, 0, 0, null).Tables[0];
-        Console.WriteLine("005 outlay list of pay 112-1: " + string.Join("; ", list.Rows.Cast<DataRow>().Select(r => r["DataNo"] + " " + r["用途別名稱"] + " " + r["CTotalMoney"])));
+        Console.WriteLine("BL.Act.WS: outlay list of pay 112-1: " + string.Join("; ", list.Rows.Cast<DataRow>().Select(r => r["DataNo"] + " " + r["用途別名稱"] + " " + r["CTotalMoney"])));
 
         Sql("DELETE FROM mmsGroupMember", "DELETE FROM mmsGroupName", "DELETE FROM mmsMsgTemplate", "DELETE FROM basPayName",
             "INSERT INTO basPayName (payCode, payName, payEMail) VALUES ('A01', 'Lin', 'lin@example.com')",
@@ -53,7 +53,7 @@ static class Program
         var mail = new DirectoryInfo(PickupDirectory()).GetFiles("*.eml").OrderBy(f => f.LastWriteTimeUtc).Last();
         string body = File.ReadAllText(mail.FullName).Split(new[] { "\r\n\r\n" }, 2, StringSplitOptions.None)[1].Trim();
         try { body = System.Text.Encoding.UTF8.GetString(Convert.FromBase64String(body)); } catch (FormatException) { }
-        Console.WriteLine("002 template mail (" + (error == "" ? "sent" : error) + "): " + body);
+        Console.WriteLine("BL.Message.BIZ: template mail (" + (error == "" ? "sent" : error) + "): " + body);
 
         Sql("DELETE FROM rmtMediaDetail", "DELETE FROM rmtMediaFile", "INSERT INTO rmtMediaFile (rmfNo, rmfFileName, rmfYearFormat) VALUES (1, 'PAY', 0)",
             "INSERT INTO rmtMediaDetail (rmfNo, rmdNo, rmdRowPosition, rmdDBFieldName, rmdDataType, rmdDecimalDigits, rmdFieldLength, rmdFillContent, rmdAlignment) VALUES " +
@@ -61,7 +61,7 @@ static class Program
         var payees = new DataTable();
         payees.Columns.Add("acct"); payees.Columns.Add("amt");
         payees.Rows.Add("12345", "1000.5"); payees.Rows.Add("67890", "20.05");
-        Console.Write("003 media file:\n" + BL.Remit.Biz.MediaFileFun.GetMediaFile(1, ref payees));
+        Console.Write("BL.Remit.Biz: media file:\n" + BL.Remit.Biz.MediaFileFun.GetMediaFile(1, ref payees));
 
         Sql("DELETE FROM salyMainData", "DELETE FROM basBankDFTop", "DELETE FROM basBankDFDetail", "DELETE FROM codBankDFColumn", "DELETE FROM cspAccNo",
             "INSERT INTO salyMainData (empYearMon, empCode, SalaryCode, empPayr, paydBankSubNo, empPostAcc, paydDepositor) VALUES ('202305', 'E1', '010-01', 30000, '0040123', '11112222', 'Lin')",
@@ -70,12 +70,12 @@ static class Program
             "INSERT INTO basBankDFDetail (BankNo, OrderNo, RowPosition, VariableName, FieldSize, DecimalNum, Alignment, FillContent) VALUES ('0040001', 1, '1', '01', 14, NULL, '2', '0'), ('0040001', 2, '1', '03', 10, 2, '2', '0')",
             "INSERT INTO cspAccNo (AccNo, accFee) VALUES ('004', 10)");
         bool doubleBytes;
-        Console.Write("006 bank transfer file:\n" + BL.Emp.BIZ.BLSaly.ExportData(new System.Collections.Generic.Dictionary<string, string> { { "EmpProvideKind", "010" },
+        Console.Write("BL.Emp.BIZ: bank transfer file:\n" + BL.Emp.BIZ.BLSaly.ExportData(new System.Collections.Generic.Dictionary<string, string> { { "EmpProvideKind", "010" },
             { "empRemitbat", "01" }, { "empRemitdate", "2023/05/10" }, { "empRemitNO", "R1" }, { "RemitName", "Example" }, { "tranType", "1" } }, out doubleBytes));
 
         Sql("DELETE FROM sysBaseUser", "DELETE FROM codExchangeDepCode", "INSERT INTO codExchangeDepCode (excDepCode, depCode) VALUES ('SSO-D01', 'D01')");
         new BL.SSO.Biz.SSOControlBiz().CheckSSOUser_And_InsertData("S-1", "E001", "Lin", "SSO-D01", "Accounting");
-        Console.WriteLine("009 provisioned user: " + Sql1("SELECT empCode + ' ' + usrName + ' ' + depCode FROM sysBaseUser"));
+        Console.WriteLine("BL.SSO.Biz: provisioned user: " + Sql1("SELECT empCode + ' ' + usrName + ' ' + depCode FROM sysBaseUser"));
     }
 
     // The web host's part: a current request with a session holding the working year.

@@ -25,7 +25,7 @@ namespace MyLibrary
             return Convert.ToString(v, CultureInfo.InvariantCulture);
         }
 
-        // ---- 005 ----
+        // ---- BL.Act.WS ----
         /// <summary>The major version the server reports at login (8 = SQL Server 2000, 9 = 2005, 10 = 2008 ...).</summary>
         public static int GetSqlServerVersion()
         {
@@ -79,7 +79,7 @@ namespace MyLibrary
             }
         }
 
-        // ---- 005 ----
+        // ---- BL.Act.WS ----
         /// <summary>Copies the values of the columns the two rows share from pSource into the row.</summary>
         public static void SetValue(this DataRow pRow, DataRow pSource)
         {
@@ -98,7 +98,7 @@ namespace MyLibrary
         }
     }
 
-    // ---- 006 (BL.Emp.BIZ) ----
+    // ---- BL.Emp.BIZ ----
     public static partial class ObjectExt
     {
         /// <summary>A date's parts as text: YYY the ROC year (3 digits), YYYY the Western year, MM and DD (2 digits).</summary>

@@ -71,7 +71,7 @@ namespace ToolsFun
         }
     }
 
-    // ---- 005 ----
+    // ---- BL.Act.WS ----
     public static class WebDateFun
     {
         /// <summary>A date text as the Gregorian "yyyy/MM/dd" (pKind 0, the kind the callers use): a ROC year (below 1911,
