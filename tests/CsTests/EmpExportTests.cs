@@ -10,7 +10,7 @@ using Crud = BL.Emp.BIZ.CRUD;
 
 namespace CsTests
 {
-    /// <summary>006's export jobs (006.1-006.8): May 2024 (113/05) salary batch 010-01 of E1 (payee at the paying bank 004) and E2 (at bank 812).</summary>
+    /// <summary>BL.Emp.BIZ's export jobs: May 2024 (113/05) salary batch 010-01 of E1 (payee at the paying bank 004) and E2 (at bank 812).</summary>
     public class EmpExportTests
     {
         static readonly Encoding Big5 = Encoding.GetEncoding(950);
@@ -44,7 +44,7 @@ namespace CsTests
 
         static string[] Lines(string text) => text.Split(new[] { Environment.NewLine }, StringSplitOptions.RemoveEmptyEntries);
 
-        /// <summary>The line's bytes (Big5) from pStart on, as text.</summary>
+        /// <summary>The line's bytes (Big5) from start on, as text.</summary>
         static string Bytes(string line, int start, int length) => Big5.GetString(Big5.GetBytes(line), start, length);
 
         static string Val(string sql) { using (var cn = new SqlConnection(Db.ConnStr)) { cn.Open(); return Convert.ToString(new SqlCommand(sql, cn).ExecuteScalar()); } }

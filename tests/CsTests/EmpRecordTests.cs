@@ -9,7 +9,7 @@ using Crud = BL.Emp.BIZ.CRUD;
 
 namespace CsTests
 {
-    /// <summary>006's record-keeping jobs (006.9-006.24) on employees E1, E2 (department D1), E3 (D1, left) and E4 (D2).</summary>
+    /// <summary>BL.Emp.BIZ's record-keeping jobs on employees E1, E2 (department D1), E3 (D1, left) and E4 (D2).</summary>
     public class EmpRecordTests
     {
         public EmpRecordTests()
