@@ -301,117 +301,117 @@ namespace BL.Emp.BIZ.CRUD
                 searchKey = "empCode";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.empCode LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.empCode LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPDateS";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPDate >= '", EscapeSqlValue(pSearchValue[searchKey]), "' ", Environment.NewLine);
+                    wheresql += "AND A.RPDate >= '" + EscapeSqlValue(pSearchValue[searchKey]) + "' " + Environment.NewLine;
                 }
                 searchKey = "RPDateE";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPDate <= '", EscapeSqlValue(pSearchValue[searchKey]), "' ", Environment.NewLine);
+                    wheresql += "AND A.RPDate <= '" + EscapeSqlValue(pSearchValue[searchKey]) + "' " + Environment.NewLine;
                 }
                 searchKey = "RPCode";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPCode LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPCode LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPKind";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPKind LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPKind LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPGroupNo";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPGroupNo LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPGroupNo LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPMoney";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPMoney LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPMoney LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPMemo";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPMemo LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPMemo LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPCount";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPCount LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPCount LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPDay";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPDay LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPDay LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPClassCode";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPClassCode LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPClassCode LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPPay";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPPay LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPPay LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPMagPay";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPMagPay LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPMagPay LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "RPEmailFlag";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.RPEmailFlag LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.RPEmailFlag LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "empYearMon";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.empYearMon LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.empYearMon LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "SalaryCode";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.SalaryCode LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.SalaryCode LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "empRemitDateS";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.empRemitDate >= '", EscapeSqlValue(pSearchValue[searchKey]), "' ", Environment.NewLine);
+                    wheresql += "AND A.empRemitDate >= '" + EscapeSqlValue(pSearchValue[searchKey]) + "' " + Environment.NewLine;
                 }
                 searchKey = "empRemitDateE";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.empRemitDate <= '", EscapeSqlValue(pSearchValue[searchKey]), "' ", Environment.NewLine);
+                    wheresql += "AND A.empRemitDate <= '" + EscapeSqlValue(pSearchValue[searchKey]) + "' " + Environment.NewLine;
                 }
                 searchKey = "empRemitNo";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.empRemitNo LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.empRemitNo LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "empRemitbat";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.empRemitbat LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.empRemitbat LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 searchKey = "ModifyDTimeS";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.ModifyDTime >= '", EscapeSqlValue(pSearchValue[searchKey]), "' ", Environment.NewLine);
+                    wheresql += "AND A.ModifyDTime >= '" + EscapeSqlValue(pSearchValue[searchKey]) + "' " + Environment.NewLine;
                 }
                 searchKey = "ModifyDTimeE";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.ModifyDTime <= '", EscapeSqlValue(pSearchValue[searchKey]), "' ", Environment.NewLine);
+                    wheresql += "AND A.ModifyDTime <= '" + EscapeSqlValue(pSearchValue[searchKey]) + "' " + Environment.NewLine;
                 }
                 searchKey = "ModifyUser";
                 if (pSearchValue.ContainsKey(searchKey) && !string.IsNullOrEmpty(pSearchValue[searchKey]))
                 {//1
-                    wheresql += string.Concat("AND A.ModifyUser LIKE '%", EscapeSqlValue(pSearchValue[searchKey]), "%' ", Environment.NewLine);
+                    wheresql += "AND A.ModifyUser LIKE '%" + EscapeSqlValue(pSearchValue[searchKey]) + "%' " + Environment.NewLine;
                 }
                 #endregion
             }
