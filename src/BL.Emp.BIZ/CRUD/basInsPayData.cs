@@ -13,7 +13,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>DataTable</returns>
         public static DataTable SelectData(string pYearMon, string pInsKind, string pInsMID)
         {
-            return DB.Emp.DAT.SQL.basInsPayData.SelectData(null, null, null, (object)pYearMon, (object)pInsKind, (object)pInsMID);
+            return DB.Emp.DAT.SQL.basInsPayData.SelectData(null, null, null, pYearMon, pInsKind, pInsMID);
         }
 
         #endregion

@@ -17,7 +17,7 @@ namespace BL.Emp.BIZ.CRUD
 
         public static DataTable SelectDataWithKey(String zipCode)
         {
-            return DB.Emp.DAT.SQL.codZipName.SelectData(null, null, null, (object)zipCode);
+            return DB.Emp.DAT.SQL.codZipName.SelectData(null, null, null, zipCode);
         }
 
         public static DataTable SelectDataWithKey(String zipCode, String zipLevel)

@@ -62,7 +62,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>DataTable</returns>
         public static DataTable SelectData(string pYearMon, string pInsKind, string pInsMID)
         {
-            return DB.Emp.DAT.SQL.formInsDifData.SelectData(null, null, null, (object)pYearMon, (object)pInsKind, (object)pInsMID);
+            return DB.Emp.DAT.SQL.formInsDifData.SelectData(null, null, null, pYearMon, pInsKind, pInsMID);
         }
 
         /// <summary>SELECT 依查詢SQL(險別參加起訖異動檔)</summary>
@@ -70,7 +70,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>DataTable</returns>
         public static DataTable SelectData(string pYearMon, string pInsKind)
         {
-            return DB.Emp.DAT.SQL.formInsDifData.SelectData(null, null, null, (object)pYearMon, (object)pInsKind, null);
+            return DB.Emp.DAT.SQL.formInsDifData.SelectData(null, null, null, pYearMon, pInsKind, null);
         }
 
         /// <summary>SELECT 依查詢SQL(險別參加起訖異動檔)</summary>
@@ -78,7 +78,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>DataTable</returns>
         public static DataTable SelectData(string pYearMon)
         {
-            return DB.Emp.DAT.SQL.formInsDifData.SelectData(null, null, null, (object)pYearMon, null, null);
+            return DB.Emp.DAT.SQL.formInsDifData.SelectData(null, null, null, pYearMon, null, null);
         }
 
         /// <summary>SELECT 依查詢SQL(險別參加起訖異動檔)</summary>
@@ -393,7 +393,7 @@ namespace BL.Emp.BIZ.CRUD
                 int _Count = 0;
                 try
                 {
-                    _Count = DB.Emp.DAT.SQL.formInsDifData.DeleteData(null, null, null, (object)pYearMon, (object)pInsKind, (object)pInsMID);
+                    _Count = DB.Emp.DAT.SQL.formInsDifData.DeleteData(null, null, null, pYearMon, pInsKind, pInsMID);
                     transaction.Complete();
                 }
                 catch (Exception)
@@ -413,7 +413,7 @@ namespace BL.Emp.BIZ.CRUD
 				int _Count = 0;
 				try
 				{
-                    _Count = DB.Emp.DAT.SQL.formInsDifData.DeleteData(null, null, null, (object)pYearMon, (object)pInsKind, null);
+                    _Count = DB.Emp.DAT.SQL.formInsDifData.DeleteData(null, null, null, pYearMon, pInsKind, null);
 					transaction.Complete();
 				}
 				catch (Exception)
@@ -433,7 +433,7 @@ namespace BL.Emp.BIZ.CRUD
                 int _Count = 0;
                 try
                 {
-                    _Count = DB.Emp.DAT.SQL.formInsDifData.DeleteData(null, null, null, (object)pYearMon, null, null);
+                    _Count = DB.Emp.DAT.SQL.formInsDifData.DeleteData(null, null, null, pYearMon, null, null);
                     transaction.Complete();
                 }
                 catch (Exception)
