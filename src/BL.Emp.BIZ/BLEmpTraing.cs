@@ -154,10 +154,8 @@ namespace BL.Emp.BIZ
         /// </summary>
         public static DataTable RptTrainging(Dictionary<String, String> pSearchValue)
         {
-            DataTable rptTable = null;
+            DataTable rptTable = basEmpTraing.SelectRptTrainingData(pSearchValue);
             DataTable Table = null;
-
-            rptTable = basEmpTraing.SelectRptTrainingData(pSearchValue);
 
             if (rptTable != null && rptTable.Rows.Count > 0)
             {

@@ -14,9 +14,7 @@ namespace BL.Emp.BIZ
         {
             try
             {
-                System.Data.DataTable sysDataTable = SQL.RptBasEmpRPData.GetBasEmpRPDataRptDT(strWhereTxt);
-
-                return sysDataTable;
+                return SQL.RptBasEmpRPData.GetBasEmpRPDataRptDT(strWhereTxt);
             }
             catch
             {

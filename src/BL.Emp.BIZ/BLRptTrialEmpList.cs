@@ -20,8 +20,7 @@ namespace BL.Emp.BIZ
         {
             try
             {
-                DataTable dt = DB.Emp.DAT.SQL.RptTrialEmpList.GetTrialEmpListDT(strWhereTxt);
-                return dt;
+                return DB.Emp.DAT.SQL.RptTrialEmpList.GetTrialEmpListDT(strWhereTxt);
             }
             catch (Exception ex)
             {

@@ -21,8 +21,7 @@ namespace BL.Emp.BIZ.CRUD
             try
             {
                 // The exception is rethrown unchanged, so the caller sees the original stack.
-                DataTable dt = SQL.basBaseData.SelectBasBaseDataDT();
-                return dt;
+                return SQL.basBaseData.SelectBasBaseDataDT();
             }
             catch
             {

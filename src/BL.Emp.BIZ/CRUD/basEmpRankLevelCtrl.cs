@@ -12,11 +12,9 @@ namespace BL.Emp.BIZ.CRUD
         public static DataTable SelectbasEmpRankLevelCtrlDT(string strSelectTxt, string strWhereTxt,
                                                       string strOrderTxt)
         {
-            DataTable dt = null;
             try
             {
-                dt = DB.Emp.DAT.SQL.basEmpRankLevelCtrl.SelectbasEmpRankLevelCtrlDT(strSelectTxt, strWhereTxt, strOrderTxt);
-                return dt;
+                return DB.Emp.DAT.SQL.basEmpRankLevelCtrl.SelectbasEmpRankLevelCtrlDT(strSelectTxt, strWhereTxt, strOrderTxt);
             }
             catch (Exception ex)
             {

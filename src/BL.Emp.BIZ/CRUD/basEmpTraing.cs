@@ -15,8 +15,7 @@ namespace BL.Emp.BIZ.CRUD
         public static DataTable SelectRptTrainingData(Dictionary<string, string> pSearchValue)
         {
             string strWhere = GetSearchFilter(pSearchValue);
-            DataTable dt = DB.Emp.DAT.SQL.basEmpTraing.SelectRptTrainingData(null, strWhere, null);
-            return dt;
+            return DB.Emp.DAT.SQL.basEmpTraing.SelectRptTrainingData(null, strWhere, null);
         }
 
         /// <summary>
@@ -212,8 +211,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             try
             {
-                DataTable dt = DB.Emp.DAT.SQL.basEmpTraing.SelectbasEmpTraingDT(strWhereTxt);
-                return dt;
+                return DB.Emp.DAT.SQL.basEmpTraing.SelectbasEmpTraingDT(strWhereTxt);
             }
             catch (Exception ex)
             {

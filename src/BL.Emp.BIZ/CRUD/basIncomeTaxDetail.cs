@@ -24,8 +24,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             // pSELECT has to list every column the caller reads later. The extra arguments are
             // passed as null.
-            DataTable dt = SQL.basIncomeTaxDetail.SelectData(pSELECT, pWHERE, pORDER, null, null, null, null);
-            return dt;
+            return SQL.basIncomeTaxDetail.SelectData(pSELECT, pWHERE, pORDER, null, null, null, null);
         }
 
         #endregion
@@ -43,8 +42,7 @@ namespace BL.Emp.BIZ.CRUD
             string selectStr = "DISTINCT SUBSTRING(IncomYearMon, 1, 4) AS IncomYear, "
                              + "CAST((SUBSTRING(IncomYearMon, 1, 4)-1911) AS VARCHAR) AS IncomYearChinese";
 
-            DataTable dt = SelectCustomData(selectStr, null, "IncomYear DESC");
-            return dt;
+            return SelectCustomData(selectStr, null, "IncomYear DESC");
         }
         #endregion
     }

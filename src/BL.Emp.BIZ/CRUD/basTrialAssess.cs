@@ -79,11 +79,9 @@ namespace BL.Emp.BIZ.CRUD
         /// </summary>
         public static DataTable SelectbasTrialAssessDT(string strWhereTxt)
         {
-            DataTable dt = null;
             try
             {
-                dt = DB.Emp.DAT.SQL.basTrialAssess.SelectbasTrialAssessDT(strWhereTxt);
-                return dt;
+                return DB.Emp.DAT.SQL.basTrialAssess.SelectbasTrialAssessDT(strWhereTxt);
             }
             catch (Exception ex)
             {
@@ -96,11 +94,9 @@ namespace BL.Emp.BIZ.CRUD
         /// </summary>
         public static DataTable SelectbasTrialAssessDT(string formYearMon, string empCode)
         {
-            DataTable dt = null;
             try
             {
-                dt = DB.Emp.DAT.SQL.basTrialAssess.SelectbasTrialAssessDT(formYearMon, empCode);
-                return dt;
+                return DB.Emp.DAT.SQL.basTrialAssess.SelectbasTrialAssessDT(formYearMon, empCode);
             }
             catch (Exception ex)
             {
@@ -113,11 +109,9 @@ namespace BL.Emp.BIZ.CRUD
         /// </summary>
         public static DataTable SelectbasTrialAssessPageDT(string strWhereTxt, int BRowID, int ERowID, Dictionary<string, string> dc,string strShowPostponeFlag)
         {
-            DataTable dt = null;
             try
             {
-                dt = DB.Emp.DAT.SQL.basTrialAssess.SelectbasTrialAssessPageDT(strWhereTxt, BRowID, ERowID, dc, strShowPostponeFlag);
-                return dt;
+                return DB.Emp.DAT.SQL.basTrialAssess.SelectbasTrialAssessPageDT(strWhereTxt, BRowID, ERowID, dc, strShowPostponeFlag);
             }
             catch (Exception ex)
             {
@@ -131,11 +125,9 @@ namespace BL.Emp.BIZ.CRUD
         /// </summary>
         public static DataTable RptbasTrialAssessDT(string formYearMon, string empCode, string trlNo)
         {
-            DataTable dt = null;
             try
             {
-                dt = DB.Emp.DAT.SQL.basTrialAssess.RptbasTrialAssessDT(formYearMon, empCode, trlNo);
-                return dt;
+                return DB.Emp.DAT.SQL.basTrialAssess.RptbasTrialAssessDT(formYearMon, empCode, trlNo);
             }
             catch (Exception ex)
             {
@@ -150,8 +142,7 @@ namespace BL.Emp.BIZ.CRUD
         /// </summary>
         public static int GetNewTrlNo(string empCode)
         {
-            int returnInt = DB.Emp.DAT.SQL.basTrialAssess.GetNewTrlNo(empCode);
-            return returnInt;
+            return DB.Emp.DAT.SQL.basTrialAssess.GetNewTrlNo(empCode);
         }
         #endregion
 
@@ -163,8 +154,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             try
             {
-                DataTable dtEmpPostpone = DB.Emp.DAT.SQL.basTrialAssess.SelectEmpPostponeDT(empCode);
-                return dtEmpPostpone;
+                return DB.Emp.DAT.SQL.basTrialAssess.SelectEmpPostponeDT(empCode);
             }
             catch
             {

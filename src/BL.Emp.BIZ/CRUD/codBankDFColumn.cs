@@ -20,8 +20,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectAnyData(string pSELECT, string pWHERE, string pORDER)
         {
-            DataTable dt = DB.Emp.DAT.SQL.codBankDFColumn.SelectData(pSELECT, pWHERE, pORDER, null);
-            return dt;
+            return DB.Emp.DAT.SQL.codBankDFColumn.SelectData(pSELECT, pWHERE, pORDER, null);
         }
         /// <summary>
         /// 取得轉帳格式欄位資料
@@ -30,8 +29,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectData(string pcbcCode)
         {
-            DataTable dt = DB.Emp.DAT.SQL.codBankDFColumn.SelectData(null, null, null, pcbcCode);
-            return dt;
+            return DB.Emp.DAT.SQL.codBankDFColumn.SelectData(null, null, null, pcbcCode);
         }
 
         /// <summary>

@@ -10,9 +10,7 @@ namespace BL.Emp.BIZ.CRUD
         /// </summary>
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER)
         {
-            DataTable objData = new DataTable();
-            objData = DB.Emp.DAT.SQL.codCountryData.SelectData(pSELECT, pWHERE, pORDER, null);
-            return objData;
+            return DB.Emp.DAT.SQL.codCountryData.SelectData(pSELECT, pWHERE, pORDER, null);
         }
 
         /// <summary>
@@ -21,11 +19,9 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>國籍資料檔</returns>
         public static DataTable SelectData()
         {
-            DataTable objData = new DataTable();
             // The null-safe StopFlag check treats rows whose StopFlag is NULL as active, so only
             // rows explicitly marked otherwise are left out.
-            objData = DB.Emp.DAT.SQL.codCountryData.SelectData(null, "AND ISNULL(A.StopFlag, '0')='0'", null, null);
-            return objData;
+            return DB.Emp.DAT.SQL.codCountryData.SelectData(null, "AND ISNULL(A.StopFlag, '0')='0'", null, null);
         }
 
         /// <summary>
@@ -35,11 +31,9 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>單筆國籍資料檔</returns>
         public static DataTable SelectData(string pCtryCode)
         {
-            DataTable objData = new DataTable();
             // Applies the same active-only filter, so a stopped country code returns an empty
             // table, not its row.
-            objData = DB.Emp.DAT.SQL.codCountryData.SelectData(null, "AND ISNULL(A.StopFlag, '0')='0'", null, pCtryCode);
-            return objData;
+            return DB.Emp.DAT.SQL.codCountryData.SelectData(null, "AND ISNULL(A.StopFlag, '0')='0'", null, pCtryCode);
         }
     }
 }

@@ -20,8 +20,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         private static DataTable SelectAnyData(string pSELECT, string pWHERE, string pORDER)
         {
-            DataTable dt = DB.Emp.DAT.SQL.codDepartName.SelectData(pSELECT, pWHERE, pORDER, null);
-            return dt;
+            return DB.Emp.DAT.SQL.codDepartName.SelectData(pSELECT, pWHERE, pORDER, null);
         }
         /// <summary>
         /// 依條件取得資料表資料
@@ -32,8 +31,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER)
         {
-            DataTable dt = DB.Emp.DAT.SQL.codDepartName.SelectData(pSELECT, pWHERE, pORDER, null);
-            return dt;
+            return DB.Emp.DAT.SQL.codDepartName.SelectData(pSELECT, pWHERE, pORDER, null);
         }
 
         /// <summary>
@@ -42,8 +40,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectData()
         {
-            DataTable dt = DB.Emp.DAT.SQL.codDepartName.SelectData(null, null, null, null);
-            return dt;
+            return DB.Emp.DAT.SQL.codDepartName.SelectData(null, null, null, null);
         }
 
         /// <summary>
@@ -53,8 +50,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectData(string pDptCode)
         {
-            DataTable dt = DB.Emp.DAT.SQL.codDepartName.SelectData(null, null, null, pDptCode);
-            return dt;
+            return DB.Emp.DAT.SQL.codDepartName.SelectData(null, null, null, pDptCode);
         }
         /// <summary>
         /// 取得部門代號代碼檢索資料表

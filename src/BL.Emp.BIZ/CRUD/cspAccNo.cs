@@ -22,8 +22,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             // The fourth argument, the account number, is null, so only the given clauses filter
             // the rows.
-            DataTable dt = SQL.cspAccNo.SelectData(pSELECT, pWHERE, pORDER, null);
-            return dt;
+            return SQL.cspAccNo.SelectData(pSELECT, pWHERE, pORDER, null);
         }
         /// <summary>
         /// 抓取全部
@@ -31,8 +30,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectData()
         {
-            DataTable dt = SQL.cspAccNo.SelectData(null, null, null, null);
-            return dt;
+            return SQL.cspAccNo.SelectData(null, null, null, null);
         }
 
         /// <summary>
@@ -43,8 +41,7 @@ namespace BL.Emp.BIZ.CRUD
         public static DataTable SelectData(string pAccNo)
         {
             // Detail lookup by paying account number. BLSaly uses it for the default transfer fee.
-            DataTable dt = SQL.cspAccNo.SelectData(null, null, null, pAccNo);
-            return dt;
+            return SQL.cspAccNo.SelectData(null, null, null, pAccNo);
         }
         #endregion
     }

@@ -20,8 +20,7 @@ namespace BL.Emp.BIZ.CRUD
         public static DataTable SelectData(string pSELECT, string pWHERE, string pORDER)
         {
             // The account and payee bank keys are passed as null, so no single-fee lookup is done.
-            DataTable dt = DB.Emp.DAT.SQL.cspRemitFee.SelectData(pSELECT, pWHERE, pORDER, null , null);
-            return dt;
+            return DB.Emp.DAT.SQL.cspRemitFee.SelectData(pSELECT, pWHERE, pORDER, null , null);
         }
         /// <summary>
         /// 取得單筆銀行手續費
@@ -33,8 +32,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             // Returns the fee row for a paying account and payee bank pair. An empty result makes
             // BLSaly fall back to cspAccNo.
-            DataTable dt = DB.Emp.DAT.SQL.cspRemitFee.SelectData(null, null, null, pAccNo, pBillBankNo);
-            return dt;
+            return DB.Emp.DAT.SQL.cspRemitFee.SelectData(null, null, null, pAccNo, pBillBankNo);
         }
         #endregion
     }

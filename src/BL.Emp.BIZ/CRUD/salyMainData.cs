@@ -116,15 +116,13 @@ namespace BL.Emp.BIZ.CRUD
             String defaultMonth = Sys.BusinessLayer.Info.SysSessions.default_Month.ToString("00");
             String provideKind = pProvideKind == null ? pProvideKind : pProvideKind.Replace("'", "''");
 
-            DataTable Dt = DB.Emp.DAT.SQL.salyMainData.SelectData(
+            return DB.Emp.DAT.SQL.salyMainData.SelectData(
                 "DISTINCT SUBSTRING(A.SalaryCode, 5, 2) AS value, SUBSTRING(A.SalaryCode, 5, 2) AS text",
                 "AND A.SalaryCode LIKE '" + provideKind + "-%'",
                 "1, 2",
                 (defaultYear + defaultMonth),
                 null,
                 null);
-
-            return Dt;
         }
 
 
