@@ -139,7 +139,7 @@ namespace BL.Emp.BIZ
                                 sRow.Append(MyLibrary.StringExt.FixLengthByBytes(dr["TaxIDKind"].ToString(), 1));
 
                                 //34-43 給付金額(左靠右填0，將小數度數至整數)
-                                decimal TaxSum = new decimal(0.0);
+                                decimal TaxSum = 0m;
                                 // An unparsable or empty amount leaves the value at zero instead
                                 // of failing the row.
                                 decimal.TryParse(dr["IncomSum"].ToString(), out TaxSum);
@@ -150,16 +150,16 @@ namespace BL.Emp.BIZ
                                 sRow.Append(MyLibrary.StringExt.FixLengthByBytes(TaxSum.ToString(), 10, true, '0'));
 
                                 //44-53 扣繳稅額(左靠右填0，小數位數四捨五入)
-                                decimal TaxInc = new decimal(0.0);
+                                decimal TaxInc = 0m;
                                 decimal.TryParse(dr["IncomTax"].ToString(), out TaxInc);
                                 TaxInc = Math.Round(TaxInc, MidpointRounding.AwayFromZero);
                                 sRow.Append(MyLibrary.StringExt.FixLengthByBytes(TaxInc.ToString(), 10, true, '0'));
 
                                 //54-63 應匯繳稅額小數位數四捨五入
-                                decimal TaxPay = new decimal(0.0);
+                                decimal TaxPay = 0m;
                                 decimal.TryParse(dr["IncomPay"].ToString(), out TaxPay);
                                 TaxPay = Math.Round(TaxPay, MidpointRounding.AwayFromZero);
-                                sRow.Append(MyLibrary.StringExt.FixLengthByBytes(TaxPay.ToString(), 10, true, '0')); ;
+                                sRow.Append(MyLibrary.StringExt.FixLengthByBytes(TaxPay.ToString(), 10, true, '0'));
 
                                 //64-75 請參照各格式申報代號說明第82-93欄位"所得的註記事項"
                                 RedundanceWord = "";

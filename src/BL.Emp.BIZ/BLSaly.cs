@@ -48,8 +48,8 @@ namespace BL.Emp.BIZ
             dtt.Columns.Add("專戶名稱");
 
             int empCount = 0;
-            decimal totalMoney = new decimal(0);
-            decimal totalFee = new decimal(0);
+            decimal totalMoney = 0m;
+            decimal totalFee = 0m;
             foreach (DataRow dr in dt.Rows)
             {
                 DataRow drr = dtt.NewRow();
@@ -127,7 +127,7 @@ namespace BL.Emp.BIZ
                 string outStr = "";
 
                 int fieldSize = StringExt.GetInt(dr["FieldSize"].ToString());
-                bool isRight = dr["Alignment"].ToString() == "2" ? true : false;
+                bool isRight = dr["Alignment"].ToString() == "2";
                 // char.Parse throws unless FillContent is exactly one character. An empty value
                 // means space padding.
                 char fillContent = !string.IsNullOrEmpty(dr["FillContent"].ToString()) ? char.Parse(dr["FillContent"].ToString()) : ' ';
@@ -455,8 +455,8 @@ namespace BL.Emp.BIZ
 
             if (dt != null && dt.Rows.Count > 0)
             {
-                decimal totalMoney = new decimal(0);
-                decimal totalFee = new decimal(0);
+                decimal totalMoney = 0m;
+                decimal totalFee = 0m;
 
 
                 foreach (DataRow dr in dt.Rows)
@@ -468,7 +468,7 @@ namespace BL.Emp.BIZ
                     dtResult.Rows[rowIndex]["序號"] = (rowIndex + 1).ToString();
                     dtResult.Rows[rowIndex]["匯款日期"] = remitDate;
                     dtResult.Rows[rowIndex]["匯款人姓名"] = remitName;
-                    decimal remitAccFee = new decimal(0);
+                    decimal remitAccFee = 0m;
                     // The fee for the specific payee bank is used first. If there is none, the
                     // paying bank's default accFee is used. If neither exists the fee is 0.
                     DataTable dtRemitFee = cspRemitFee.SelectData(bankNo, dtResult.Rows[rowIndex]["BankNo"].ToString());
