@@ -84,15 +84,15 @@ namespace BL.Emp.BIZ
 
             // The summary row is always added, so dtt always holds at least one row and the else
             // branch below never runs.
-            DataRow drrr = dtt.NewRow();
-            drrr["序號4"] = "合計";
+            DataRow drTotal = dtt.NewRow();
+            drTotal["序號4"] = "合計";
             // The count, amount and fee text all goes into one cell of the summary row, with
             // thousands separators, for example "1,234,500".
-            drrr["解付行號"] = "　資料筆數： " + empCount + " 筆　　　　　　　　　　　"
+            drTotal["解付行號"] = "　資料筆數： " + empCount + " 筆　　　　　　　　　　　"
                              + "匯款金額： " + totalMoney.ToString("#,0") + " 元　　　　　　　　　　　"
                              + "手續費： " + totalFee.ToString("#,0") + " 元";
 
-            dtt.Rows.Add(drrr);
+            dtt.Rows.Add(drTotal);
             if (dtt.Rows.Count > 0)
             {
                 ExcelHelper.ShowExcelObj.ShowExcel(dtt, "006_Salary.xls", null, true, null, true, null, 1, 0, "1", null, null);
@@ -122,7 +122,7 @@ namespace BL.Emp.BIZ
                 string bankName = dr["BankName"].ToString();
                 string bankBranchNo = dr["BranchNo"].ToString();
                 string acc = dr["PayBankAccount"].ToString();
-                string age = dr["CompanyNo"].ToString();
+                string companyNo = dr["CompanyNo"].ToString();
 
                 string outStr = "";
 
@@ -147,7 +147,7 @@ namespace BL.Emp.BIZ
                 }
                 else if (cbcCode == "12")
                 {
-                    outStr = age;
+                    outStr = companyNo;
                 }
                 else if (cbcCode == "14")
                 {
@@ -392,21 +392,20 @@ namespace BL.Emp.BIZ
             string ExportRangeValue = pDty.ContainsKey("ExportRangeValue") ? pDty["ExportRangeValue"] : "";
 
             string tranType = pDty.ContainsKey("tranType") ? pDty["tranType"] : "";
-            string actSerial = YM;
-            // The company key combines the provide kind and the batch as "kind-batch". If both are
+            // The salary code combines the provide kind and the batch as "kind-batch". If both are
             // missing it is just "-".
-            string pCompanyNo = EMPKind + "-" + remitBat;
+            string salaryCode = EMPKind + "-" + remitBat;
             string bankNo = "";
             string whereSQL = "";
 
             // Takes the first three digits of the highest BankNo among the settings in use. This
             // is the paying bank that fees and the same-bank filter are compared against. With no
             // setting in use, MAX gives one row of NULL: that is no layout either.
-            DataTable dtB = CRUD.basBankDFTop.SelectAnyData("SUBSTRING(MAX(BankNo), 1, 3)", "AND ISNULL(UseFlag, '0')='1'", null);
+            DataTable dtPayBank = CRUD.basBankDFTop.SelectAnyData("SUBSTRING(MAX(BankNo), 1, 3)", "AND ISNULL(UseFlag, '0')='1'", null);
 
-            if (dtB != null && dtB.Rows.Count > 0 && !string.IsNullOrEmpty(dtB.Rows[0][0].ToString()))
+            if (dtPayBank != null && dtPayBank.Rows.Count > 0 && !string.IsNullOrEmpty(dtPayBank.Rows[0][0].ToString()))
             {
-                bankNo = dtB.Rows[0][0].ToString();
+                bankNo = dtPayBank.Rows[0][0].ToString();
             }
             else
             {
@@ -434,7 +433,7 @@ namespace BL.Emp.BIZ
             }
 
             string orderByStr = "A.empNum";
-            DataTable dt = salyMainData.SelectExportData(actSerial, null, pCompanyNo, null, whereSQL, orderByStr);
+            DataTable dt = salyMainData.SelectExportData(YM, null, salaryCode, null, whereSQL, orderByStr);
 
             DataTable dtResult = new DataTable();
             foreach (DataColumn drc in dt.Columns)
@@ -509,24 +508,24 @@ namespace BL.Emp.BIZ
         public static string GetDateString(DateTime pDate, string pType)
         {
             string retStr = "";
-            ObjectExt.YMD str = MyLibrary.StringExt.GetYMD(pDate.ToString("yyyy/MM/dd"));
+            ObjectExt.YMD ymd = MyLibrary.StringExt.GetYMD(pDate.ToString("yyyy/MM/dd"));
             if (pType == "1")//1:民國簡式
             {
                 // Style 1 pads the ROC year with a leading "0".
-                retStr = "0" + str.YYY + str.MM + str.DD;
+                retStr = "0" + ymd.YYY + ymd.MM + ymd.DD;
             }
             else if (pType == "2")//2:民國繁式
             {
-                retStr = str.YYY + str.MM + str.DD;
+                retStr = ymd.YYY + ymd.MM + ymd.DD;
             }
             else if (pType == "3")//3:民國簡式去零
             {
                 // Substring(1) drops the first year digit and throws if YYY is empty.
-                retStr = str.YYY.Substring(1) + str.MM + str.DD;
+                retStr = ymd.YYY.Substring(1) + ymd.MM + ymd.DD;
             }
             else if (pType == "4")//4:西元簡式如:20070607
             {
-                retStr = str.YYYY + str.MM + str.DD;
+                retStr = ymd.YYYY + ymd.MM + ymd.DD;
             }
             return retStr;
         }
