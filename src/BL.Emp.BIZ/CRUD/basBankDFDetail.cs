@@ -314,12 +314,12 @@ namespace BL.Emp.BIZ.CRUD
             // 2 => 第一列
             // 3 => 最後一列
 
-            Dictionary<string, string> dictXMLTableType = new Dictionary<string, string>();
-            dictXMLTableType.Add("1", "中間");
-            dictXMLTableType.Add("2", "第一列");
-            dictXMLTableType.Add("3", "最後一列");
+            Dictionary<string, string> dictRowPosition = new Dictionary<string, string>();
+            dictRowPosition.Add("1", "中間");
+            dictRowPosition.Add("2", "第一列");
+            dictRowPosition.Add("3", "最後一列");
 
-            foreach (KeyValuePair<string, string> kvp in dictXMLTableType)
+            foreach (KeyValuePair<string, string> kvp in dictRowPosition)
             {
                 dr = dt.NewRow();
                 dr["value"] = kvp.Key;
@@ -347,11 +347,11 @@ namespace BL.Emp.BIZ.CRUD
             // 1 => 靠左
             // 2 => 靠右
 
-            Dictionary<string, string> dictXMLTableType = new Dictionary<string, string>();
-            dictXMLTableType.Add("1", "靠左");
-            dictXMLTableType.Add("2", "靠右");
+            Dictionary<string, string> dictAlignment = new Dictionary<string, string>();
+            dictAlignment.Add("1", "靠左");
+            dictAlignment.Add("2", "靠右");
 
-            foreach (KeyValuePair<string, string> kvp in dictXMLTableType)
+            foreach (KeyValuePair<string, string> kvp in dictAlignment)
             {
                 dr = dt.NewRow();
                 dr["value"] = kvp.Key;
