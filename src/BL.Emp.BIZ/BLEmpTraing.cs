@@ -29,15 +29,15 @@ namespace BL.Emp.BIZ
                     {
                         // A cloned, empty table with the same columns is used to pass one row at a
                         // time to the insert.
-                        DataTable dtHigher = pDs.Tables[TableName].Clone();
+                        DataTable dtOneRow = pDs.Tables[TableName].Clone();
 
                         foreach (DataRow dr in pDs.Tables[TableName].Rows)
                         {
-                            dtHigher.ImportRow(dr);
+                            dtOneRow.ImportRow(dr);
 
-                            basEmpTraing.InsertData(dtHigher);
+                            basEmpTraing.InsertData(dtOneRow);
                             // Clearing after each insert keeps each call to a single row.
-                            dtHigher.Rows.Clear();
+                            dtOneRow.Rows.Clear();
                         }
                     }
 

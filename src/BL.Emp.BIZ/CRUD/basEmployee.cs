@@ -18,7 +18,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <summary>
         /// 在職條件
         /// </summary>
-        private static string whereLeave =
+        private static string whereInService =
             "AND ISNULL(A.empLeaveFlag, '0')='0'" + Environment.NewLine;
 
         #region SELECT
@@ -54,7 +54,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>		
         public static DataTable SelectData(bool pIsContainLeave)
         {
-            string strWhereTxt = !pIsContainLeave ? whereLeave : string.Empty;
+            string strWhereTxt = !pIsContainLeave ? whereInService : string.Empty;
             return DB.Emp.DAT.SQL.basEmployee.SelectData(null, strWhereTxt, null);
         }
 
@@ -67,7 +67,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>	
         public static DataTable SelectData(string pEmpCode, string pEmpDepCode, bool pIsContainLeave)
         {
-            string strWhereTxt = !pIsContainLeave ? whereLeave : string.Empty;
+            string strWhereTxt = !pIsContainLeave ? whereInService : string.Empty;
             return DB.Emp.DAT.SQL.basEmployee.SelectData(null, strWhereTxt, null, pEmpCode, pEmpDepCode);
         }
 
@@ -98,7 +98,7 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns></returns>
         public static DataTable SelectDDLData(string pempDepCode, string pempCode, bool pIsContainLeave)
         {
-            string strWhereTxt = !pIsContainLeave ? whereLeave : string.Empty;
+            string strWhereTxt = !pIsContainLeave ? whereInService : string.Empty;
             string strselect = "empCode AS value, empNum + ' ' + empName AS text";
             strWhereTxt += "AND (empDepCode='" + EscapeSql(pempDepCode) + "' OR '" + EscapeSql(pempDepCode) + "'='')" + Environment.NewLine;
             strWhereTxt += "AND (empCode='" + EscapeSql(pempCode) + "' OR '" + EscapeSql(pempCode) + "'='')" + Environment.NewLine;

@@ -103,12 +103,12 @@ namespace BL.Emp.BIZ.CRUD
         /// <returns>DataTable</returns>
         public static DataTable SelectEmptyDataByStringType()
         {
-            DataTable ds = formInsDifData.SelectEmptyData();
-            foreach (DataColumn dc in ds.Columns)
+            DataTable dt = formInsDifData.SelectEmptyData();
+            foreach (DataColumn dc in dt.Columns)
             {
                 dc.DataType = typeof(System.String);
             }
-            return ds;
+            return dt;
         }
 
         /// <summary>SELECT 依查詢SQL(險別參加起訖異動檔)</summary>
