@@ -235,7 +235,7 @@ namespace BL.Emp.BIZ
                                         // 12 of the income year; with no rows the field is ten
                                         // zeros.
                                         DataTable dtBonus = salyMainData.SelectPayItemMoneyGroupByEmpCodeDataSumByPayItemNOSour(dr["empCode"].ToString(), "209", dr["IncomYear"].ToString() + "01", dr["IncomYear"].ToString() + "12");
-                                        if (!(dtBonus == null || dtBonus.Rows.Count <= 0))
+                                        if (dtBonus != null && dtBonus.Rows.Count > 0)
                                         {
                                             RedundanceWord = decimal.Parse(dtBonus.Rows[0]["SalaryPay"].ToString()).ToString("#");
                                         }
