@@ -164,12 +164,12 @@ namespace BL.Emp.BIZ.CRUD
                     if (pDr != null)
                     {
                         //先DataRowToModel转DataModel
-                        DataModel.basEmpRPData _do_basEmpRPData = new DataModel.basEmpRPData();
-                        _do_basEmpRPData.SetValue(pDr);
+                        DataModel.basEmpRPData objbasEmpRPData = new DataModel.basEmpRPData();
+                        objbasEmpRPData.SetValue(pDr);
 
                         //调用Update（Dictionary）来进行
                         Dictionary<string, object> parameters = new Dictionary<string, object>();
-                        parameters.SetValue(_do_basEmpRPData, true);
+                        parameters.SetValue(objbasEmpRPData, true);
 
                         string[] moneyField = null;
 

@@ -493,9 +493,9 @@ namespace BL.Emp.BIZ.CRUD
                     {
                         DataModel.basFestivalGift lvDataModel = new DataModel.basFestivalGift();
                         lvDataModel.SetValue(pDr);
-                        Dictionary<string, object> lvList = new Dictionary<string, object>();
-                        lvList.SetValue(lvDataModel, true);
-                        number += UpdateAnyData("fgfEmailFlag=@fgfEmailFlag", null, lvList, null);
+                        Dictionary<string, object> lvParameters = new Dictionary<string, object>();
+                        lvParameters.SetValue(lvDataModel, true);
+                        number += UpdateAnyData("fgfEmailFlag=@fgfEmailFlag", null, lvParameters, null);
                     }
                     scope.Complete();
                 }
