@@ -16,9 +16,8 @@ namespace BL.Act.WS
         #region UpdateAcmActKindVal
         private static string UpdateAcmActKindValSql()
         {
-			string n = @"UPDATE actMain SET acmActKind=@acmActKind
+			return @"UPDATE actMain SET acmActKind=@acmActKind
                                WHERE acmYear=@acmYear AND acmNo=@acmNo ";
-            return n;
         }
 
         /// <summary>
@@ -52,19 +51,17 @@ namespace BL.Act.WS
         /// </summary>
         private static string CheckOutlayCodeINTrl2Sql()
         {
-			string n = @"SELECT *
+			return @"SELECT *
                             FROM actVisa V
                             WHERE acmYear=@acmYear AND acmNo=@acmNo
                                 AND acvOutlayCode IN
                             (SELECT acvOutlayCode
                             FROM codActKidOutlayCode
                             WHERE acmKidNum='Trl2' AND acvOutlayYear=V.acvOutlayYear)";
-            return n;
         }
 
         private static DataTable CheckOutlayCodeINTrl2DT(int acmYear, int acmNo, ref SqlConnection conn, ref SqlTransaction tran)
         {
-            DataTable dt = new DataTable();
             SqlCommand command = new SqlCommand();
             command.Connection = conn;
             command.Transaction = tran;
@@ -74,8 +71,7 @@ namespace BL.Act.WS
             {
                 command.Parameters.AddWithValue("@acmYear", acmYear);
                 command.Parameters.AddWithValue("@acmNo", acmNo);
-                dt = MsDbFun.GetDbTable(command, ref conn, ref tran);
-                return dt;
+                return MsDbFun.GetDbTable(command, ref conn, ref tran);
             }
             catch
             {
@@ -91,10 +87,9 @@ namespace BL.Act.WS
         /// </summary>
         public static void CheckUpdateAcmActKindValDT(int acmYear, int acmNo, ref SqlConnection conn, ref SqlTransaction tran)
         {
-            DataTable dt = new DataTable();
             string acmActKindVal = "0"; //0：一般案，1：代辦案
 
-            dt = CheckOutlayCodeINTrl2DT(acmYear, acmNo, ref conn, ref tran);
+            DataTable dt = CheckOutlayCodeINTrl2DT(acmYear, acmNo, ref conn, ref tran);
             if (dt.Rows.Count > 0)
             {
                 acmActKindVal = "1";

@@ -99,9 +99,7 @@ namespace BL.Act.WS
             {
                 try
                 {
-                    int tmpcpfNo = pKeys.cpfNo;
-
-                    BL.Act.WS.CRUD.codPayFactory.DeleteData(tmpcpfNo);
+                    BL.Act.WS.CRUD.codPayFactory.DeleteData(pKeys.cpfNo);
                    
                     scope.Complete();
                 }
@@ -167,8 +165,7 @@ namespace BL.Act.WS
 
                         if (!String.IsNullOrEmpty(tmpKeyInfo))
                         {
-                            DataTable keyDt = new DataTable();
-                            keyDt = BL.Act.WS.CRUD.codPayFactory.SelectExtDataByCode(tmpKeyInfo);
+                            DataTable keyDt = BL.Act.WS.CRUD.codPayFactory.SelectExtDataByCode(tmpKeyInfo);
                             // Two or more rows means another vendor already had this code besides
                             // the row just written.
                             if (keyDt != null && keyDt.Rows.Count >= 2)

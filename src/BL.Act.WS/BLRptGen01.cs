@@ -89,14 +89,14 @@ namespace BL.Act.WS
                     // DefaultView is shared, so the filter and sort are replaced on each pass. The
                     // PlanCode prefix is matched with LIKE. Quote characters in Type or PlanCode
                     // would break the filter text.
-                    DataView xxDv = pdtPayStage.DefaultView;
-                    xxDv.RowFilter = string.Format("[Type]='{0}' AND acvPlanCode LIKE '{1}%'"
+                    DataView stageDv = pdtPayStage.DefaultView;
+                    stageDv.RowFilter = string.Format("[Type]='{0}' AND acvPlanCode LIKE '{1}%'"
                                                                       , dr["Type"].ToString()
                                                                       , dr["PlanCode"].ToString());
-                    xxDv.Sort = "acvOutlayYear, acvOutlayCode"; //加入排序
+                    stageDv.Sort = "acvOutlayYear, acvOutlayCode"; //加入排序
                     // With no matching stage rows, both subject texts stay empty rather than
                     // failing.
-                    if (xxDv.Count > 0)
+                    if (stageDv.Count > 0)
                     {
                         //存放業務計畫科目
                         if (StringExt.GetInt(dr["計畫個數"].ToString()) >= 2)
@@ -109,8 +109,8 @@ namespace BL.Act.WS
                             // Levels 3 and 4 of the first matching plan code are joined with line
                             // breaks. The sort above makes "first" mean the earliest outlay year
                             // and code.
-                            PlanCodeLevConcat = codPlanCode.GetLevelConcatName(StringExt.GetInt(xxDv[0]["acvOutlayYear"].ToString())
-                                                                                                                                               , xxDv[0]["acvPlanCode"].ToString()
+                            PlanCodeLevConcat = codPlanCode.GetLevelConcatName(StringExt.GetInt(stageDv[0]["acvOutlayYear"].ToString())
+                                                                                                                                               , stageDv[0]["acvPlanCode"].ToString()
                                                                                                                                                , new List<int>() { 3, 4 }
                                                                                                                                                , "\n"
                                                                                                                                                , "1");	//單位計畫之層次
@@ -127,7 +127,7 @@ namespace BL.Act.WS
                             // Distinct keeps one line per outlay name when several stage rows
                             // share it.
                             Level4Codes = string.Join("\n",
-                                                    xxDv.ToTable().AsEnumerable().Select(xxDr => xxDr["oulOutlayName"].ToString())
+                                                    stageDv.ToTable().AsEnumerable().Select(stageDr => stageDr["oulOutlayName"].ToString())
                                                                                  .Distinct()
                                                                                  .ToArray());
                         }

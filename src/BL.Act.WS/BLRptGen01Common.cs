@@ -56,8 +56,8 @@ namespace BL.Act.WS
         /// <param name="pDt">預先準備好的Dataset</param>
         private static void PreparePrintDt(DataTable pDt)
         {
-            // D1 to D10 are digit boxes, D1 holding the ones digit; the split rule on line 140
-            // means names must not contain spaces.
+            // D1 to D10 are digit boxes, D1 holding the ones digit; the split below means names
+            // must not contain spaces.
             string strCols = "計畫科目, 用途別科目, 類型, D1, D2, D3, D4, D5, D6, D7, D8, D9, D10, 所屬年度, 電子支付號碼, 動支編號, 用途摘要, 付款說明, acpEtcPayment, GroupNo, AgentName";
             foreach (string str in strCols.Split(new string[] { ",", " " }, StringSplitOptions.RemoveEmptyEntries))
             {
@@ -105,10 +105,10 @@ namespace BL.Act.WS
                         }
                         else
                         {
-                            strOutlaysCode = string.Join("\n", dv.ToTable().AsEnumerable().Select(xxDr => xxDr["acvOutlayCode"].ToString() + " " + xxDr["oulOutlayName"].ToString()).Distinct().ToArray());
+                            strOutlaysCode = string.Join("\n", dv.ToTable().AsEnumerable().Select(stageDr => stageDr["acvOutlayCode"].ToString() + " " + stageDr["oulOutlayName"].ToString()).Distinct().ToArray());
                         }
                         // strVisa is set anew for each row, from that row's own stage rows.
-                        if (dv.ToTable().AsEnumerable().Any(xxDr => xxDr["Type"].ToString() == "1"))
+                        if (dv.ToTable().AsEnumerable().Any(stageDr => stageDr["Type"].ToString() == "1"))
                         {
                             strVisa = "(暫付)";
                         }
@@ -116,7 +116,7 @@ namespace BL.Act.WS
 
                     dr = pDt.NewRow();
                     dr["計畫科目"] = strPlanCodes;
-                    dr["用途別科目"] = strOutlaysCode;;
+                    dr["用途別科目"] = strOutlaysCode;
                     dr["所屬年度"] = drGen01["acmYear"];
                     dr["電子支付號碼"] = drGen01["acpEtcPayWordNum"];
                     dr["動支編號"] = drGen01["BarCode"];

@@ -86,14 +86,14 @@ namespace BL.Act.WS
                     tempDt.Rows[pdtPayAttPaidFrom.Rows.IndexOf(drAttPaid)]["acpWhoSort"] = StringExt.GetInt(drAttPaid["acpWho"].ToString());
                 }
 
-                DataView xxDv = tempDt.DefaultView;
+                DataView instalmentDv = tempDt.DefaultView;
                 // Only option 6 rows feed the instalment text. Each one adds a line such as "第 2
                 // 期： memo 1,500 元。" in ascending instalment order.
-                xxDv.RowFilter = "acpOption='6'";
-                xxDv.Sort = "acpWhoSort";
-                if (xxDv.Count > 0)
+                instalmentDv.RowFilter = "acpOption='6'";
+                instalmentDv.Sort = "acpWhoSort";
+                if (instalmentDv.Count > 0)
                 {
-                    foreach (DataRowView dr in xxDv)
+                    foreach (DataRowView dr in instalmentDv)
                     {
                         // PayThisTime and acsMoney only hold the last instalment after the loop.
                         // Only acsMemoT is used afterwards.
@@ -157,8 +157,7 @@ WHERE PA.tsbKeys=@tsbKeys
             new SqlParameter("@tsbKeys", tmptsbKeys),
             new SqlParameter("@tsbRptType",tmptsbRptType),};
 
-            DataTable oDT = DataBaseExt.SelectQueryData(strSql, parms);
-            return oDT;
+            return DataBaseExt.SelectQueryData(strSql, parms);
         }
         #endregion 付款方式說明
 }

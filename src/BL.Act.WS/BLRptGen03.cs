@@ -49,8 +49,7 @@ namespace BL.Act.WS
             if (pdtGen03 != null && pdtGen03.Rows.Count > 0)
             {
                 //計算總計(自身行轄區者不列入)
-                decimal CTotalMoney;
-                CTotalMoney = decimal.Zero;
+                decimal CTotalMoney = decimal.Zero;
                 decimal.TryParse(pdtGen03.Compute("sum(acvMoney)", "SUBSTRING(acvPlanCode,1,1)<>'A'").ToString()
                                             , out CTotalMoney);
 
@@ -74,7 +73,7 @@ namespace BL.Act.WS
                         string sysKind = ConfigurationManager.AppSettings["SysKind"] ?? "";
                         // Only when SysKind is "HPAGBC" is the first "##" segment of the plan name
                         // dropped. A missing setting counts as not HPAGBC.
-                        bool isDataLen = (sysKind.Equals("HPAGBC") == false);
+                        bool showFirstLevel = (sysKind.Equals("HPAGBC") == false);
 
                         string[] dataAry = dr["業務計畫名稱"].ToString().Split(new string[] { "##" }, StringSplitOptions.RemoveEmptyEntries);
                         List<string> dataList = new List<string>();
@@ -82,7 +81,7 @@ namespace BL.Act.WS
                         {
                             if (i == 0)
                             {
-                                if (isDataLen)
+                                if (showFirstLevel)
                                     dataList.Add(dataAry[i]);
                             }
                             else

@@ -104,7 +104,6 @@ namespace BL.Act.WS
                     drNx["具借人"] = dr["acpPrePayName"];   //單位下支出經辦人
                     drNx["單位"] = dr["dptName"]; //單位名稱
                     DateTime PayDt;
-                    PayDt = new DateTime();
                     // The Gregorian year minus 1911 gives the ROC year, so 2024 prints as 113. An
                     // unparseable date leaves DateTime.MinValue, which prints year -1910, month 01
                     // and day 01.

@@ -52,8 +52,7 @@ namespace BL.Act.WS
             DataRow dr = null;
             if (pdtGen11 != null && pdtGen11.Rows.Count > 0)
             {
-                decimal decTotalMoney;
-                decTotalMoney = 0;
+                decimal decTotalMoney = 0;
                 // Compute returns DBNull when every acvMoney is null, which TryParse rejects,
                 // leaving the total at 0.
                 decimal.TryParse(pdtGen11.Compute("sum(acvMoney)", "").ToString(), out decTotalMoney);
@@ -63,9 +62,7 @@ namespace BL.Act.WS
                 foreach (DataRow drGen11 in pdtGen11.Rows)
                 {
                     iDataNo1 += 1;
-                    string strOutlayName ="";
-
-                    strOutlayName = drGen11["oulOutlayName"].ToString();
+                    string strOutlayName = drGen11["oulOutlayName"].ToString();
                  
                     
                     iDataNo2 += 1;
