@@ -19,11 +19,9 @@ namespace BL.Act.WS.CRUD
             string pSELECT, string pWHERE, string pORDER
         )
         {
-            DataTable dt = codOutlayCodePNSQL.SelectData(
+            return codOutlayCodePNSQL.SelectData(
                 pSELECT, pWHERE, pORDER, null, null, null
             );
-
-            return dt;
         }
 
         #region SELECT
@@ -34,11 +32,9 @@ namespace BL.Act.WS.CRUD
             int pcodCodeVer, string poulOutlayCode
         )
         {
-            DataTable dt = codOutlayCodePNSQL.SelectData(
+            return codOutlayCodePNSQL.SelectData(
                 null, null, null, pcodCodeVer, poulOutlayCode, null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -48,11 +44,9 @@ namespace BL.Act.WS.CRUD
             int pcodCodeVer
         )
         {
-            DataTable dt = codOutlayCodePNSQL.SelectData(
+            return codOutlayCodePNSQL.SelectData(
                 null, null, null, pcodCodeVer, null, null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -60,11 +54,9 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectData()
         {
-            DataTable dt = codOutlayCodePNSQL.SelectData(
+            return codOutlayCodePNSQL.SelectData(
                 null, null, null, null, null, null
             );
-
-            return dt;
         }
         #endregion
 
@@ -74,9 +66,7 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectEmptyData()
         {
-            DataTable dt = SelectAnyData(null, "AND 1=2", null);
-
-            return dt;
+            return SelectAnyData(null, "AND 1=2", null);
         }
 
         /// <summary>
@@ -144,10 +134,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, string pORDER
         )
         {
-            DataTable dt = SelectAnyData(
+            return SelectAnyData(
                 null, GetSearchFilterSQL(pSearchValue), pORDER
             );
-            return dt;
         }
 
         /// <summary>
@@ -157,10 +146,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue
         )
         {
-            DataTable dt = SelectDataWithSearch(
+            return SelectDataWithSearch(
                 pSearchValue, "A.codCodeVer, A.oulOutlayCode DESC"
             );
-            return dt;
         }
 
         /// <summary>
@@ -170,10 +158,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, string pORDER, int pPageIndex, int pPageSize
         )
         {
-            DataTable dt = SelectPageDataByAuto(
+            return SelectPageDataByAuto(
                 null, GetSearchFilterSQL(pSearchValue), pORDER, pPageIndex, pPageSize
             );
-            return dt;
         }
 
         /// <summary>
@@ -183,10 +170,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, int pPageIndex, int pPageSize
         )
         {
-            DataTable dt = SelectDataWithSearchByPage(
+            return SelectDataWithSearchByPage(
                 pSearchValue, "A.codCodeVer, A.oulOutlayCode DESC", pPageIndex, pPageSize
             );
-            return dt;
         }
 
         /// <summary>
@@ -418,14 +404,12 @@ namespace BL.Act.WS.CRUD
             int pcodCodeVer
         )
         {
-            DataTable dt = SelectAnyData(
+            return SelectAnyData(
                 "CAST(codCodeVer AS NVARCHAR) + ':' + oulOutlayCode AS value, " +
                 "oulOutlayCode + ' ' + oulOutlayName AS text",
                 "AND codCodeVer=" + pcodCodeVer,
                 null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -433,14 +417,12 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectDDLData()
         {
-            DataTable dt = SelectAnyData(
+            return SelectAnyData(
                 "CAST(codCodeVer AS NVARCHAR) + ':' + oulOutlayCode AS value, " +
                 "oulOutlayCode + ' ' + oulOutlayName AS text",
                 null,
                 null
             );
-
-            return dt;
         }
         #endregion
 

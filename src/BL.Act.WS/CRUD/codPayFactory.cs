@@ -19,11 +19,9 @@ namespace BL.Act.WS.CRUD
             string pSELECT, string pWHERE, string pORDER
         )
         {
-            DataTable dt = codPayFactorySQL.SelectData(
+            return codPayFactorySQL.SelectData(
                 pSELECT, pWHERE, pORDER, null, null
             );
-
-            return dt;
         }
 
         #region SELECT
@@ -34,11 +32,9 @@ namespace BL.Act.WS.CRUD
             int pcpfNo
         )
         {
-            DataTable dt = codPayFactorySQL.SelectData(
+            return codPayFactorySQL.SelectData(
                 null, null, null, pcpfNo, null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -46,11 +42,9 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectData()
         {
-            DataTable dt = codPayFactorySQL.SelectData(
+            return codPayFactorySQL.SelectData(
                 null, null, null, null, null
             );
-
-            return dt;
         }
         #endregion
 
@@ -60,9 +54,7 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectEmptyData()
         {
-            DataTable dt = SelectAnyData(null, "AND 1=2", null);
-
-            return dt;
+            return SelectAnyData(null, "AND 1=2", null);
         }
 
         /// <summary>
@@ -130,10 +122,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, string pORDER
         )
         {
-            DataTable dt = SelectAnyData(
+            return SelectAnyData(
                 null, GetSearchFilterSQL(pSearchValue), pORDER
             );
-            return dt;
         }
 
         /// <summary>
@@ -143,10 +134,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue
         )
         {
-            DataTable dt = SelectDataWithSearch(
+            return SelectDataWithSearch(
                 pSearchValue, "A.cpfNo"
             );
-            return dt;
         }
 
         /// <summary>
@@ -156,10 +146,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, string pORDER, int pPageIndex, int pPageSize
         )
         {
-            DataTable dt = SelectPageDataByAuto(
+            return SelectPageDataByAuto(
                 null, GetSearchFilterSQL(pSearchValue), pORDER, pPageIndex, pPageSize
             );
-            return dt;
         }
 
         /// <summary>
@@ -169,10 +158,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, int pPageIndex, int pPageSize
         )
         {
-            DataTable dt = SelectDataWithSearchByPage(
+            return SelectDataWithSearchByPage(
                 pSearchValue, "A.cpfNo", pPageIndex, pPageSize
             );
-            return dt;
         }
 
         /// <summary>
@@ -314,14 +302,12 @@ namespace BL.Act.WS.CRUD
             int pcpfNo
         )
         {
-            DataTable dt = SelectAnyData(
+            return SelectAnyData(
                 "CAST(cpfNo AS NVARCHAR) AS value, " +
                 "cpfCode AS text",
                 "AND cpfNo=" + pcpfNo,
                 null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -329,14 +315,12 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectDDLData()
         {
-            DataTable dt = SelectAnyData(
+            return SelectAnyData(
                 "CAST(cpfNo AS NVARCHAR) AS value, " +
                 "cpfCode AS text",
                 null,
                 null
             );
-
-            return dt;
         }
         #endregion
 
@@ -582,13 +566,11 @@ namespace BL.Act.WS.CRUD
             string pcpfCode
         )
         {
-            DataTable dt = SelectExtAnyData(
+            return SelectExtAnyData(
                 null,
                 " AND (cpfCode='" + SqlStr(pcpfCode) + "' OR '" + SqlStr(pcpfCode) + "'='') " + Environment.NewLine,
                 null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -599,14 +581,12 @@ namespace BL.Act.WS.CRUD
             bool pcpfStopFlag
         )
         {
-            DataTable dt = SelectExtAnyData(
+            return SelectExtAnyData(
                 null,
                 " AND cpfName LIKE '%" + SqlStr(pcpfName) + "%' " + Environment.NewLine +
                 " AND ISNULL(cpfStopFlag, '0')='" + ((pcpfStopFlag == true) ? "1" : "0") + "'" + Environment.NewLine,
                 null
             );
-
-            return dt;
         }
 
         //廠商查詢
@@ -615,11 +595,9 @@ namespace BL.Act.WS.CRUD
            string pSELECT, string pWHERE, string pORDER
         )
         {
-            DataTable dt = codPayFactorySQL.SelectExtData(
+            return codPayFactorySQL.SelectExtData(
                 pSELECT, pWHERE, pORDER, null, null
             );
-
-            return dt;
         }
 
         #region SELECT
@@ -630,11 +608,9 @@ namespace BL.Act.WS.CRUD
             int pcpfNo
         )
         {
-            DataTable dt = codPayFactorySQL.SelectExtData(
+            return codPayFactorySQL.SelectExtData(
                 null, null, null, pcpfNo, null
             );
-
-            return dt;
         }
 
         /// <summary>
@@ -642,11 +618,9 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectExtData()
         {
-            DataTable dt = codPayFactorySQL.SelectExtData(
+            return codPayFactorySQL.SelectExtData(
                 null, null, null, null, null
             );
-
-            return dt;
         }
         #endregion
 
@@ -656,9 +630,7 @@ namespace BL.Act.WS.CRUD
         /// </summary>
         public static DataTable SelectExtEmptyData()
         {
-            DataTable dt = SelectExtAnyData(null, "AND 1=2", null);
-
-            return dt;
+            return SelectExtAnyData(null, "AND 1=2", null);
         }
 
         /// <summary>
@@ -726,10 +698,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, string pORDER
         )
         {
-            DataTable dt = SelectExtAnyData(
+            return SelectExtAnyData(
                 null, GetSearchFilterSQL(pSearchValue), pORDER
             );
-            return dt;
         }
 
         /// <summary>
@@ -739,10 +710,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue
         )
         {
-            DataTable dt = SelectExtDataWithSearch(
+            return SelectExtDataWithSearch(
                 pSearchValue, "A.cpfNo"
             );
-            return dt;
         }
 
         /// <summary>
@@ -752,10 +722,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, string pORDER, int pPageIndex, int pPageSize
         )
         {
-            DataTable dt = SelectExtPageDataByAuto(
+            return SelectExtPageDataByAuto(
                 null, GetSearchFilterSQL(pSearchValue), pORDER, pPageIndex, pPageSize
             );
-            return dt;
         }
 
         /// <summary>
@@ -765,10 +734,9 @@ namespace BL.Act.WS.CRUD
             Dictionary<string, string> pSearchValue, int pPageIndex, int pPageSize
         )
         {
-            DataTable dt = SelectExtDataWithSearchByPage(
+            return SelectExtDataWithSearchByPage(
                 pSearchValue, "A.cpfNo", pPageIndex, pPageSize
             );
-            return dt;
         }
         #endregion
 
