@@ -334,94 +334,94 @@ namespace BL.Act.WS.CRUD
             {
                 // 這是特殊條件
                 // acmYear
-                _Name = ("acmYear");
+                _Name = "acmYear";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acmYear = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acmYear = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
                 else
                 {
                     _Name = "default_Year"; // 只略過，若有預設的年度查詢
                     if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                     {
-                        tRetValue += ("AND A.acmYear = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                        tRetValue += "AND A.acmYear = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                     }
                 }
                 // acmNo
-                _Name = ("acmNo");
+                _Name = "acmNo";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acmNo = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acmNo = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
 
                 // acmNo1
-                _Name = ("acmNo1");
+                _Name = "acmNo1";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acmNo1 = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acmNo1 = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
 
                 // acpPayYear
-                _Name = ("acpPayYear");
+                _Name = "acpPayYear";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpPayYear = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acpPayYear = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
 
                 // acpPayNo
-                _Name = ("acpPayNo");
+                _Name = "acpPayNo";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpPayNo = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acpPayNo = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
 
                 // acpPayNo1
-                _Name = ("acpPayNo1");
+                _Name = "acpPayNo1";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpPayNo1 = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acpPayNo1 = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
 
                 // acpPayNoPrv
-                _Name = ("acpPayNoPrv");
+                _Name = "acpPayNoPrv";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpPayNoPrv = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine);  // int
+                    tRetValue += "AND A.acpPayNoPrv = " + SqlInt(pSearchValue[_Name]) + " " + Environment.NewLine;  // int
                 }
 
                 // acpOption
-                _Name = ("acpOption");
+                _Name = "acpOption";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpOption LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine);  // text
+                    tRetValue += "AND A.acpOption LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine;  // text
                 }
 
                 // acpWho
-                _Name = ("acpWho");
+                _Name = "acpWho";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpWho LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine);  // text
+                    tRetValue += "AND A.acpWho LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine;  // text
                 }
 
                 // acpWho2
-                _Name = ("acpWho2");
+                _Name = "acpWho2";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpWho2 LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine);  // text
+                    tRetValue += "AND A.acpWho2 LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine;  // text
                 }
 
                 // acpWho3
-                _Name = ("acpWho3");
+                _Name = "acpWho3";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpWho3 LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine);  // text
+                    tRetValue += "AND A.acpWho3 LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine;  // text
                 }
 
                 // acpFullTxt
-                _Name = ("acpFullTxt");
+                _Name = "acpFullTxt";
                 if (pSearchValue.ContainsKey(_Name) && !string.IsNullOrEmpty(pSearchValue[_Name]))
                 {
-                    tRetValue += ("AND A.acpFullTxt LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine);  // text
+                    tRetValue += "AND A.acpFullTxt LIKE '%" + SqlText(pSearchValue[_Name]) + "%' " + Environment.NewLine;  // text
                 }
 
             }

@@ -807,11 +807,11 @@ namespace BL.Act.WS.CRUD
                 // needed because the loop below writes into pLevel, and changing a List while a
                 // foreach walks it would throw.
                 pLevel = new List<int>(pLevel);
-                List<int> negativeList = (from x in pLevel.Take(pLevel.Count)
+                List<int> levelCopy = (from x in pLevel.Take(pLevel.Count)
                                           select x).ToList<int>();
                 if (pLevel.Count > 0)
                 {
-                    foreach (int i in negativeList)
+                    foreach (int i in levelCopy)
                     {
                         if (i < 0)
                         {
