@@ -67,9 +67,7 @@ namespace BL.Act.WS.CRUD
         {
             // 1=2 is never true, so no rows are returned and only the column structure comes back.
             // It starts with AND to follow the pWHERE convention used by GetSearchFilterSQL.
-            string WHERE = "AND 1=2";
-
-            return SelectAnyData(null, WHERE, null);
+            return SelectAnyData(null, "AND 1=2", null);
         }
 
         /// <summary>
