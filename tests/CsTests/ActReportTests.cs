@@ -10,7 +10,7 @@ using C = BL.Act.WS.CRUD;
 
 namespace CsTests
 {
-    /// <summary>005's flag, vendor, print-data and stage-query jobs on one case: payment 1 (an e-payment of two lines,
+    /// <summary>BL.Act.WS's flag, vendor, print-data and stage-query jobs on one case: payment 1 (an e-payment of two lines,
     /// 6000 + 4000) and payment 2 (a provisional payment of 5000 on an 'A' plan), with payment methods and a contract part.</summary>
     public class ActReportTests
     {

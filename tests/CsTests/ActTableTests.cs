@@ -8,7 +8,7 @@ using C = BL.Act.WS.CRUD;
 
 namespace CsTests
 {
-    /// <summary>005's table jobs: insert, read back by key, search, update, page, delete through CRUD.&lt;table&gt;.</summary>
+    /// <summary>BL.Act.WS's table jobs: insert, read back by key, search, update, page, delete through CRUD.&lt;table&gt;.</summary>
     public class ActTableTests
     {
         public ActTableTests()
