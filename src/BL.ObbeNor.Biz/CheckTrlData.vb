@@ -365,8 +365,8 @@ Public Class CheckTrlData
     Public Shared Sub UpdateAcpProdVisaKind(ByVal parAcmYear As Integer, ByVal parAcmNo As Integer, ByVal parAcpPayYear As Integer, ByVal parAcpPayNo As Integer, ByVal parAcpProdVisaKind As String, Optional ByVal parSqlCn As SqlConnection = Nothing, Optional ByVal parSqlTrans As SqlTransaction = Nothing)
         ' The case-level acmProdVisaKind is overwritten with this pay's value, so the case holds
         ' the value of the last pay handled.
-        Dim Sbr As String = " Update actPay Set acpProdVisaKind=@parAcpProdVisaKind Where acmYear=@parAcmYear And acmNo=@parAcmNo And acpPayYear=@parAcpPayYear And acpPayNo=@parAcpPayNo;"
-        Sbr &= " Update actMain Set acmProdVisaKind=@parAcpProdVisaKind Where acmYear=@parAcmYear And acmNo=@parAcmNo ; "
+        Dim strSql As String = " Update actPay Set acpProdVisaKind=@parAcpProdVisaKind Where acmYear=@parAcmYear And acmNo=@parAcmNo And acpPayYear=@parAcpPayYear And acpPayNo=@parAcpPayNo;"
+        strSql &= " Update actMain Set acmProdVisaKind=@parAcpProdVisaKind Where acmYear=@parAcmYear And acmNo=@parAcmNo ; "
 
         Dim mParameters As New ParameterCollection
 
@@ -375,7 +375,7 @@ Public Class CheckTrlData
         mParameters.Add(GetSqlParameter("@parAcpPayYear", parAcpPayYear, SqlDbType.SmallInt))
         mParameters.Add(GetSqlParameter("@parAcpPayNo", parAcpPayNo, SqlDbType.SmallInt))
         mParameters.Add(GetSqlParameter("@parAcpProdVisaKind", parAcpProdVisaKind & "", SqlDbType.VarChar))
-        GetDBExec(Sbr, mParameters, parSqlCn, parSqlTrans)
+        GetDBExec(strSql, mParameters, parSqlCn, parSqlTrans)
     End Sub
 
     '更新處理方式
@@ -428,24 +428,24 @@ Public Class CheckTrlData
                                          Optional ByVal parSqlTrans As SqlTransaction = Nothing)
 
         '先將編號相同者派件授權記錄改回未更新(0)
-        Dim Sbr As String = " Update " & parVisaTableName & " Set acmReadyFlag='0' " & vbCrLf & _
+        Dim strSql As String = " Update " & parVisaTableName & " Set acmReadyFlag='0' " & vbCrLf & _
                             "               Where acmYear=" & parAcmYear & " And acmNo=" & parAcmNo & vbCrLf
         ' A sub-number of 0 (the default) leaves this filter off, so every sub-record of the case
         ' is reset.
         If parAcmNo1 > 0 Then
-            Sbr &= " And acmNo1=" & parAcmNo1 & vbCrLf
+            strSql &= " And acmNo1=" & parAcmNo1 & vbCrLf
         End If
         If parAcmNo2 > 0 Then
-            Sbr &= " And acmNo2=" & parAcmNo2 & vbCrLf
+            strSql &= " And acmNo2=" & parAcmNo2 & vbCrLf
         End If
 
         '再將符合派件者資料，將就緒記號改為已更新(1)
-        Sbr &= "; Update " & parVisaTableName & " Set acmReadyFlag='1'"
+        strSql &= "; Update " & parVisaTableName & " Set acmReadyFlag='1'"
         ' Each stage column acts as a wildcard when it is blank or null. NullIF turns '' into
         ' null, and IsNull then falls back to the record's own value, so the record is compared
         ' with itself. A stage value of '2' matches only records holding '2'. Null record values
         ' compare as '0', or as '' for acmKidNum.
-        Sbr = Sbr & "  From " & parStageTableName & " S " & vbCrLf & _
+        strSql = strSql & "  From " & parStageTableName & " S " & vbCrLf & _
                "               Join " & parVisaTableName & " M On " & vbCrLf & _
                "                       IsNull(IsNull(NullIF(S.acmKidNum,''), M.acmKidNum), '')=IsNull(M.acmKidNum, '') " & vbCrLf & _
                "                   And IsNull(IsNull(NullIF(S.acmProdLevelKind,''), M.acmProdLevelKind) ,'0')=IsNull(M.acmProdLevelKind,'0')  " & vbCrLf & _
@@ -474,16 +474,16 @@ Public Class CheckTrlData
                "               Where M.acmYear=" & parAcmYear & " And M.acmNo=" & parAcmNo & vbCrLf
         ' Keeps the rows set to '1' within the rows the reset covered.
         If parAcmNo1 > 0 Then
-            Sbr &= " And M.acmNo1=" & parAcmNo1 & vbCrLf
+            strSql &= " And M.acmNo1=" & parAcmNo1 & vbCrLf
         End If
         If parAcmNo2 > 0 Then
-            Sbr &= " And M.acmNo2=" & parAcmNo2 & vbCrLf
+            strSql &= " And M.acmNo2=" & parAcmNo2 & vbCrLf
         End If
 
         ' The reset and the set run as one batch in this order, so stale '1' flags are cleared and
         ' only records that still match a stage row end up '1'.
         Try
-            DBSQLTool.GetDBExec(Sbr, Nothing, parSqlCn, parSqlTrans)
+            DBSQLTool.GetDBExec(strSql, Nothing, parSqlCn, parSqlTrans)
         Catch ex As Exception
             WebMsgBox.Show(ex.Message)
             Throw
@@ -501,30 +501,30 @@ Public Class CheckTrlData
                                          Optional ByVal parSqlTrans As SqlTransaction = Nothing)
 
         '先將編號相同者派件授權記錄改回未更新(0)
-        Dim Sbr As String = " Update " & parVisaTableName & " Set acpReadyFlag='0' " & vbCrLf & _
+        Dim strSql As String = " Update " & parVisaTableName & " Set acpReadyFlag='0' " & vbCrLf & _
                             "               Where acmYear=" & parAcmYear & " And acmNo=" & parAcmNo & vbCrLf
         ' -1 is the no-filter default because 0 is a valid sub-number here. Passing 0 restricts
         ' the reset to acmNo1 = 0.
         If parAcmNo1 > -1 Then
-            Sbr &= " And acmNo1=" & parAcmNo1 & vbCrLf
+            strSql &= " And acmNo1=" & parAcmNo1 & vbCrLf
         End If
         If parAcpPayYear > 0 Then
-            Sbr &= " And acpPayYear=" & parAcpPayYear & vbCrLf
+            strSql &= " And acpPayYear=" & parAcpPayYear & vbCrLf
         End If
         If parAcpPayNo > 0 Then
-            Sbr &= " And acpPayNo=" & parAcpPayNo & vbCrLf
+            strSql &= " And acpPayNo=" & parAcpPayNo & vbCrLf
         End If
         If parAcpPayNo1 > 0 Then
-            Sbr &= " And acpPayNo1=" & parAcpPayNo1 & vbCrLf
+            strSql &= " And acpPayNo1=" & parAcpPayNo1 & vbCrLf
         End If
 
         '再將符合派件者資料，將就緒記號改為已更新(1)
-        Sbr &= "; Update " & parVisaTableName & " Set acpReadyFlag='1' "
+        strSql &= "; Update " & parVisaTableName & " Set acpReadyFlag='1' "
         ' Sub-record (actMain1) values take precedence over main-record values for kid number,
         ' product level kind, product kind and category group; pay-level fields come from the pay row itself. The left
         ' joins keep pay rows that have no main or sub record, and their values then compare as ''
         ' or '0'.
-        Sbr = Sbr & "  From " & parVisaTableName & " P " & vbCrLf & _
+        strSql = strSql & "  From " & parVisaTableName & " P " & vbCrLf & _
                "               Left Join actMain M On M.acmYear=P.acmYear And M.acmNo=P.acmNo " & vbCrLf & _
                "               Left Join actMain1 M1 On M1.acmYear=P.acmYear And M1.acmNo=P.acmNo And M1.acmNo1=P.acmNo1  " & vbCrLf & _
                "               Join " & parStageTableName & " S " & vbCrLf & _
@@ -540,27 +540,27 @@ Public Class CheckTrlData
         ' When a pay sub-number is given, the prepay flag is not compared, so it cannot stop a
         ' match.
         If parAcpPayNo1 = 0 Then
-            Sbr &= "                   And IsNull(IsNull(NullIF(S.acmPrePayFlag,''), P.acpAutoPrePayFlag),'0')=IsNull(P.acpAutoPrePayFlag,'0')     " & vbCrLf
+            strSql &= "                   And IsNull(IsNull(NullIF(S.acmPrePayFlag,''), P.acpAutoPrePayFlag),'0')=IsNull(P.acpAutoPrePayFlag,'0')     " & vbCrLf
         End If
-        Sbr = Sbr & "               Where P.acmYear=" & parAcmYear & " And P.acmNo=" & parAcmNo & vbCrLf
+        strSql = strSql & "               Where P.acmYear=" & parAcmYear & " And P.acmNo=" & parAcmNo & vbCrLf
         ' These filters repeat the reset's filters, so the rows set to '1' are a subset of the
         ' rows just reset to '0'.
         If parAcmNo1 > -1 Then
-            Sbr &= " And P.acmNo1=" & parAcmNo1 & vbCrLf
+            strSql &= " And P.acmNo1=" & parAcmNo1 & vbCrLf
         End If
         If parAcpPayYear > 0 Then
-            Sbr &= " And P.acpPayYear=" & parAcpPayYear & vbCrLf
+            strSql &= " And P.acpPayYear=" & parAcpPayYear & vbCrLf
         End If
         If parAcpPayNo > 0 Then
-            Sbr &= " And P.acpPayNo=" & parAcpPayNo & vbCrLf
+            strSql &= " And P.acpPayNo=" & parAcpPayNo & vbCrLf
         End If
         If parAcpPayNo1 > 0 Then
-            Sbr &= " And P.acpPayNo1=" & parAcpPayNo1 & vbCrLf
+            strSql &= " And P.acpPayNo1=" & parAcpPayNo1 & vbCrLf
         End If
 
 
         Try
-            DBSQLTool.GetDBExec(Sbr, Nothing, parSqlCn, parSqlTrans)
+            DBSQLTool.GetDBExec(strSql, Nothing, parSqlCn, parSqlTrans)
         Catch ex As Exception
             WebMsgBox.Show(ex.Message)
             Throw
