@@ -113,7 +113,7 @@ namespace BL.Emp.BIZ.CRUD
         public static int UpdateEmailFlagData(DataTable pDt)
         {
 
-            int ints = 0;
+            int count = 0;
 
             try
             {
@@ -123,7 +123,7 @@ namespace BL.Emp.BIZ.CRUD
                     {
                         try
                         {
-                            ints += UpdateEmailFlagData(item);
+                            count += UpdateEmailFlagData(item);
                         }
                         catch (System.Data.SqlClient.SqlException sqle)
                         {
@@ -140,7 +140,7 @@ namespace BL.Emp.BIZ.CRUD
                     }
                 }
 
-                return ints;
+                return count;
             }
             catch (Exception ex)
             {
@@ -158,7 +158,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (pDr != null)
@@ -173,7 +173,7 @@ namespace BL.Emp.BIZ.CRUD
 
                         string[] moneyField = null;
 
-                        ints += UpdateAnyData("RPEmailFlag=@RPEmailFlag", null, parameters, moneyField);
+                        count += UpdateAnyData("RPEmailFlag=@RPEmailFlag", null, parameters, moneyField);
                     }
                     scope.Complete();
                 }
@@ -181,7 +181,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
         /// <summary>
@@ -428,14 +428,14 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (pDt != null)
                     {
                         foreach (DataRow item in pDt.Rows)
                         {
-                            ints += basEmpRPData_SQL.InsertData(item);
+                            count += basEmpRPData_SQL.InsertData(item);
                         }
                     }
                     scope.Complete();
@@ -444,7 +444,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -457,12 +457,12 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (pDr != null)
                     {
-                        ints += basEmpRPData_SQL.InsertData(pDr);
+                        count += basEmpRPData_SQL.InsertData(pDr);
                     }
                     scope.Complete();
                 }
@@ -470,7 +470,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -485,17 +485,17 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
-                    ints = basEmpRPData_SQL.DeleteData(pWHERE, pParameters, pMoneyField, null, null, null);
+                    count = basEmpRPData_SQL.DeleteData(pWHERE, pParameters, pMoneyField, null, null, null);
                     scope.Complete();
                 }
                 catch (Exception ex)
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -510,17 +510,17 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
-                    ints = basEmpRPData_SQL.DeleteData(null, null, null, pempCode, pRPDate, pRPCode);
+                    count = basEmpRPData_SQL.DeleteData(null, null, null, pempCode, pRPDate, pRPCode);
                     scope.Complete();
                 }
                 catch (Exception ex)
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
         /// <summary>
@@ -533,17 +533,17 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
-                    ints = basEmpRPData_SQL.DeleteData(null, null, null, pempCode, pRPDate, null);
+                    count = basEmpRPData_SQL.DeleteData(null, null, null, pempCode, pRPDate, null);
                     scope.Complete();
                 }
                 catch (Exception ex)
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
         /// <summary>
@@ -555,17 +555,17 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
-                    ints = basEmpRPData_SQL.DeleteData(null, null, null, pempCode, null, null);
+                    count = basEmpRPData_SQL.DeleteData(null, null, null, pempCode, null, null);
                     scope.Complete();
                 }
                 catch (Exception ex)
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
         /// <summary>
@@ -580,17 +580,17 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
-                    ints = basEmpRPData_SQL.UpdateData(pSET, pWHERE, pParameters, pMoneyField, null);
+                    count = basEmpRPData_SQL.UpdateData(pSET, pWHERE, pParameters, pMoneyField, null);
                     scope.Complete();
                 }
                 catch (Exception ex)
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -603,14 +603,14 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (pDt != null)
                     {
                         foreach (DataRow item in pDt.Rows)
                         {
-                            ints += basEmpRPData_SQL.UpdateData(null, null, null, null, item);
+                            count += basEmpRPData_SQL.UpdateData(null, null, null, null, item);
                         }
                     }
 
@@ -620,7 +620,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
         /// <summary>
@@ -632,12 +632,12 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (pDr != null)
                     {
-                        ints += basEmpRPData_SQL.UpdateData(null, null, null, null, pDr);
+                        count += basEmpRPData_SQL.UpdateData(null, null, null, null, pDr);
                     }
                     scope.Complete();
                 }
@@ -645,7 +645,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -657,14 +657,14 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (dt != null)
                     {
                         foreach (DataRow dr in dt.Rows)
                         {
-                            ints += UpdateRemitData(dr);
+                            count += UpdateRemitData(dr);
                         }
                     }
                     scope.Complete();
@@ -673,7 +673,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -685,7 +685,7 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
                     if (dr != null)
@@ -699,7 +699,7 @@ namespace BL.Emp.BIZ.CRUD
                         string empRemitbat = dr["empRemitbat"].ToString();
                         string ModifyUser = dr["ModifyUser"].ToString();
 
-                        ints += basEmpRPData_SQL.UpdateRemitData(empYearMon, empCode, RPCode, SalaryCode, empRemitdate, empRemitNO, empRemitbat,ModifyUser);
+                        count += basEmpRPData_SQL.UpdateRemitData(empYearMon, empCode, RPCode, SalaryCode, empRemitdate, empRemitNO, empRemitbat,ModifyUser);
                     }
                     scope.Complete();
                 }
@@ -707,7 +707,7 @@ namespace BL.Emp.BIZ.CRUD
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
 
@@ -723,17 +723,17 @@ namespace BL.Emp.BIZ.CRUD
         {
             using (TransactionScope scope = new TransactionScope())
             {
-                int ints = 0;
+                int count = 0;
                 try
                 {
-                    ints += basEmpRPData_SQL.CancelRemit( empYearMon,  salaryCode,  empCode,  RPCode,  modifyUser);
+                    count += basEmpRPData_SQL.CancelRemit( empYearMon,  salaryCode,  empCode,  RPCode,  modifyUser);
                     scope.Complete();
                 }
                 catch (Exception ex)
                 {
                     throw;
                 }
-                return ints;
+                return count;
             }
         }
     }
